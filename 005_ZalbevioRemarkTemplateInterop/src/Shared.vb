@@ -1,0 +1,2 @@
+Imports Open.Disposable
+Imports Zalbevio.Remark.Template

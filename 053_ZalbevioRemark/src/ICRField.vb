@@ -1,0 +1,42 @@
+''' <summary>
+''' Handwriting field with a default threshold of 50. Its copy always keeps the trigger settings.
+''' </summary>
+Public Class ICRField
+    Inherits Field
+
+    Public Property Type As Template.ICRFieldType = Template.ICRFieldType.None
+
+    Public Sub New()
+        MyBase.New()
+        Me._RecognitionType = Template.RecognitionType.ICR
+        Me.Threshold = 50
+    End Sub
+
+
+    ''' <summary>
+    ''' Without keepKey the copy gets a new Guid key. Nothing in DB or Questions stays Nothing.
+    ''' </summary>
+    Public Function Copy(Optional keepKey As Boolean = False) As ICRField
+        Dim f As New ICRField
+        f.Bottom = Me.Bottom
+        f.DataType = Me.DataType
+        f._DB = Me.DB?.Copy()
+        f.FieldName = Me.FieldName
+        f.Key = If(keepKey, Me.Key, System.Guid.NewGuid.ToString)
+        f.Left = Me.Left
+        f.Orientation = Me.Orientation
+        f._Questions = Me.Questions?.Copy(keepKey)
+        f.Read = Me.Read
+        f.Right = Me.Right
+        f.Pattern = Me.Pattern
+        f.RecognitionType = Me.RecognitionType
+        f.Tag = Me.Tag
+        f.Threshold = Me.Threshold
+        f.Top = Me.Top
+        f.TriggerKey = Me.TriggerKey
+        f.TriggerValue = Me.TriggerValue
+        f.Type = Me.Type
+        f.Attributes.AddRange(Me.Attributes.Copy)
+        Return DirectCast(f, ICRField)
+    End Function
+End Class

@@ -1,0 +1,11 @@
+namespace MidaTia
+{
+    /// <summary>
+    /// Names the two kinds of result the scanner can return.
+    /// </summary>
+    public enum ResultDataType
+    {
+        OmrResult,
+        Image
+    }
+}
