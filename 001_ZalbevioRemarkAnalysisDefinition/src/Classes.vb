@@ -1,6 +1,6 @@
 Imports System.Runtime.InteropServices
 Imports Zalbevio.Remark.Analysis
-Imports RSD = Zalbevio.Remark.Key.RQSDataType
+Imports RSD = Zalbevio.Remark.Analysis.Key.RQSDataType
 
 #Region "CorrectAnswers"
 ''' <summary>

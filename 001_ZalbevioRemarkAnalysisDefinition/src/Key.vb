@@ -325,6 +325,8 @@ Public Class Key
 		DBTotal = 1
 		DBPercent = 2
 		DBPercentile = 3
+		DBScore = 4
+		DBGrade = 5
 	End Enum
 	Public Enum RQSValue
 		Undefined = -999
@@ -335,6 +337,8 @@ Public Class Key
 		None = 0
 		Standard = 1
 		Advanced = 2
+		Identifier = 3
+		Answer = 4
 	End Enum
 #End Region
 

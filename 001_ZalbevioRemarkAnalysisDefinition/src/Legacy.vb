@@ -112,7 +112,7 @@ Friend Module Legacy
         ' position (g - 1). Reordering this loop would attach weights to the wrong group.
         Dim groupCount As Integer = CInt(remarkKey.Subtests.Count)
         For i As Integer = 1 To groupCount
-            Dim group = New Group()
+            Dim group = New Zalbevio.Remark.Analysis.Group()
             With remarkKey.Subtests(i)
 
                 ' The first subtest takes the key-level scale and every other subtest takes the
@@ -154,7 +154,7 @@ Friend Module Legacy
         ' with no answers creates no versions.
         For i As Integer = 1 To If(remarkKey.Versions.VType = Key.RQSVersionType.Identifier, remarkKey.Versions.Answers.Count, 1)
 
-            Dim version = New Version()
+            Dim version = New Zalbevio.Remark.Analysis.Version()
             Dim versionID As String = Guid.NewGuid().ToString()
 
             ' Note - The _key.Versions.Answers (Identifier) property may be a text string. 
@@ -337,7 +337,7 @@ Friend Module Legacy
                 ' Ignore the answers for the first version
                 For v As Integer = 2 To remarkKey.Versions.Answers.Count
 
-                    Dim version0 As New Version()
+                    Dim version0 As New Zalbevio.Remark.Analysis.Version()
                     Dim version_guid As String = Guid.NewGuid().ToString()
 
                     version0.Identifier = remarkKey.Versions.Answers(v)

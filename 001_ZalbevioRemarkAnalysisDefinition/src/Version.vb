@@ -8,8 +8,6 @@ Imports Zalbevio.Remark.Analysis.Definition
 ''' through in the order it was added (or inserted).  It hides the AddRange and Insert methods provided by the proper CollectionBase interface as those
 ''' should not be expected to be supported by an ordered dictionary.  
 ''' </remarks>
-<System.Runtime.InteropServices.ClassInterface(System.Runtime.InteropServices.ClassInterfaceType.None)>
-<System.Runtime.InteropServices.Guid(Version.ClassId)>
 <Microsoft.VisualBasic.ComClass(Version.ClassId, Version.InterfaceId, Version.EventsId)>
 Public Class [Version]
     Implements System.IDisposable

@@ -5,8 +5,6 @@ Imports Zalbevio.Remark.Analysis
 ''' </summary>
 ''' <remarks>
 ''' </remarks>
-<System.Runtime.InteropServices.ClassInterface(System.Runtime.InteropServices.ClassInterfaceType.None)>
-<System.Runtime.InteropServices.Guid(Versions.ClassId)>
 <Microsoft.VisualBasic.ComClass(Versions.ClassId, Versions.InterfaceId, Versions.EventsId)>
 Public Class Versions
     Implements System.IDisposable

@@ -71,7 +71,7 @@ Public Class MELTEDORRepositionControls
 		Catch ex As System.Exception
 		End Try
 	End Function
-	Public Sub ControlPositionRight(ByVal e As PaintEventArgs, ByVal oLeftCtrl As Control, ByVal oRightCtrl As Control, ByVal arrRightControls() As Control, Optional ByVal bSameWidth As Boolean = False, Optional ByVal iSpaceBetween As Integer = 5, Optional ByVal bOnlyMoveRight As Boolean = False)
+	Public Sub ControlPositionRight(ByVal e As PaintEventArgs, ByVal oLeftCtrl As Control, ByVal oRightCtrl As Control, Optional ByVal arrRightControls() As Control = Nothing, Optional ByVal bSameWidth As Boolean = False, Optional ByVal iSpaceBetween As Integer = 5, Optional ByVal bOnlyMoveRight As Boolean = False)
 		Try
 			Dim iLeft As Integer
 			Select Case True

@@ -361,9 +361,11 @@ Public Class Generator
                 oCodeBook.BuildFromString(sr.ReadToEnd())
             End Using
 
-            ' A codebook that doesn't match the current template stops the load before any
-            ' grid cell is written.
-            If Not CheckTemplate(oIO, oGrid, oCodeBook) Then
+            ' A blank template takes its columns from the codebook. A codebook that doesn't
+            ' match the current template stops the load before any grid cell is written.
+            If oIO.Columns.IncludeCount = 0 Then
+                If Not ConstructColumns(oIO, oGrid, oCodeBook) Then Return False
+            ElseIf Not CheckTemplate(oIO, oGrid, oCodeBook) Then
                 ErrHandler.DisplayError(New System.Diagnostics.StackTrace(New System.Diagnostics.StackFrame(True)).GetFrame(0).GetFileLineNumber, My.Resources.TemplateMismatchErrorDescription, System.Reflection.MethodBase.GetCurrentMethod.Name, 6111, My.Resources.TemplateMismatchError)
                 Return False
             End If
@@ -466,8 +468,9 @@ Public Class Generator
                 Else
                     ioColumn.FieldName = Entry.Name
                     ioColumn.FieldType = 0
+                    Dim iAnswerCount = ioColumn.AnswerList.Count
                     For Each sanswer In Entry.Response
-                        If Not String.IsNullOrEmpty(sanswer) AndAlso ioColumn.AnswerList.Count = 0 Then
+                        If Not String.IsNullOrEmpty(sanswer) AndAlso iAnswerCount = 0 Then
                             ioColumn.AnswerList.Add(sanswer)
                         End If
                     Next

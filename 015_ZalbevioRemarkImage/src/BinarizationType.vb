@@ -10,4 +10,8 @@ Public Enum BinarizationType
     BayerDithering = 5
     BurkesDithering = 6
     FloydSteinburgDithering = 7
+    ''' <summary>
+    ''' Black where the sum of the red, green and blue values is 500 or less (ConvertRGBToBlackAndWhite).
+    ''' </summary>
+    Grayscale_Averaging = 8
 End Enum

@@ -257,14 +257,14 @@ Public Class Engine
             Me.AbbyyEngine.Cancel = False
 
             If Me.tracingEnabled Then
-                RaiseTracingEvent(id.ToString(), Me.AbbyyEngine.BuildTraceRecord(readType.ToString, New System.Diagnostics.StackTrace(), "Read:Start:" & readType.ToString))
+                RaiseTracingEvent(id.ToString(), Me.AbbyyEngine.BuildTraceRecord(CType(readType, Zalbevio.Remark.Cloud.Vision.Engine.EngineType), New System.Diagnostics.StackTrace(), "Read:Start:" & readType.ToString))
             End If
             ' This call does not wait. Queued means only that the work was started, and the
             ' text arrives later through ReturnResults.
             Me.AbbyyEngine.ReadAsyncEventBased(imageFile, id, If(abbyyOptions Is Nothing, Nothing, abbyyOptions.Base)).ConfigureAwait(False)
 
             If Me.tracingEnabled Then
-                RaiseTracingEvent(id.ToString(), Me.AbbyyEngine.BuildTraceRecord(readType.ToString, New System.Diagnostics.StackTrace(), "Read:Reading:" & readType.ToString))
+                RaiseTracingEvent(id.ToString(), Me.AbbyyEngine.BuildTraceRecord(CType(readType, Zalbevio.Remark.Cloud.Vision.Engine.EngineType), New System.Diagnostics.StackTrace(), "Read:Reading:" & readType.ToString))
             End If
 
             Return Engine.ReadStatus.Queued
@@ -306,13 +306,13 @@ Public Class Engine
             Me.GoogleEngine.Cancel = False
 
             If Me.tracingEnabled Then
-                RaiseTracingEvent(id.ToString(), Me.GoogleEngine.BuildTraceRecord(readType.ToString, New System.Diagnostics.StackTrace(), "Read:Start:" & readType.ToString))
+                RaiseTracingEvent(id.ToString(), Me.GoogleEngine.BuildTraceRecord(CType(readType, Zalbevio.Remark.Cloud.Vision.Engine.EngineType), New System.Diagnostics.StackTrace(), "Read:Start:" & readType.ToString))
             End If
             ' As with Abbyy, this starts the read without waiting. The outcome comes back
             ' through ReturnResults under the id above.
             Me.GoogleEngine.ReadAsyncEventBased(imageFile, id, If(googleOptions Is Nothing, Nothing, googleOptions.Base)).ConfigureAwait(False)
             If Me.tracingEnabled Then
-                RaiseTracingEvent(id.ToString(), Me.GoogleEngine.BuildTraceRecord(readType.ToString, New System.Diagnostics.StackTrace(), "Read:Reading:" & readType.ToString))
+                RaiseTracingEvent(id.ToString(), Me.GoogleEngine.BuildTraceRecord(CType(readType, Zalbevio.Remark.Cloud.Vision.Engine.EngineType), New System.Diagnostics.StackTrace(), "Read:Reading:" & readType.ToString))
             End If
 
             Return Engine.ReadStatus.Queued
@@ -351,13 +351,13 @@ Public Class Engine
             Me.MicrosoftEngine.Cancel = False
 
             If Me.tracingEnabled Then
-                RaiseTracingEvent(id.ToString(), Me.MicrosoftEngine.BuildTraceRecord(readType.ToString, New System.Diagnostics.StackTrace(), "Read:Start:" & readType.ToString))
+                RaiseTracingEvent(id.ToString(), Me.MicrosoftEngine.BuildTraceRecord(CType(readType, Zalbevio.Remark.Cloud.Vision.Engine.EngineType), New System.Diagnostics.StackTrace(), "Read:Start:" & readType.ToString))
             End If
             ' The Microsoft engine is started through its ICR read, and results come back
             ' through ReturnResults.
             Me.MicrosoftEngine.ReadICRAsyncEventBased(imageFile, id, If(microsoftOptions Is Nothing, Nothing, microsoftOptions.Base)).ConfigureAwait(False)
             If Me.tracingEnabled Then
-                RaiseTracingEvent(id.ToString(), Me.MicrosoftEngine.BuildTraceRecord(readType.ToString, New System.Diagnostics.StackTrace(), "Read:Reading:" & readType.ToString))
+                RaiseTracingEvent(id.ToString(), Me.MicrosoftEngine.BuildTraceRecord(CType(readType, Zalbevio.Remark.Cloud.Vision.Engine.EngineType), New System.Diagnostics.StackTrace(), "Read:Reading:" & readType.ToString))
             End If
 
             Return Engine.ReadStatus.Queued

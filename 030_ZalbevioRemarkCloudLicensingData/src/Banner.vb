@@ -45,12 +45,12 @@ Public Class Banner
     ''' </summary>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Public Overridable Function GetMaxVersion() As Version
+    Public Overridable Function GetMaxVersion() As System.Version
         Try
             ' Reads the backing field, so an override of MaxVersion is bypassed. New Version
             ' needs two to four numeric parts: "2.1" parses, but "2" throws and returns
             ' Nothing.
-            Return New Version(_MaxVersion)
+            Return New System.Version(_MaxVersion)
         Catch ex As Exception
             ' An unset version and a malformed one both come back as Nothing, so callers
             ' cannot tell them apart.
@@ -63,11 +63,11 @@ Public Class Banner
     ''' </summary>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Public Overridable Function GetMinVersion() As Version
+    Public Overridable Function GetMinVersion() As System.Version
         Try
             ' Same rules as GetMaxVersion. Nothing, "" or "5" all give Nothing, and "5.0.1"
             ' parses.
-            Return New Version(_MinVersion)
+            Return New System.Version(_MinVersion)
         Catch ex As Exception
             Return Nothing
         End Try

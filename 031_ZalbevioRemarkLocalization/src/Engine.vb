@@ -724,6 +724,17 @@ Public Class Engine
     End Try
   End Function
 
+  ''' <summary>The number of localized strings stored in the database, over all locales and sources.</summary>
+  Public Function GetLocalizedStringCount() As Integer
+    Using connection As New Data.SQLite.SQLiteConnection(Me.GetConnectionString())
+      Using command As Data.SQLite.SQLiteCommand = connection.CreateCommand()
+        connection.Open()
+        command.CommandText = "SELECT COUNT(*) FROM localized;"
+        Return CInt(command.ExecuteScalar())
+      End Using
+    End Using
+  End Function
+
   Public Shared Function ReplaceEmbeddedResources(value As String, resources As Dictionary(Of String, String)) As String
     Try
       ' Replacements run one after another in dictionary order and match case-sensitively. A

@@ -376,7 +376,7 @@ Module Export
 			Dim typeResolver As System.ComponentModel.Design.ITypeResolutionService = Nothing
 
 			Using destStream As FileStream = destinationFileInfo.OpenWrite(),
-					 destinationWriter As New Resources.ResXResourceWriter(destStream, typeResolver)
+					 destinationWriter As New Resources.ResXResourceWriter(destStream)
 
 				Using sourceStream As FileStream = sourceFileInfo.OpenRead(),
 						sourceReader As New Resources.ResXResourceReader(sourceStream)

@@ -120,6 +120,16 @@ Public Class ImageCollection
     End Sub
 
     ''' <summary>
+    ''' Constructor that authenticates the engine with a serial number and authentication code
+    ''' </summary>
+    Public Sub New(ByVal sSerialNumber As String, ByVal sAuthenticationCode As String)
+
+        Me.New()
+        Authenticate(sSerialNumber, sAuthenticationCode)
+
+    End Sub
+
+    ''' <summary>
     ''' Dispose
     ''' </summary>
     ''' <param name="disposing"></param>
@@ -641,6 +651,10 @@ Public Class ImageCollection
                                 Case BinarizationType.SISThreshold
 
                                     bConverted = ConvertToBlackAndWhite(BinarizationType.SISThreshold)
+
+                                Case BinarizationType.Grayscale_Averaging
+
+                                    bConverted = ConvertToBlackAndWhite(BinarizationType.Grayscale_Averaging)
 
                             End Select
 
@@ -1458,6 +1472,10 @@ Public Class ImageCollection
 
                         eBWImage = New SISThreshold
 
+                    Case BinarizationType.Grayscale_Averaging
+
+                        eBWImage = Nothing
+
                     ' Any type not listed throws before the page is touched.
                     Case Else
 
@@ -1468,7 +1486,7 @@ Public Class ImageCollection
                 ' Apply gives a new bitmap. The source is disposed at once and its variable reused
                 ' for the cropped result, so the Finally block disposes both the filter output and
                 ' the crop.
-                bmpFilterResults = eBWImage.Apply(bmpImageFilter)
+                bmpFilterResults = If(eBWImage Is Nothing, ConvertRGBToBlackAndWhite(bmpImageFilter), eBWImage.Apply(bmpImageFilter))
                 bmpImageFilter.Dispose()
 
                 'Crop out the border
@@ -2395,6 +2413,38 @@ Public Class ImageCollection
         Catch ex As Exception
 
             Throw
+
+        End Try
+
+    End Function
+
+    ''' <summary>
+    ''' Save all pages to a stream
+    ''' </summary>
+    ''' <param name="oStream"></param>
+    ''' <param name="eSaveFormat"></param>
+    ''' <remarks></remarks>
+    Public Function Save(ByVal oStream As Stream, ByVal eSaveFormat As ImageFileType) As Boolean
+
+        If Me.Loaded = False Then Throw New Exception(My.Resources.ExceptionNoImageLoaded)
+
+        Dim sTempFile As String = Path.GetTempFileName()
+
+        Try
+
+            If Not SaveImage(oIMImages, sTempFile, eSaveFormat) Then Return False
+
+            Using oFile As FileStream = File.OpenRead(sTempFile)
+
+                oFile.CopyTo(oStream)
+
+            End Using
+
+            Return True
+
+        Finally
+
+            File.Delete(sTempFile)
 
         End Try
 

@@ -771,7 +771,7 @@ Public Module [Shared]
                 ' Later versions list every question in key order. Ungraded questions keep
                 ' their base key and are shared with the first version.
                 If rowIndex > rows.GetLowerBound(0) Then
-                    keyVersion.Add(questionKey, Nothing, Nothing)
+                    keyVersion.Add(questionKey)
                 End If
             Next
 
@@ -829,7 +829,7 @@ Public Module [Shared]
                 Throw New Exception(My.Resources.ExceptionTextKeyInvalidFormat)
         End Select
 
-        keyFileContents = keyFileContents.TrimEnd(CChar(lineDelimiter))
+        keyFileContents = keyFileContents.TrimEnd(lineDelimiter.ToCharArray())
         keyFileContents = keyFileContents.TrimEnd(ControlChars.Cr)
 
         Dim rows() = Split(keyFileContents, lineDelimiter)
@@ -1191,9 +1191,9 @@ Public Module [Shared]
                 Dim genericVersionKey = From genericVersionMap In mapOfBaseQuestionKeysToFirstVersionGenericQuestionKeys
                                         Where genericVersionMap.Value = genericVersion(firstVersionIndex)
                                         Select genericVersionMap.Key
-                newVersion.Add(genericVersionKey.FirstOrDefault, Nothing, Nothing)
+                newVersion.Add(genericVersionKey.FirstOrDefault)
             Else
-                newVersion.Add(baseKeyQuestionKey, Nothing, Nothing) 'this key only exists in the base key (all questions in base key) **** RQS key is odd when it comes to set questions for a version, it is defined by the versionID on the question, so version has all questions in the key.  If we just add first version questions, then base/generic question will not be updated. 
+                newVersion.Add(baseKeyQuestionKey) 'this key only exists in the base key (all questions in base key) **** RQS key is odd when it comes to set questions for a version, it is defined by the versionID on the question, so version has all questions in the key.  If we just add first version questions, then base/generic question will not be updated. 
             End If
         Next
         baseKey.Versions.Add(Guid.NewGuid.ToString, newVersion, Nothing, Nothing)
@@ -1250,9 +1250,9 @@ Public Module [Shared]
                 mergedQuestion = CopyGenericQuestionProperties(genericKeyQuestion, baseKey.Questions(baseKeyQuestionKey), correctAnswerIndexIsOneBased)
                 questionKey = Guid.NewGuid.ToString
                 baseKey.Items.Add(questionKey, mergedQuestion, Nothing, Nothing)
-                newVersion.Add(questionKey, Nothing, Nothing)
+                newVersion.Add(questionKey)
             Else
-                newVersion.Add(baseKeyQuestionKey, Nothing, Nothing)  'this key only exists in the base key (all questions in base key)   *** RQS key is odd when it comes to set questions for a version, it is defined by the versionID on the question, so version has all questions in the key.  If we just add first version questions, then base/generic question will not be updated. 
+                newVersion.Add(baseKeyQuestionKey)  'this key only exists in the base key (all questions in base key)   *** RQS key is odd when it comes to set questions for a version, it is defined by the versionID on the question, so version has all questions in the key.  If we just add first version questions, then base/generic question will not be updated. 
             End If
         Next
         baseKey.Versions.Add(Guid.NewGuid.ToString, newVersion, Nothing, Nothing)

@@ -317,7 +317,7 @@ namespace Zalbevio.Remark.Cloud.Vision
                         });
                     }
 
-                    var gLine = new Line(bounds: GetBoundingBox(line));
+                    var gLine = new Line(box: GetBoundingBox(line));
                     gLine.Words.AddRange(CombineSymbolsIntoWords(symbols));
 
                     page.Lines.Add(gLine);

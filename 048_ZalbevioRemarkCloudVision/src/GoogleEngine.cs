@@ -41,6 +41,14 @@ namespace Zalbevio.Remark.Cloud.Vision
         }
 
         /// <summary>
+        /// Returns the text of a credentials file, as JsonCredentials takes it.
+        /// </summary>
+        public static string GetJsonFromFile(string file)
+        {
+            return File.ReadAllText(file);
+        }
+
+        /// <summary>
         /// Returns [top, left, bottom, right], taken from vertex 0 (top-left) and vertex 2
         /// (bottom-right); the polygon must have at least three vertices or indexing throws.
         /// </summary>

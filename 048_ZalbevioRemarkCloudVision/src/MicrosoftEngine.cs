@@ -249,7 +249,7 @@ namespace Zalbevio.Remark.Cloud.Vision
 		{
 			Microsoft.Rest.HttpOperationResponse<ReadOperationResult> nativeResults = await microsoftClient.GetReadResultWithHttpMessagesAsync(operationId).TimeoutAfter(Timeout).ConfigureAwait(false);
 			// Reads Body.Status before the null check on Body below, so a missing body fails here.
-			OperationStatus status = nativeResults.Body.Status;
+			OperationStatus status = (OperationStatus)nativeResults.Body.Status;
 			if (Tracing)
 			{
 				RaiseTracingEvent(taskId, BuildTraceRecord(EngineType.Microsoft, new StackTrace(), status.ToString()));

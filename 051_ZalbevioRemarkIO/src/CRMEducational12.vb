@@ -145,25 +145,25 @@ Public Class CRMEducational12
                     End If
 
                 Next
-                Dim oEncoding As Text.Encoding = Text.Encoding.Default
+                Dim oEncoding As System.Text.Encoding = System.Text.Encoding.Default
                 ' Unknown codes, or a failure reading Encoding, leave the system default
                 ' encoding in place.
                 Try
                     Select Case oIO.Encoding
                         Case 0
-                            oEncoding = Text.Encoding.Default
+                            oEncoding = System.Text.Encoding.Default
                         Case 1
-                            oEncoding = Text.Encoding.ASCII
+                            oEncoding = System.Text.Encoding.ASCII
                         Case 2
-                            oEncoding = Text.Encoding.BigEndianUnicode
+                            oEncoding = System.Text.Encoding.BigEndianUnicode
                         Case 3
-                            oEncoding = Text.Encoding.Unicode
+                            oEncoding = System.Text.Encoding.Unicode
                         Case 4
-                            oEncoding = Text.Encoding.UTF32
+                            oEncoding = System.Text.Encoding.UTF32
                         Case 5
-                            oEncoding = Text.Encoding.UTF7
+                            oEncoding = System.Text.Encoding.UTF7
                         Case 6
-                            oEncoding = Text.Encoding.UTF8
+                            oEncoding = System.Text.Encoding.UTF8
                     End Select
                 Catch
                 End Try

@@ -1,0 +1,18 @@
+''' <summary>
+''' The main program's error object that a plug-in's SetError receives. RaiseError shows the
+''' error, here on the console.
+''' </summary>
+Public Class HostError
+    ''' <summary>0 error, 1 warning, 2 information, 3 question.</summary>
+    Public Property Style As Integer
+
+    Public Sub RaiseError(number As Integer, errorType As Integer, description As String, source As String, title As String, ParamArray rest As Object())
+        Console.WriteLine(title & ": " & description & " (" & source & ", #" & number & ")")
+    End Sub
+
+    ''' <summary>The main program's message box, on the console.</summary>
+    Public Function MsgBoxEx(title As String, message As String, buttons As Integer, Optional icon As Object = Nothing, Optional caption As String = "") As Integer
+        Console.WriteLine(title & ": " & message)
+        Return 1
+    End Function
+End Class
