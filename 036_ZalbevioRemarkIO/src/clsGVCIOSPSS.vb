@@ -1253,6 +1253,109 @@ Public Class clsGVCIOSPSS
 
     End Function
 
+    ''' PRIVATE FUNCTION AppendData()
+    ''' DESC: Writes the cases that OpenAppend read from the existing file, one case per row of
+    ''' sAppendArr, ahead of the grid rows. Called from the Save method.
+    Private Function AppendData(ByVal oIO As Object, ByVal sAppendArr(,) As String, ByVal iFilePtr As Integer, ByVal iQuestionColumnArr() As Integer) As Integer
+
+        ' Each file variable goes to the new file's variable of the same column: the name Save
+        ' gave it (FieldName, or v<column>) plus what the old name has past the FieldName that
+        ' ValidateOpen matched, e.g. "_2" for the dichotomy of code 2. As in WriteData, multiple-
+        ' response, numeric and answer-list columns take numbers and the others text. Returns 0
+        ' when every case was committed, and 1 at the first failed call.
+        Dim iReadPtr As Integer = 0
+        Dim iRet As Integer
+
+        Try
+            Dim bSucceeded As Boolean = True
+            Dim iNumQuestions As Integer = sAppendArr.GetLength(1)
+            Dim iQuestionPointerArr(iNumQuestions) As Double
+            Dim iVarType As Integer
+            Dim sVarName As String
+            Dim oQuestion As Object
+
+            ' The old file's variable names, read again, give the handles in the new file.
+            iRet = spssOpenRead(oIO.FileName, iReadPtr)
+            For iQuestion As Integer = 0 To iNumQuestions - 1
+                If iRet > 0 Then
+                    Exit For
+                End If
+                sVarName = Space(64)
+                iRet = spssGetVarInfo(iReadPtr, iQuestion, sVarName, iVarType)
+                If iRet = 0 AndAlso iQuestionColumnArr(iQuestion) > 0 Then
+                    sVarName = sVarName.TrimEnd().TrimEnd(vbNullChar)
+                    oQuestion = oIO.Columns(iQuestionColumnArr(iQuestion))
+                    sVarName = sVarName.Substring(Math.Min(sVarName.Length, CStr(oQuestion.FieldName).Length))
+                    If oIO.SaveHeaders Then
+                        sVarName = oQuestion.FieldName & sVarName
+                    Else
+                        sVarName = "v" & CStr(iQuestionColumnArr(iQuestion)) & sVarName
+                    End If
+                    iRet = spssGetVarHandle(iFilePtr, sVarName, iQuestionPointerArr(iQuestion))
+                End If
+            Next
+            If iRet > 0 Then
+                Call DisplayError(New StackTrace(New StackFrame(True)) _
+                    .GetFrame(0).GetFileLineNumber(), iRet, GVCErrorType.GVCErrorTypeProgram, _
+                    String.Format(My.Resources.Localization.ERROR_VALIDATE_VARINFO, vbCr, GetErrorDetail(iRet)), _
+                    "GVCSIOSPSS - clsGVCIOSPSS.AppendData", My.Resources.Localization.ERROR_SAVE_TITLE, , , , GVCErrorDefaultButton.GVCErrorDefaultButton1, , , , False, Nothing, GVCErrorStyle.GVCErrorStyleError)
+                bSucceeded = False
+            End If
+            Call spssCloseRead(iReadPtr)
+
+            For iRow As Integer = 0 To sAppendArr.GetLength(0) - 1
+                If bSucceeded = False Then
+                    Exit For
+                End If
+
+                For iQuestion As Integer = 0 To iNumQuestions - 1
+                    If iQuestionColumnArr(iQuestion) > 0 Then
+                        oQuestion = oIO.Columns(iQuestionColumnArr(iQuestion))
+                        If (oQuestion.MultsAllowed > 0 AndAlso oQuestion.AnswerList.Count > 1) OrElse oQuestion.DataType = GVCIODataType.GVCIODataTypeNumeric OrElse oQuestion.AnswerList.Count > 0 Then
+                            iRet = spssSetValueNumeric(iFilePtr, iQuestionPointerArr(iQuestion), Val(sAppendArr(iRow, iQuestion)))
+                        Else
+                            iRet = spssSetValueChar(iFilePtr, iQuestionPointerArr(iQuestion), sAppendArr(iRow, iQuestion))
+                        End If
+                        If iRet > 0 Then
+                            Call DisplayError(New StackTrace(New StackFrame(True)) _
+                                .GetFrame(0).GetFileLineNumber(), iRet, GVCErrorType.GVCErrorTypeProgram, _
+                                String.Format(My.Resources.Localization.ERROR_SAVE_WRITEDATA, iRow + 1, iQuestionColumnArr(iQuestion), vbCr, GetErrorDetail(iRet)), _
+                                "GVCSIOSPSS - clsGVCIOSPSS.AppendData", My.Resources.Localization.ERROR_SAVE_TITLE, , , , GVCErrorDefaultButton.GVCErrorDefaultButton1, , , , False, Nothing, GVCErrorStyle.GVCErrorStyleError)
+                            bSucceeded = False
+                            Exit For
+                        End If
+                    End If
+                Next
+
+                If bSucceeded Then
+                    iRet = spssCommitCaseRecord(iFilePtr)
+                    If iRet > 0 Then
+                        Call DisplayError(New StackTrace(New StackFrame(True)) _
+                            .GetFrame(0).GetFileLineNumber(), iRet, GVCErrorType.GVCErrorTypeProgram, _
+                            String.Format(My.Resources.Localization.ERROR_SAVE_WRITEROW, iRow + 1, vbCr, GetErrorDetail(iRet)), _
+                            "GVCSIOSPSS - clsGVCIOSPSS.AppendData", My.Resources.Localization.ERROR_SAVE_TITLE, , , , GVCErrorDefaultButton.GVCErrorDefaultButton1, , , , False, Nothing, GVCErrorStyle.GVCErrorStyleError)
+                        bSucceeded = False
+                    End If
+                End If
+            Next
+
+            If bSucceeded Then
+                AppendData = 0
+            Else
+                AppendData = 1
+            End If
+
+        Catch ex As Exception
+            Call DisplayError(New StackTrace(New StackFrame(True)) _
+                .GetFrame(0).GetFileLineNumber(), 100, GVCErrorType.GVCErrorTypeProgram, _
+                ex.Message, _
+                "GVCSIOSPSS - clsGVCIOSPSS.AppendData", My.Resources.Localization.ERROR_SAVE_TITLE, , , , GVCErrorDefaultButton.GVCErrorDefaultButton1, _
+                , , , False, Nothing, GVCErrorStyle.GVCErrorStyleError)
+            AppendData = 1
+        End Try
+
+    End Function
+
     ''' <summary>
     ''' Reads every case of oIO.FileName as text into sAppendGrid(case, variable), both 0-based. The
     ''' variable-to-column map is returned in iQuestionColumnArr. Returns 1 when validation or a

@@ -89,7 +89,7 @@ Public Class TextElement
 	Public Property BorderColor As Color = Color.Black
 	Public Property BorderWidth As Double = 0
 
-	Private Shared _DeepCloneInvariant As New DeepCloneInvariant(Of TextElement)(
+	Private Shared _DeepCloneInvariant As New DeepCloneInvariant(Of TextElement)(New String() {
 		"BackColor",
 		"BorderColor",
 		"BorderWidth",
@@ -107,7 +107,7 @@ Public Class TextElement
 		"Transparency",
 		"VAlign",
 		"WrapText"
-	)
+	})
 
 	Public Sub New(document As Document, text As String)
 		Me.New(document, text, Nothing, Nothing, Nothing)

@@ -235,7 +235,7 @@ Friend Class TextMeasuring
                     ' ...and begin appending to next page.
                     maxLineCount = If(maxHeight <= 0, 1, Math.Min(CInt(Math.Floor(maxHeight / lineHeight)), lines.Count))
                     page.Clear()
-                    lineCount = 0
+                    lineCount = 1
                 End If
 
                 ' The last line of a page gets no trailing line break, so the page does not

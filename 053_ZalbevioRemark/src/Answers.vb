@@ -502,7 +502,7 @@ Public Class Answers
         ' Nothing here handles the copy's GetParent, so its Question is Nothing until its
         ' owner handles it.
         Dim _answers As New Answers()
-        For Each item In Values
+        For Each item As Answer In Values
             ' With distinct, only the first answer for each exact, case-sensitive text is
             ' kept. For example, "Yes", "yes", "Yes" copy as "Yes" and "yes".
             If (Not distinct) OrElse String.IsNullOrWhiteSpace(_answers.FindByValue(item.Value, True)) Then

@@ -103,7 +103,7 @@ Public Class Attributes
     Public Function Copy() As Attributes
         Dim t As Attributes = New Attributes
 
-        For Each key In Me
+        For Each key As KeyValuePair(Of String, Object) In Me
             t.Add(key.Key, key.Value)
         Next
 

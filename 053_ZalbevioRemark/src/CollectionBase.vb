@@ -94,7 +94,16 @@ Public MustInherit Class CollectionBase(Of TKey, TValue)
 
     ' --- Indexers ---
 
-    Public Shadows Property Item(ByVal id As Object) As TValue
+    ''' <summary>
+    ''' The first value whose pair matches, or Nothing when none does.
+    ''' </summary>
+    Default Public Shadows ReadOnly Property Item(ByVal match As Func(Of KeyValuePair(Of String, TValue), Boolean)) As TValue
+        Get
+            Return FirstOrDefault(match)
+        End Get
+    End Property
+
+    Default Public Shadows Property Item(ByVal id As Object) As TValue
         Get
             ' A numeric id is read as a position and any other id as a key, as decided in
             ' GetID.

@@ -768,7 +768,7 @@ Public Class Page
                 'Automatically convert the display pages to B/W
                 'Note: Margins should be taken into consideration when auto-thresholding. If the document is skewed with large, black margins, the
                 '       auto-threshold will be skewed, and will likely result in blobbing or inverted characters.
-                .DefaultBinarizationMethod = Image.BinarizationType.Grayscale_Averaging
+                .DefaultBinarizationMethod = Zalbevio.Remark.Image.BinarizationType.Grayscale_Averaging
                 .BitDepth = 1
             End With
 

@@ -212,6 +212,9 @@ Partial Public Class Template
     DataMatrix
     QRCode
     Code39Extended
+    Plesy
+    Trioptic
+    Code39FullAscii
   End Enum
 
   Public Enum ConstantValues As Integer
@@ -285,6 +288,9 @@ Partial Public Class Template
     Abbyy
     Google
     Microsoft
+    Zone
+    Free
+    Zone_Caps
   End Enum
 
   Public Enum ICRFieldType
@@ -303,12 +309,22 @@ Partial Public Class Template
     Binary
     List
     Rank
+    FlexRank
+    FlexMult
+    CircleVertical
+    CircleHorizontal
+    BoxVertical
+    BoxHorizontal
   End Enum
 
   Public Enum OMRMultipleResponses
     NoDiscriminate = -2
     SelectBest = -1
     NotAllowed = 0
+    ''' <summary>
+    ''' No multiple responses: the same as NotAllowed.
+    ''' </summary>
+    None = NotAllowed
     AllowAll = +1
   End Enum
 
@@ -316,6 +332,9 @@ Partial Public Class Template
     None
     Office
     Classic
+    Interactive
+    KeyedEntry
+    StarOcr
   End Enum
 
   Public Enum IDType

@@ -106,16 +106,16 @@ Public Class TimingMarks
     End Sub
 
     ''' <summary>
-    ''' An integer index returns whether it lies within 0 to Count - 1, not the mark at that
-    ''' position.
+    ''' Whether an integer index lies within 0 to Count - 1. Indexing the collection itself returns
+    ''' the mark at that position.
     ''' </summary>
-    Default Public Overloads ReadOnly Property Exists(index As Integer) As Boolean
+    Public Overloads ReadOnly Property Exists(index As Integer) As Boolean
         Get
             Return (index >= 0 AndAlso index < Count)
         End Get
     End Property
 
-    Default Public Overloads ReadOnly Property Exists(match As Predicate(Of TimingMark)) As Boolean
+    Public Overloads ReadOnly Property Exists(match As Predicate(Of TimingMark)) As Boolean
         Get
             Return MyBase.Exists(match)
         End Get

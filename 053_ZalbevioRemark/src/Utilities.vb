@@ -5,7 +5,6 @@ Imports Ionic.Zip
 
 Partial Friend Module Utilities
 
-	Private Const TemplateKeyCode As String = "<template-archive-password>"
 	Private Const TemplateFileExtension As String = ".omr"
 
 	''' <summary>

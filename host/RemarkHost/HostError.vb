@@ -5,6 +5,8 @@
 Public Class HostError
     ''' <summary>0 error, 1 warning, 2 information, 3 question.</summary>
     Public Property Style As Integer
+    ''' <summary>Whether errors are kept from the user.</summary>
+    Public Property Silent As Boolean
 
     Public Sub RaiseError(number As Integer, errorType As Integer, description As String, source As String, title As String, ParamArray rest As Object())
         Console.WriteLine(title & ": " & description & " (" & source & ", #" & number & ")")

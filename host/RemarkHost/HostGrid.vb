@@ -17,6 +17,13 @@ Public Class HostGrid
         End Get
     End Property
 
+    ''' <summary>The last row that holds data.</summary>
+    Public ReadOnly Property DataRowCnt As Integer
+        Get
+            Return _cells.Where(Function(c) c.Value <> "").Select(Function(c) c.Key.Item1).DefaultIfEmpty(0).Max()
+        End Get
+    End Property
+
     Public Function GetText(column As Integer, rowIndex As Integer, ByRef value As Object) As Boolean
         Dim cell As String = Nothing
         value = If(_cells.TryGetValue(Tuple.Create(rowIndex, column), cell), cell, "")

@@ -18,6 +18,9 @@ Public Class HostIO
     ''' <summary>0 system default, 1 ASCII, 2 UTF-16 BE, 3 UTF-16, 4 UTF-32, 5 UTF-7, 6 UTF-8.</summary>
     Public Property Encoding As Integer
     Public Property Delimiter As String = ""
+    ''' <summary>SPSS: the missing value of every variable, and the decimals of numeric ones.</summary>
+    Public Property SPSSMissingValue As Integer
+    Public Property SPSSDecimalPlaces As Integer
 End Class
 
 ''' <summary>
@@ -55,6 +58,10 @@ Public Class HostColumn
     Public Property FieldName As String = ""
     Public Property QuestionText As String = ""
     Public ReadOnly Property AnswerList As New HostAnswerList
+    ''' <summary>The code of each answer, in the same order.</summary>
+    Public ReadOnly Property CodeList As New HostAnswerList
+    ''' <summary>The width of a text column.</summary>
+    Public Property FieldSize As Integer
     Public Property DataType As Integer
     Public Property FieldType As Integer
     ''' <summary>0 for a single answer; above 0, a multi whose cells hold "(a,b)".</summary>
@@ -80,6 +87,13 @@ Public Class HostAnswerList
     Public ReadOnly Property Count As Integer
         Get
             Return _answers.Count
+        End Get
+    End Property
+
+    ''' <summary>The answer at a 1-based position.</summary>
+    Default Public ReadOnly Property Item(index As Integer) As String
+        Get
+            Return _answers(index - 1)
         End Get
     End Property
 

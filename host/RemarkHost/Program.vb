@@ -25,6 +25,9 @@ Module Program
         LocalizationCommands.Register()
         CloudVisionCommands.Register()
         AnswerKeyCommands.Register()
+        TemplateCommands.Register()
+        OverprintCommands.Register()
+        SPSSCommands.Register()
 
         Dim rest As New List(Of String)(args)
         While rest.Count >= 2 AndAlso rest(0).StartsWith("--")
