@@ -84,6 +84,14 @@ Option Strict On
             _ID = Value
         End Set
     End Property
+    ' <Summary>
+    ' True for a correct answer, since Answers holds simple and correct answers alike
+    ' </Summary>
+    Public ReadOnly Property IsCorrect() As Boolean
+        Get
+            Return TypeOf Me Is CorrectAnswer
+        End Get
+    End Property
 #End Region
 
 End Class

@@ -100,7 +100,7 @@ Option Strict On
                 Select Case Type
                     Case AnswerType.Choices
                         oBuilder.Append(If(IndexOnly = False, oAnswer.Choice, nSequence.ToString) + CType(Delimiter, String))
-                    Case AnswerType.NumericValues
+                    Case AnswerType.NumericValues, AnswerType.NumericValueOfAllPossibleAnswers
                         oBuilder.Append(oAnswer.NumericValue + CType(Delimiter, String))
                 End Select
                 ' The sequence advances for every answer, even when only values are written.
@@ -242,6 +242,10 @@ Option Strict On
         ''' </summary>
         Choices = Byte.MinValue
         NumericValues
+        ''' <summary>
+        ''' The numeric values of every possible answer, as the Excel102 report reads them.
+        ''' </summary>
+        NumericValueOfAllPossibleAnswers
     End Enum
 #End Region
 

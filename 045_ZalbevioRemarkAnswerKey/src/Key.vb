@@ -27,6 +27,8 @@ Public Class Key
         Grade = 1
         Survey = 2
         GenericGrade = 3
+        TRF = 4 'The Excel102 report flags each question's not-applicable answer on a TRF key.
+        SextantNotGraded = 5 'The Excel11 report treats this key type alone as non-test data.
     End Enum
 
     Public Enum RQSMultiplesPermitted
@@ -1231,7 +1233,7 @@ Public Class Key
                     For Each question As Question In _Questions
                         question.Objectives.Clear()
                         question.Objectives.Add(oObj)
-                        oObj.Weights(question.ID) = 1.0
+                        oObj.Weight(question.ID) = 1.0
                     Next
 
                     _CustomReportHeaderEnabled = GenericKey.CustomReportHeaderEnabled
@@ -1301,11 +1303,11 @@ Public Class Key
                             End If
                             ' Weights are keyed by question ID. Within the same objective, the
                             ' generic question's weight is copied under this question's ID.
-                            objective.Weights(ThisQuestion.ID) = objective.Weights(GenericKeyCurrentQuestion.ID)
+                            objective.Weight(ThisQuestion.ID) = objective.Weight(GenericKeyCurrentQuestion.ID)
                         Next
 
                         For Each version As Version In _Versions
-                            ThisQuestion.Points.Item(version.ID) = GenericKeyCurrentQuestion.Points.Item(version.ID)
+                            ThisQuestion.Points(version.ID) = GenericKeyCurrentQuestion.Points(version.ID)
                         Next
 
                         'For each version

@@ -511,14 +511,14 @@ Imports System.Xml
                                                         If Not String.IsNullOrWhiteSpace(_Database.MinFieldSecondary) And Not String.IsNullOrWhiteSpace(_Database.MaxFieldSecondary) Then
                                                             If _CriteriaSecondary <> ScaledScoreCriteria.LearningObjective OrElse oKey.Objectives.Find(_LearningObjectiveSecondary) IsNot Nothing Then
                                                             Else
-                                                                oException = New Exception(String.Format(My.Resources.ExceptionMissingObjective, ScaledScoreName, LearningObjectiveSecondary))
+                                                                oException = New Exception(String.Format(My.Resources.ExceptionMissingObjective, Name, LearningObjectiveSecondary))
                                                             End If
                                                         Else
                                                             oException = New Exception(My.Resources.ExceptionMissingSecondaryMinMaxScaledScoreField)
                                                         End If
                                                     End If
                                                 Else
-                                                    oException = New Exception(String.Format(My.Resources.ExceptionMissingObjective, ScaledScoreName, LearningObjectivePrimary))
+                                                    oException = New Exception(String.Format(My.Resources.ExceptionMissingObjective, Name, LearningObjectivePrimary))
                                                 End If
                                             Else
                                                 oException = New Exception(My.Resources.ExceptionMissingPrimaryMinMaxScaledScoreField)
@@ -568,7 +568,7 @@ Imports System.Xml
     Private Const XMLElementNameScaledScores As String = "ScaledScores"
     Private Const XMLAttributeNameTypeName As String = "Type"
     Private Const XMLAttributeNameVersionName As String = "Version"
-    Private Const XMLAttributeNameScaledScoreName As String = ScaledScoreKeyScaledScoreName
+    Private Const XMLAttributeNameScaledScoreName As String = "Name"
     Private Const ScaledScoreCriteriaPrimaryNameXML As String = "Criteria1"
     Private Const ScaledScoreCriteriaSecondaryNameXML As String = "Criteria2"
     Private Const ScaledScoreValuesNameXML As String = "Values"

@@ -28,6 +28,7 @@ Module Program
         TemplateCommands.Register()
         OverprintCommands.Register()
         SPSSCommands.Register()
+        AnswerKey45Commands.Register()
 
         Dim rest As New List(Of String)(args)
         While rest.Count >= 2 AndAlso rest(0).StartsWith("--")
