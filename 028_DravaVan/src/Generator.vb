@@ -41,9 +41,17 @@ Public Class Generator
     Private Const iDataFirstQuestionIndex = 3
 
     Public Function Save(ByRef oIO As Object, ByVal oGrid As Object) As Boolean
+        Return Save(oIO, oGrid, Nothing)
+    End Function
+
+    ''' <summary>
+    ''' The export itself. A test hands in a template that is already behind its licence check;
+    ''' otherwise the template checks its licence credentials here.
+    ''' </summary>
+    Friend Function Save(ByRef oIO As Object, ByVal oGrid As Object, ByVal oCheckedTemplate As Template) As Boolean
         Dim bSaved As Boolean = False
         Try
-            Using oTemplate As New Template("YOUR_LICENSE_ID", "YOUR_LICENSE_KEY")
+            Using oTemplate As Template = If(oCheckedTemplate, New Template("YOUR_LICENSE_ID", "YOUR_LICENSE_KEY"))
                 Dim sTemplateName As String = oIO.TemplateName
                 If IO.File.Exists(sTemplateName) AndAlso oTemplate.Read(sTemplateName) Then
                     Dim oLine As New StringBuilder()
@@ -374,9 +382,9 @@ Public Class Generator
 
     Private Function FindRespondentIDIndex(ByRef oIO As Object, ByVal oTemplate As Template) As Integer
         Try
-            For Each oPage As Page In oTemplate.Pages
-                For Each oField As Field In oPage.Fields
-                    For Each oQuestion As Question In oField.Questions
+            For Each oPage As Page In oTemplate.Pages.Values
+                For Each oField As Field In oPage.Fields.Values
+                    For Each oQuestion As Question In oField.Questions.Values
                         If oQuestion.RespondentID Then
                             ' The first question flagged RespondentID wins. Adding 1 converts the
                             ' zero-based template index to a grid column. A result of 0 means none

@@ -266,7 +266,7 @@ Public Class Page
                 'Loop through our questions
                 For Each _Question As Question In _Field.Questions.Values 'Vs.1096
                     'Only count the group leader, or if we are an ad-hoc respondent (IDAdd)
-                    If _Question.IDType = Template.IDType.Any OrElse _Question.IDAdd Then
+                    If _Question.IDType = Template.IDType.None OrElse _Question.IDAdd Then
                         Select Case itemType
                             Case rooItemAttribute.None
                                 _Count += 1

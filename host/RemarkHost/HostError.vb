@@ -12,6 +12,11 @@ Public Class HostError
         Console.WriteLine(title & ": " & description & " (" & source & ", #" & number & ")")
     End Sub
 
+    ''' <summary>A warning or message with no source or title.</summary>
+    Public Sub RaiseError(number As Integer, errorType As Integer, description As String)
+        RaiseError(number, errorType, description, "", "")
+    End Sub
+
     ''' <summary>The main program's message box, on the console.</summary>
     Public Function MsgBoxEx(title As String, message As String, buttons As Integer, Optional icon As Object = Nothing, Optional caption As String = "") As Integer
         Console.WriteLine(title & ": " & message)

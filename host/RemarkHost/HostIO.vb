@@ -21,6 +21,10 @@ Public Class HostIO
     ''' <summary>SPSS: the missing value of every variable, and the decimals of numeric ones.</summary>
     Public Property SPSSMissingValue As Integer
     Public Property SPSSDecimalPlaces As Integer
+    ''' <summary>The template file the grid was read with, and the font the plug-in's dialogs take.</summary>
+    Public Property TemplateName As String = ""
+    Public Property FontName As String = ""
+    Public Property FontSize As Single
 End Class
 
 ''' <summary>

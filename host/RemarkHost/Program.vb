@@ -29,6 +29,7 @@ Module Program
         OverprintCommands.Register()
         SPSSCommands.Register()
         AnswerKey45Commands.Register()
+        ExamCsvCommands.Register()
 
         Dim rest As New List(Of String)(args)
         While rest.Count >= 2 AndAlso rest(0).StartsWith("--")
