@@ -30,6 +30,7 @@ Module Program
         SPSSCommands.Register()
         AnswerKey45Commands.Register()
         ExamCsvCommands.Register()
+        FillableFormCommands.Register()
 
         Dim rest As New List(Of String)(args)
         While rest.Count >= 2 AndAlso rest(0).StartsWith("--")
