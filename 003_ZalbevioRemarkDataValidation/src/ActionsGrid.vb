@@ -363,7 +363,7 @@ Friend Module ActionsGrid
         For Each selectedItem As RuleComboListItem In selectedItems
             ' Each Id is converted to T, so T must match the type the list stored (String for
             ' questions, FlagType for flags).
-            items.Add(selectedItem.Id)
+            items.Add(CType(If(GetType(T).IsEnum, [Enum].Parse(GetType(T), selectedItem.Id), CObj(selectedItem.Id)), T))
         Next selectedItem
 
         Return items
@@ -375,6 +375,7 @@ Friend Module ActionsGrid
     ''' Returns Nothing only for a null grid. ToAction returns Nothing only for a null row, so
     ''' every grid row yields one action, kept in grid order.
     ''' </summary>
+    <Runtime.CompilerServices.Extension>
     Friend Function ToActions(grid As DataGridView) As List(Of Persistence.Action)
         If grid Is Nothing Then
             Return Nothing
@@ -398,7 +399,7 @@ Friend Module ActionsGrid
 
         Dim action As New Persistence.Action()
         action.Questions = GetProfileQuestionsFromCell(row.Cells(1))
-        action.ActionType = GetActionTypeFromCell(row.Cells(0))
+        action.Action = GetActionTypeFromCell(row.Cells(0))
         action.Flags = GetFlagsFromCell(row.Cells(2))
         ' Column 2 feeds both Flags and Value. Flags stay empty for non-flag actions, while
         ' Value keeps the cell text for every action.

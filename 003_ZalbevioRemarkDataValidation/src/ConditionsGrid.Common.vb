@@ -130,7 +130,7 @@ Friend Module ConditionsGrid
     ''' Initializes the Conditions Grid with the current template's questions and applicable operators.
     ''' </summary>
     ''' <param name="grid">The control to initialize.</param>
-    Friend Sub InitializeConditionsGrid(ByVal grid As DataGridView, ByVal templateReferences As template.TemplateReferences)
+    Friend Sub InitializeConditionsGrid(ByVal grid As DataGridView, ByVal templateReferences As TemplateReferences)
 
         ' Column 0 must be a combo box column or DirectCast throws. Column 1 has the same
         ' requirement in PopulateOperatorList.
@@ -140,7 +140,7 @@ Friend Module ConditionsGrid
 
     End Sub
 
-    Private Sub PopulateTemplateQuestionsList(ByVal column As DataGridViewComboBoxColumn, ByVal templateReferences As template.TemplateReferences)
+    Private Sub PopulateTemplateQuestionsList(ByVal column As DataGridViewComboBoxColumn, ByVal templateReferences As TemplateReferences)
 
         ' Items are cleared even when templateReferences is Nothing, which leaves the question
         ' list empty.
@@ -148,7 +148,7 @@ Friend Module ConditionsGrid
 
         If templateReferences IsNot Nothing Then
 
-            For Each kvp As KeyValuePair(Of Zalbevio.Remark.Template.Question, String) In templateReferences.QuestionNamesByQuestion
+            For Each kvp As KeyValuePair(Of Question, String) In templateReferences.QuestionNamesByQuestion
                 ' Id holds the question key and Name the display name. With ValueMember "Id",
                 ' the cell stores the key that FindQuestion later resolves.
                 column.Items.Add(New Persistence.RuleComboListItem(kvp.Key.Key, kvp.Value))
@@ -272,7 +272,7 @@ Friend Module ConditionsGrid
 
     End Sub
 
-    Private Function GetQuestionFromRow(ByVal row As DataGridViewRow, ByVal templateRefs As Zalbevio.Remark.Template.TemplateReferences) As Zalbevio.Remark.Template.Question
+    Private Function GetQuestionFromRow(ByVal row As DataGridViewRow, ByVal templateRefs As TemplateReferences) As Question
 
         If row Is Nothing Then
             Return Nothing
@@ -287,7 +287,7 @@ Friend Module ConditionsGrid
     ''' question's answers come first, if its choice list is visible, then every question name
     ''' in square brackets.
     ''' </summary>
-    Friend Function GetConditionValueList(ByVal row As DataGridViewRow, ByVal templateRefs As Zalbevio.Remark.Template.TemplateReferences) As List(Of String)
+    Friend Function GetConditionValueList(ByVal row As DataGridViewRow, ByVal templateRefs As TemplateReferences) As List(Of String)
 
         Dim result As New List(Of String)
 
@@ -295,7 +295,7 @@ Friend Module ConditionsGrid
             Return result
         End If
 
-        Dim question As Zalbevio.Remark.Template.Question = GetQuestionFromRow(row, templateRefs)
+        Dim question As Question = GetQuestionFromRow(row, templateRefs)
 
         If question Is Nothing Then
             Return result
@@ -303,7 +303,7 @@ Friend Module ConditionsGrid
 
         ' First, look for the possible answers, if applicable.
         If Common.IsChoiceListVisible(question) Then
-            Dim answers As Template.Answers = question.GetAllAnswers
+            Dim answers As Answers = question.GetAllAnswers
 
             If Not answers Is Nothing AndAlso answers.Any Then
                 result.AddRange(answers.ValuesAsArray)
@@ -312,7 +312,7 @@ Friend Module ConditionsGrid
         End If
 
         ' Add question answers first, then other question names.
-        For Each questionKvp As KeyValuePair(Of String, Question) In templateRefs(TemplateReferences.SearchType.ByName)
+        For Each questionKvp As KeyValuePair(Of String, Question) In templateRefs.Questions(TemplateReferences.SearchType.ByName)
             result.Add("[" & questionKvp.Key & "]")
         Next questionKvp
 
@@ -364,7 +364,8 @@ Friend Module ConditionsGrid
 
     End Function
 
-    Friend Function ToConditions(ByVal grid As DataGridView, ByVal templateRefs As template.TemplateReferences) As List(Of Persistence.Condition)
+    <Runtime.CompilerServices.Extension>
+    Friend Function ToConditions(ByVal grid As DataGridView, ByVal templateRefs As TemplateReferences) As List(Of Persistence.Condition)
 
         If grid Is Nothing Then
             Return Nothing
@@ -387,7 +388,7 @@ Friend Module ConditionsGrid
 
     End Function
 
-    Private Function ToCondition(ByVal row As DataGridViewRow, ByVal templateRefs As template.TemplateReferences) As Persistence.Condition
+    Private Function ToCondition(ByVal row As DataGridViewRow, ByVal templateRefs As TemplateReferences) As Persistence.Condition
 
         If row Is Nothing Then
             Return Nothing
@@ -401,18 +402,20 @@ Friend Module ConditionsGrid
                           .Operator = CStr(row.Cells(ConditionsColumn.Operator).Value),
                           .Value = CStr(row.Cells(ConditionsColumn.Value).Value),
                           .EncodedValueMap = keywordInfo.EncodedValueMap,
+                          .GroupStart = CInt(Val(row.Cells(ConditionsColumn.GroupStart).Value)),
+                          .GroupEnd = CInt(Val(row.Cells(ConditionsColumn.GroupEnd).Value)),
                           .Link = ConditionLink(row)}
 
     End Function
 
-    Private Function ToProfileQuestion(ByVal cell As DataGridViewCell, ByVal templateRefs As template.TemplateReferences) As Persistence.Profile.QuestionReference
+    Private Function ToProfileQuestion(ByVal cell As DataGridViewCell, ByVal templateRefs As TemplateReferences) As Persistence.Profile.QuestionReference
 
         If cell Is Nothing Then
             Return Nothing
         End If
 
         ' templateRefs must not be Nothing; only the cell is checked.
-        Dim question As template.Question = templateRefs.FindQuestion(cell.Value)
+        Dim question As Question = templateRefs.FindQuestion(cell.Value)
 
         ' The question or template references might have been misaligned (i.e. question not in the template). Shouldn't happen, but never know.
         If question Is Nothing Then
@@ -437,7 +440,7 @@ Friend Module ConditionsGrid
 
     End Function
 
-    Friend Function ConditionsToString(ByVal grid As DataGridView, ByVal asRichText As Boolean, ByVal templateRefs As template.TemplateReferences) As String
+    Friend Function ConditionsToString(ByVal grid As DataGridView, ByVal asRichText As Boolean, ByVal templateRefs As TemplateReferences) As String
 
         If grid Is Nothing Then
             Return String.Empty

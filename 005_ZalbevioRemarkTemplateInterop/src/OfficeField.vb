@@ -2,7 +2,7 @@ Imports System.Runtime.InteropServices
 Imports Zalbevio.Remark.Template
 
 ''' <summary>
-''' COM-visible wrapper around one Template.Field. Until the wrapper is initialized, or after
+''' COM-visible wrapper around one Field. Until the wrapper is initialized, or after
 ''' Free, most members throw through CheckInitialization.
 ''' </summary>
 <ComClass(OfficeField.ClassId, OfficeField.InterfaceId, OfficeField.EventsId)>
@@ -23,7 +23,7 @@ Public Class OfficeField
 	''' This is Nothing until a typed constructor or Initialize runs, and again after Free. The
 	''' matching _Initialized flag is what the checks read.
 	''' </summary>
-	Private _Base As Template.Field = Nothing
+	Private _Base As Field = Nothing
 
 	''' <summary>
 	''' COM clients can only create the class through this parameterless constructor. It leaves
@@ -63,7 +63,7 @@ Public Class OfficeField
 
 	End Sub
 
-	Public Sub New(field As Template.Field)
+	Public Sub New(field As Field)
 
 		' A field whose recognition type is 0 is rejected, so a wrapper never holds such a
 		' field.
@@ -117,7 +117,7 @@ Public Class OfficeField
 	''' reach the wrapped field, as CalculateLayout does with OfficeBubbles.
 	''' </summary>
 	<ComVisible(False)>
-	Public ReadOnly Property Base As Template.Field
+	Public ReadOnly Property Base As Field
 		Get
 			Return _Base
 		End Get
@@ -413,11 +413,11 @@ Public Class OfficeField
 			' default and writes are ignored silently. IsRecognitionType still throws on an
 			' uninitialized object.
 			If Not Me.IsRecognitionType(Template.RecognitionType.Barcode) Then Return 0S
-			Return CType(Me._Base, Template.BarcodeField).Distance
+			Return CType(Me._Base, BarcodeField).Distance
 		End Get
 		Set(value As Short)
 			If Me.IsRecognitionType(Template.RecognitionType.Barcode) Then
-				CType(Me._Base, Template.BarcodeField).Distance = value
+				CType(Me._Base, BarcodeField).Distance = value
 			End If
 		End Set
 	End Property
@@ -426,11 +426,11 @@ Public Class OfficeField
 	Public Property BarcodeLength As Short
 		Get
 			If Not Me.IsRecognitionType(Template.RecognitionType.Barcode) Then Return 0S
-			Return CType(Me._Base, Template.BarcodeField).Length
+			Return CType(Me._Base, BarcodeField).Length
 		End Get
 		Set(value As Short)
 			If Me.IsRecognitionType(Template.RecognitionType.Barcode) Then
-				CType(Me._Base, Template.BarcodeField).Length = value
+				CType(Me._Base, BarcodeField).Length = value
 			End If
 		End Set
 	End Property
@@ -439,11 +439,11 @@ Public Class OfficeField
 	Public Property BarcodeDelimiter As String
 		Get
 			If Not Me.IsRecognitionType(Template.RecognitionType.Barcode) Then Return String.Empty
-			Return CType(Me._Base, Template.BarcodeField).Delimiter
+			Return CType(Me._Base, BarcodeField).Delimiter
 		End Get
 		Set(value As String)
 			If Me.IsRecognitionType(Template.RecognitionType.Barcode) Then
-				CType(Me._Base, Template.BarcodeField).Delimiter = value
+				CType(Me._Base, BarcodeField).Delimiter = value
 			End If
 		End Set
 	End Property
@@ -453,11 +453,11 @@ Public Class OfficeField
 	Public Property AutoDetect As Boolean
 		Get
 			If Not Me.IsRecognitionType(Template.RecognitionType.Image) Then Return False
-			Return CType(Me._Base, Template.ImageField).AutoDetect
+			Return CType(Me._Base, ImageField).AutoDetect
 		End Get
 		Set(value As Boolean)
 			If Me.IsRecognitionType(Template.RecognitionType.Image) Then
-				CType(Me._Base, Template.ImageField).AutoDetect = value
+				CType(Me._Base, ImageField).AutoDetect = value
 			End If
 		End Set
 	End Property
@@ -466,11 +466,11 @@ Public Class OfficeField
 	Public Property ImageClipCompression As OfficeTemplate.rooImageClipCompression
 		Get
 			If Not Me.IsRecognitionType(Template.RecognitionType.Image) Then Return OfficeTemplate.rooImageClipCompression.Unknown
-			Return CType(Me._Base, Template.ImageField).ClipCompression
+			Return CType(Me._Base, ImageField).ClipCompression
 		End Get
 		Set(value As OfficeTemplate.rooImageClipCompression)
 			If Me.IsRecognitionType(Template.RecognitionType.Image) Then
-				CType(Me._Base, Template.ImageField).ClipCompression = value
+				CType(Me._Base, ImageField).ClipCompression = value
 			End If
 		End Set
 	End Property
@@ -479,11 +479,11 @@ Public Class OfficeField
 	Public Property ImageClipType As OfficeTemplate.rooImageClipType
 		Get
 			If Not Me.IsRecognitionType(Template.RecognitionType.Image) Then Return OfficeTemplate.rooImageClipType.Unknown
-			Return CType(Me._Base, Template.ImageField).ClipType
+			Return CType(Me._Base, ImageField).ClipType
 		End Get
 		Set(value As OfficeTemplate.rooImageClipType)
 			If Me.IsRecognitionType(Template.RecognitionType.Image) Then
-				CType(Me._Base, Template.ImageField).ClipType = value
+				CType(Me._Base, ImageField).ClipType = value
 			End If
 		End Set
 	End Property
@@ -492,11 +492,11 @@ Public Class OfficeField
 	Public Property ImageClipFile As String
 		Get
 			If Not Me.IsRecognitionType(Template.RecognitionType.Image) Then Return String.Empty
-			Return CType(Me._Base, Template.ImageField).ClipFile
+			Return CType(Me._Base, ImageField).ClipFile
 		End Get
 		Set(value As String)
 			If Me.IsRecognitionType(Template.RecognitionType.Image) Then
-				CType(Me._Base, Template.ImageField).ClipFile = value
+				CType(Me._Base, ImageField).ClipFile = value
 			End If
 		End Set
 	End Property
@@ -505,11 +505,11 @@ Public Class OfficeField
 	Public Property ImageClipAddColumn As Boolean
 		Get
 			If Not Me.IsRecognitionType(Template.RecognitionType.Image) Then Return False
-			Return CType(Me._Base, Template.ImageField).ClipAddColumn
+			Return CType(Me._Base, ImageField).ClipAddColumn
 		End Get
 		Set(value As Boolean)
 			If Me.IsRecognitionType(Template.RecognitionType.Image) Then
-				CType(Me._Base, Template.ImageField).ClipAddColumn = value
+				CType(Me._Base, ImageField).ClipAddColumn = value
 			End If
 		End Set
 	End Property
@@ -518,11 +518,11 @@ Public Class OfficeField
 	Public Property ImageFillPrompt As Boolean
 		Get
 			If Not Me.IsRecognitionType(Template.RecognitionType.Image) Then Return False
-			Return CType(Me._Base, Template.ImageField).FillPrompt
+			Return CType(Me._Base, ImageField).FillPrompt
 		End Get
 		Set(value As Boolean)
 			If Me.IsRecognitionType(Template.RecognitionType.Image) Then
-				CType(Me._Base, Template.ImageField).FillPrompt = value
+				CType(Me._Base, ImageField).FillPrompt = value
 			End If
 		End Set
 	End Property
@@ -554,11 +554,11 @@ Public Class OfficeField
 	Public Property DefaultFill As String
 		Get
 			If Not Me.IsRecognitionType(Template.RecognitionType.Image) Then Return String.Empty
-			Return CType(Me._Base, Template.ImageField).DefaultFill
+			Return CType(Me._Base, ImageField).DefaultFill
 		End Get
 		Set(value As String)
 			If Me.IsRecognitionType(Template.RecognitionType.Image) Then
-				CType(Me._Base, Template.ImageField).DefaultFill = value
+				CType(Me._Base, ImageField).DefaultFill = value
 			End If
 		End Set
 	End Property
@@ -566,11 +566,11 @@ Public Class OfficeField
 	Public Property AutoIncrement As Boolean
 		Get
 			If Not Me.IsRecognitionType(Template.RecognitionType.Image) Then Return False
-			Return CType(Me._Base, Template.ImageField).AutoIncrement
+			Return CType(Me._Base, ImageField).AutoIncrement
 		End Get
 		Set(value As Boolean)
 			If Me.IsRecognitionType(Template.RecognitionType.Image) Then
-				CType(Me._Base, Template.ImageField).AutoIncrement = value
+				CType(Me._Base, ImageField).AutoIncrement = value
 			End If
 		End Set
 	End Property
@@ -578,11 +578,11 @@ Public Class OfficeField
 	Public Property AutoIncrementSpansTemplates As Boolean
 		Get
 			If Not Me.IsRecognitionType(Template.RecognitionType.Image) Then Return False
-			Return CType(Me._Base, Template.ImageField).AutoIncrementSpansTemplates
+			Return CType(Me._Base, ImageField).AutoIncrementSpansTemplates
 		End Get
 		Set(value As Boolean)
 			If Me.IsRecognitionType(Template.RecognitionType.Image) Then
-				CType(Me._Base, Template.ImageField).AutoIncrementSpansTemplates = value
+				CType(Me._Base, ImageField).AutoIncrementSpansTemplates = value
 			End If
 		End Set
 	End Property
@@ -591,11 +591,11 @@ Public Class OfficeField
 		Get
 			' Non-image fields read -1 here, not 0.
 			If Not Me.IsRecognitionType(Template.RecognitionType.Image) Then Return -1
-			Return CType(Me._Base, Template.ImageField).FillValue
+			Return CType(Me._Base, ImageField).FillValue
 		End Get
 		Set(value As Integer)
 			If Me.IsRecognitionType(Template.RecognitionType.Image) Then
-				CType(Me._Base, Template.ImageField).FillValue = value
+				CType(Me._Base, ImageField).FillValue = value
 			End If
 		End Set
 	End Property
@@ -615,11 +615,11 @@ Public Class OfficeField
 	Public Property NumRows As Short
 		Get
 			If Not Me.IsRecognitionType(Template.RecognitionType.OMR) Then Return 0S
-			Return CType(Me._Base, Template.OMRField).NumRows
+			Return CType(Me._Base, OMRField).NumRows
 		End Get
 		Set(value As Short)
 			If Me.IsRecognitionType(Template.RecognitionType.OMR) Then
-				CType(Me._Base, Template.OMRField).NumRows = value
+				CType(Me._Base, OMRField).NumRows = value
 			End If
 		End Set
 	End Property
@@ -634,9 +634,9 @@ Public Class OfficeField
 			' the setter ignores them.
 			Select Case (Me._Base.RecognitionType)
 				Case Template.RecognitionType.OMR
-					Return CType(Me._Base, Template.OMRField).NumCols
+					Return CType(Me._Base, OMRField).NumCols
 				Case Template.RecognitionType.Barcode
-					Return CType(Me._Base, Template.BarcodeField).NumCols
+					Return CType(Me._Base, BarcodeField).NumCols
 				Case Else
 
 					Return 0S
@@ -648,9 +648,9 @@ Public Class OfficeField
 			Me.CheckInitialization()
 			Select Case (Me._Base.RecognitionType)
 				Case Template.RecognitionType.OMR
-					CType(Me._Base, Template.OMRField).NumCols = value
+					CType(Me._Base, OMRField).NumCols = value
 				Case Template.RecognitionType.Barcode
-					CType(Me._Base, Template.BarcodeField).NumCols = value
+					CType(Me._Base, BarcodeField).NumCols = value
 			End Select
 		End Set
 	End Property
@@ -659,11 +659,11 @@ Public Class OfficeField
 	Public Property StartRow As Short
 		Get
 			If Not Me.IsRecognitionType(Template.RecognitionType.OMR) Then Return 0S
-			Return CType(Me._Base, Template.OMRField).StartRow
+			Return CType(Me._Base, OMRField).StartRow
 		End Get
 		Set(value As Short)
 			If Me.IsRecognitionType(Template.RecognitionType.OMR) Then
-				CType(Me._Base, Template.OMRField).StartRow = value
+				CType(Me._Base, OMRField).StartRow = value
 			End If
 		End Set
 	End Property
@@ -672,11 +672,11 @@ Public Class OfficeField
 	Public Property RowGap As Short
 		Get
 			If Not Me.IsRecognitionType(Template.RecognitionType.OMR) Then Return 0S
-			Return CType(Me._Base, Template.OMRField).RowGap
+			Return CType(Me._Base, OMRField).RowGap
 		End Get
 		Set(value As Short)
 			If Me.IsRecognitionType(Template.RecognitionType.OMR) Then
-				CType(Me._Base, Template.OMRField).RowGap = value
+				CType(Me._Base, OMRField).RowGap = value
 			End If
 		End Set
 	End Property
@@ -685,11 +685,11 @@ Public Class OfficeField
 	Public Property StartCol As Short
 		Get
 			If Not Me.IsRecognitionType(Template.RecognitionType.OMR) Then Return 0S
-			Return CType(Me._Base, Template.OMRField).StartCol
+			Return CType(Me._Base, OMRField).StartCol
 		End Get
 		Set(value As Short)
 			If Me.IsRecognitionType(Template.RecognitionType.OMR) Then
-				CType(Me._Base, Template.OMRField).StartCol = value
+				CType(Me._Base, OMRField).StartCol = value
 			End If
 		End Set
 	End Property
@@ -698,11 +698,11 @@ Public Class OfficeField
 	Public Property ColGap As Short
 		Get
 			If Not Me.IsRecognitionType(Template.RecognitionType.OMR) Then Return 0S
-			Return CType(Me._Base, Template.OMRField).ColGap
+			Return CType(Me._Base, OMRField).ColGap
 		End Get
 		Set(value As Short)
 			If Me.IsRecognitionType(Template.RecognitionType.OMR) Then
-				CType(Me._Base, Template.OMRField).ColGap = value
+				CType(Me._Base, OMRField).ColGap = value
 			End If
 		End Set
 	End Property
@@ -724,11 +724,11 @@ Public Class OfficeField
 	Public Property LinkStart As Boolean
 		Get
 			If Not Me.IsRecognitionType(Template.RecognitionType.OMR) Then Return False
-			Return CType(Me._Base, Template.OMRField).LinkStart
+			Return CType(Me._Base, OMRField).LinkStart
 		End Get
 		Set(value As Boolean)
 			If Me.IsRecognitionType(Template.RecognitionType.OMR) Then
-				CType(Me._Base, Template.OMRField).LinkStart = value
+				CType(Me._Base, OMRField).LinkStart = value
 			End If
 		End Set
 	End Property
@@ -746,8 +746,8 @@ Public Class OfficeField
 			If Not Me.IsRecognitionType(Template.RecognitionType.OMR) Then Return False
 			' A field counts as linked if it starts a group or has a group number above 0. A
 			' zero or negative group alone does not count.
-			Return (CType(Me._Base, Template.OMRField).LinkStart OrElse
-						CType(Me._Base, Template.OMRField).LinkGroup > 0)
+			Return (CType(Me._Base, OMRField).LinkStart OrElse
+						CType(Me._Base, OMRField).LinkGroup > 0)
 		End Get
 
 
@@ -759,7 +759,7 @@ Public Class OfficeField
 			If Not Me.IsRecognitionType(Template.RecognitionType.OMR) Then Return 0S
 			' Columns times rows, for example 5 columns and 4 rows give 20 marks. Short
 			' arithmetic is overflow-checked, so 200 by 200 (40000) throws OverflowException.
-			Return CShort(CType(Me._Base, Template.OMRField).NumCols * CType(Me._Base, Template.OMRField).NumRows)
+			Return CShort(CType(Me._Base, OMRField).NumCols * CType(Me._Base, OMRField).NumRows)
 		End Get
 	End Property
 
@@ -790,7 +790,7 @@ Public Class OfficeField
 
 	' Returns the trigger field object (if present)
 	Public Function GetTriggerField() As OfficeField
-		Dim fld As Template.Field = Me._Base.GetTriggerField()
+		Dim fld As Field = Me._Base.GetTriggerField()
 		If fld Is Nothing Then Return Nothing
 		' A new wrapper is built on each call, and it shares the trigger field with its owner.
 		' Calling Free on it disposes that shared field.
@@ -799,7 +799,7 @@ Public Class OfficeField
 
 	' Returns the trigger question object (if present)
 	Public Function GetTriggerQuestion() As OfficeQuestion
-		Dim question As Template.Question = Me._Base.GetTriggerQuestion()
+		Dim question As Question = Me._Base.GetTriggerQuestion()
 		If question Is Nothing Then Return Nothing
 		Return New OfficeQuestion(question)
 	End Function
@@ -836,7 +836,7 @@ Public Class OfficeField
 	' This Should be called internally when a new symitem is found in the base image
 	Public Function Align(Optional deprecatedXResolution As Integer = 0, Optional deprecatedYResolution As Integer = 0) As Boolean
 		If Not Me.IsRecognitionType(Template.RecognitionType.OMR) Then Return False
-		Return CType(Me._Base, Template.OMRField).Align()
+		Return CType(Me._Base, OMRField).Align()
 	End Function
 
 	' Attempts to find and locate mark to determine number of rows, cols, and start row and start col in Field
@@ -844,7 +844,7 @@ Public Class OfficeField
 		' numCols, numRows and result are filled by reference only for OMR fields. For other
 		' types they are left unchanged and False is returned.
 		If Not Me.IsRecognitionType(Template.RecognitionType.OMR) Then Return False
-		Return CType(Me._Base, Template.OMRField).BubbleSearch(numCols, numRows, result)
+		Return CType(Me._Base, OMRField).BubbleSearch(numCols, numRows, result)
 	End Function
 
 	' Locates the given bubble in the provided orientated image based on parameters set in the field
@@ -859,14 +859,14 @@ Public Class OfficeField
 		' column 1, row 1 reaches the OMR field as 0, 0.
 		colIndex -= 1
 		rowIndex -= 1
-		Return CType(Me._Base, Template.OMRField).LocateBubble(colIndex, rowIndex, top, left, bottom, right, 100, 0)
+		Return CType(Me._Base, OMRField).LocateBubble(colIndex, rowIndex, top, left, bottom, right, 100, 0)
 	End Function
 
 	' Finds and loads the field's layout based on parameters set in the field
 	Public Function CalculateLayout(bubbles As OfficeBubbles) As Boolean
 		If Not Me.IsRecognitionType(Template.RecognitionType.OMR) Then Return False
 		' bubbles must not be Nothing, since its Base is read before the call.
-		Return CType(Me._Base, Template.OMRField).CalculateLayout(bubbles.Base)
+		Return CType(Me._Base, OMRField).CalculateLayout(bubbles.Base)
 	End Function
 
 	' Is this field currently registered
@@ -880,13 +880,13 @@ Public Class OfficeField
 			Case Template.RecognitionType.Barcode
 				Return True
 			Case Template.RecognitionType.Image
-				Return CType(Me._Base, Template.ImageField).IsRegistered
+				Return CType(Me._Base, ImageField).IsRegistered
 			Case Template.RecognitionType.OCR
 				Return True
 			Case Template.RecognitionType.ICR
 				Return True
 			Case Template.RecognitionType.OMR
-				Return CType(Me._Base, Template.OMRField).IsRegistered
+				Return CType(Me._Base, OMRField).IsRegistered
 			Case Else
 				Return False
 
@@ -904,13 +904,13 @@ Public Class OfficeField
 			Case Template.RecognitionType.Barcode
 				Return 0
 			Case Template.RecognitionType.Image
-				Return CType(Me._Base, Template.ImageField).Register()
+				Return CType(Me._Base, ImageField).Register()
 			Case Template.RecognitionType.OCR
 				Return 0
 			Case Template.RecognitionType.ICR
 				Return 0
 			Case Template.RecognitionType.OMR
-				Return CType(Me._Base, Template.OMRField).Register
+				Return CType(Me._Base, OMRField).Register
 			Case Else
 				Return 0
 
@@ -957,15 +957,15 @@ Public Class OfficeField
 			Case Template.RecognitionType.Barcode
 				' Barcode, OCR and ICR copies take only keepKey, so keepLink has no effect for
 				' them.
-				Return New OfficeField(DirectCast(CType(Me._Base, BarcodeField).Copy(keepKey), Template.Field))
+				Return New OfficeField(DirectCast(CType(Me._Base, BarcodeField).Copy(keepKey), Field))
 			Case Template.RecognitionType.Image
-				Return New OfficeField(DirectCast(CType(Me._Base, ImageField).Copy(keepLink, keepKey), Template.Field))
+				Return New OfficeField(DirectCast(CType(Me._Base, ImageField).Copy(keepLink, keepKey), Field))
 			Case Template.RecognitionType.OMR
-				Return New OfficeField(DirectCast(CType(Me._Base, OMRField).Copy(keepLink, keepKey), Template.Field))
+				Return New OfficeField(DirectCast(CType(Me._Base, OMRField).Copy(keepLink, keepKey), Field))
 			Case Template.RecognitionType.OCR
-				Return New OfficeField(DirectCast(CType(Me._Base, OCRField).Copy(keepKey), Template.Field))
+				Return New OfficeField(DirectCast(CType(Me._Base, OCRField).Copy(keepKey), Field))
 			Case Template.RecognitionType.ICR
-				Return New OfficeField(DirectCast(CType(Me._Base, ICRField).Copy(keepKey), Template.Field))
+				Return New OfficeField(DirectCast(CType(Me._Base, ICRField).Copy(keepKey), Field))
 			Case Else
 				Throw New System.NotImplementedException
 

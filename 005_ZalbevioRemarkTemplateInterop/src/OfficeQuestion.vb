@@ -7,8 +7,6 @@ Imports Zalbevio.Remark.Template.ReMarkTemplate
 ''' once clients are registered.
 ''' </summary>
 <ComClass("bfe15990-a7c3-42be-bd86-584cd2b3e437", "bba97614-667c-450b-a38d-dcfd7a0db8ba", "ca716344-1a96-4b40-84e6-001d8c6b2ccd")>
-<Guid("bfe15990-a7c3-42be-bd86-584cd2b3e437")>
-<ClassInterface(ClassInterfaceType.None)>
 Public Class OfficeQuestion
 
     ''' <summary>

@@ -5,8 +5,6 @@ Imports Zalbevio.Remark.Template
 ''' COM clients bind to these three GUIDs. Keep them equal to the constants below.
 ''' </summary>
 <ComClass("91e635d8-0602-44ba-b514-d689683dc5d9", "09122e25-a7d5-479d-833f-c4205dae8a17", "88533caa-ac34-4fd8-9b8a-9ed229aa0d2b")>
-<Guid("91e635d8-0602-44ba-b514-d689683dc5d9")>
-<ClassInterface(ClassInterfaceType.None)>
 Public Class OfficeQuestionPoints
 
     Public Const ClassId As String = "91e635d8-0602-44ba-b514-d689683dc5d9"

@@ -7,8 +7,7 @@ Imports System.Runtime.InteropServices.ComTypes
 ''' COM wrapper around one TimingMark; every property reads and writes the wrapped mark directly,
 ''' holding no copy of the values.
 ''' </summary>
-<ComClass(ClassId, InterfaceId, EventsId)> _
-<Guid(ClassId)> _
+<ComClass(OfficeTimingMark.ClassId, OfficeTimingMark.InterfaceId, OfficeTimingMark.EventsId)> _
 Public Class OfficeTimingMark
 
 	''' <summary>

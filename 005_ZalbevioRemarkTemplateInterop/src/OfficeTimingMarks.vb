@@ -6,8 +6,7 @@ Imports System.Runtime.InteropServices.ComTypes
 ''' COM collection wrapper over TimingMarks; clients index from one, while the wrapped list indexes
 ''' from zero.
 ''' </summary>
-<ComClass(ClassId, InterfaceId, EventsId)> _
-<Guid(ClassId)> _
+<ComClass(OfficeTimingMarks.ClassId, OfficeTimingMarks.InterfaceId, OfficeTimingMarks.EventsId)> _
 Public Class OfficeTimingMarks
 	Public Const ClassId As String = "dcbd3d78-414d-46fb-abe4-1c041945cdf7"
 	Public Const InterfaceId As String = "a6dcb1a9-6144-4b9d-ac2a-71c005926ada"

@@ -31,6 +31,8 @@ Module Program
         AnswerKey45Commands.Register()
         ExamCsvCommands.Register()
         FillableFormCommands.Register()
+        TemplateInteropCommands.Register()
+        DataValidationCommands.Register()
 
         Dim rest As New List(Of String)(args)
         While rest.Count >= 2 AndAlso rest(0).StartsWith("--")
