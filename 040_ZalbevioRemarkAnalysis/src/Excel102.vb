@@ -7,8 +7,7 @@ Imports System.IO
 Imports System.Reflection
 Imports System.Runtime.InteropServices
 
-<Guid("3FC12C77-6FDF-474B-8D44-3999E7B99018"), _
-ComClass("3FC12C77-6FDF-474B-8D44-3999E7B99018", _
+<ComClass("3FC12C77-6FDF-474B-8D44-3999E7B99018", _
 "E7F90889-51BA-4E79-A30C-156B7D9347CF", _
 "52B48C8B-6BC8-48F1-A94D-632945AE4E85")> _
 Partial Public Class Excel102

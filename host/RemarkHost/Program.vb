@@ -33,6 +33,7 @@ Module Program
         FillableFormCommands.Register()
         TemplateInteropCommands.Register()
         DataValidationCommands.Register()
+        ExcelReportCommands.Register()
 
         Dim rest As New List(Of String)(args)
         While rest.Count >= 2 AndAlso rest(0).StartsWith("--")

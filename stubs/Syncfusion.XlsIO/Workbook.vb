@@ -4,7 +4,7 @@ Imports OfficeOpenXml
 
 Namespace Syncfusion.XlsIO
 
-    Public Class IWorkbook
+    Partial Public Class IWorkbook
         Friend ReadOnly Package As ExcelPackage
         Private ReadOnly Sheets As New List(Of IWorksheet)
 
@@ -20,7 +20,7 @@ Namespace Syncfusion.XlsIO
             Worksheets = New IWorksheets(Me, Sheets)
             TabSheets = New ITabSheets(Sheets)
             For Each ws In package.Workbook.Worksheets
-                Sheets.Add(New IWorksheet(ws))
+                Sheets.Add(New IWorksheet(ws, Me))
             Next
         End Sub
 
@@ -31,6 +31,9 @@ Namespace Syncfusion.XlsIO
         End Property
 
         Public Sub SaveAs(fileName As String)
+            For Each sheet In Sheets
+                sheet.Flush()
+            Next
             If Version = ExcelVersion.Excel97to2003 Then
                 XlsFormat.Write(Package, fileName)
             Else
@@ -64,6 +67,8 @@ Namespace Syncfusion.XlsIO
     End Class
 
     Public Class IWorksheets
+        Implements IEnumerable(Of IWorksheet)
+
         Private ReadOnly Book As IWorkbook
         Private ReadOnly Sheets As List(Of IWorksheet)
 
@@ -97,7 +102,7 @@ Namespace Syncfusion.XlsIO
                 name.StartsWith("'") OrElse name.EndsWith("'") OrElse Item(name) IsNot Nothing Then
                 Throw New ArgumentException("Invalid or repeated sheet name: " & name)
             End If
-            Dim sheet As New IWorksheet(Book.Package.Workbook.Worksheets.Add(name))
+            Dim sheet As New IWorksheet(Book.Package.Workbook.Worksheets.Add(name), Book)
             Sheets.Add(sheet)
             Return sheet
         End Function
@@ -120,6 +125,14 @@ Namespace Syncfusion.XlsIO
         Public Sub Remove(index As Integer)
             Remove(Sheets(index).Name)
         End Sub
+
+        Public Function GetEnumerator() As IEnumerator(Of IWorksheet) Implements IEnumerable(Of IWorksheet).GetEnumerator
+            Return Sheets.ToList().GetEnumerator()
+        End Function
+
+        Private Function GetEnumerator1() As Collections.IEnumerator Implements Collections.IEnumerable.GetEnumerator
+            Return GetEnumerator()
+        End Function
     End Class
 
 End Namespace

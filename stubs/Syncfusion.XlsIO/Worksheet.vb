@@ -7,11 +7,14 @@ Imports Syncfusion.Calculate
 
 Namespace Syncfusion.XlsIO
 
-    Public Class ITabSheet
+    Partial Public Class ITabSheet
         Friend ReadOnly Sheet As ExcelWorksheet
+        Friend ReadOnly Book As IWorkbook
 
-        Friend Sub New(sheet As ExcelWorksheet)
+        Friend Sub New(sheet As ExcelWorksheet, book As IWorkbook)
             Me.Sheet = sheet
+            Me.Book = book
+            Charts = New ICharts(Me)
         End Sub
 
         Public Property Name As String
@@ -24,13 +27,14 @@ Namespace Syncfusion.XlsIO
         End Property
     End Class
 
-    Public Class IWorksheet
+    Partial Public Class IWorksheet
         Inherits ITabSheet
         Implements ICalcData
 
-        Friend Sub New(sheet As ExcelWorksheet)
-            MyBase.New(sheet)
+        Friend Sub New(sheet As ExcelWorksheet, book As IWorkbook)
+            MyBase.New(sheet, book)
             Pictures = New IPictures(Me)
+            Names = New INames(Me)
         End Sub
 
         Public ReadOnly Property Pictures As IPictures
@@ -158,8 +162,8 @@ Namespace Syncfusion.XlsIO
         End Sub
     End Class
 
-    Public Class IRange
-        Private ReadOnly Owner As IWorksheet
+    Partial Public Class IRange
+        Friend ReadOnly Owner As IWorksheet
 
         Public ReadOnly Property Row As Integer
         Public ReadOnly Property Column As Integer
@@ -174,17 +178,20 @@ Namespace Syncfusion.XlsIO
             Me.LastColumn = lastColumn
         End Sub
 
-        Private ReadOnly Property Cells As ExcelRange
+        Friend ReadOnly Property Cells As ExcelRange
             Get
                 Return Owner.Sheet.Cells(Row, Column, LastRow, LastColumn)
             End Get
         End Property
 
-        ''' <summary>The first cell's value as shown.</summary>
-        Public ReadOnly Property Text As String
+        ''' <summary>The first cell's value as shown; setting it stores text in every cell.</summary>
+        Public Property Text As String
             Get
                 Return Owner.Sheet.Cells(Row, Column).Text
             End Get
+            Set(value As String)
+                Cells.Value = value
+            End Set
         End Property
 
         ''' <summary>The first cell's value as text.</summary>
@@ -196,7 +203,7 @@ Namespace Syncfusion.XlsIO
 
         Public ReadOnly Property CellStyle As IStyle
             Get
-                Return New IStyle(Cells.Style)
+                Return New IStyle(Cells.Style, Owner.Book)
             End Get
         End Property
 
@@ -230,11 +237,13 @@ Namespace Syncfusion.XlsIO
         End Sub
     End Class
 
-    Public Class IStyle
+    Partial Public Class IStyle
         Private ReadOnly Style As Style.ExcelStyle
+        Private ReadOnly Book As IWorkbook
 
-        Friend Sub New(style As Style.ExcelStyle)
+        Friend Sub New(style As Style.ExcelStyle, book As IWorkbook)
             Me.Style = style
+            Me.Book = book
         End Sub
 
         Public ReadOnly Property Font As New IFont(Me)
@@ -253,7 +262,7 @@ Namespace Syncfusion.XlsIO
             End Set
         End Property
 
-        Public Class IFont
+        Partial Public Class IFont
             Private ReadOnly Owner As IStyle
 
             Friend Sub New(owner As IStyle)
