@@ -1,11 +1,16 @@
 #!/usr/bin/env bash
-# Builds every project of Remark.sln and runs every test project under Mono and Xvfb.
-# The results land in TestResults/results.xml.
-set -euo pipefail
+# Builds every project of Remark.sln and runs every test project under Mono and Xvfb,
+# each in a process of its own (native libraries such as SQLite's keep state per process).
+# The results land in TestResults/<project>.xml.
+set -uo pipefail
 cd "$(dirname "$0")"
 export MONO_IOMAP=all
-dotnet build Remark.sln -nologo -v q
+dotnet build Remark.sln -nologo -v q || exit 1
 runner="${NUGET_PACKAGES:-$HOME/.nuget/packages}/xunit.runner.console/2.9.3/tools/net472/xunit.console.exe"
-mkdir -p TestResults
-mapfile -t dlls < <(ls tests/*/bin/Debug/net48/*.Tests.dll)
-xvfb-run -a mono "$runner" "${dlls[@]}" -parallel none -noshadow -xml TestResults/results.xml
+rm -rf TestResults; mkdir -p TestResults
+status=0
+for dll in tests/*/bin/Debug/net48/*.Tests.dll; do
+  name=$(basename "$dll" .dll)
+  xvfb-run -a mono "$runner" "$dll" -parallel none -noshadow -xml "TestResults/$name.xml" || status=1
+done
+exit $status
