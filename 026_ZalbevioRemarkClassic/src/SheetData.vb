@@ -174,8 +174,8 @@ Public Class SheetData
     ' With imaging off, the image file names play no part. The back name is only checked for
     ' duplex sheets.
     If (Me._ImagingEnabled) Then
-      If (Not String.IsNullOrWhiteSpace(Me.FrontImageFileName)) Then Return False
-      If (Me._Duplex AndAlso (Not String.IsNullOrWhiteSpace(Me.BackImageFileName))) Then Return False
+      If (String.IsNullOrWhiteSpace(Me.FrontImageFileName)) Then Return False
+      If (Me._Duplex AndAlso (String.IsNullOrWhiteSpace(Me.BackImageFileName))) Then Return False
     End If
 
     Return True

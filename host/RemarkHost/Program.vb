@@ -34,6 +34,7 @@ Module Program
         TemplateInteropCommands.Register()
         DataValidationCommands.Register()
         ExcelReportCommands.Register()
+        ScannerCommands.Register()
 
         Dim rest As New List(Of String)(args)
         While rest.Count >= 2 AndAlso rest(0).StartsWith("--")

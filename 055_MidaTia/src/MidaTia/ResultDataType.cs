@@ -6,6 +6,7 @@ namespace MidaTia
     public enum ResultDataType
     {
         OmrResult,
-        Image
+        Image,
+        Omr = OmrResult
     }
 }

@@ -100,7 +100,9 @@ namespace MidaTia
         public enum Camera
         {
             A = 0,
-            B = 1
+            B = 1,
+            Front = A,
+            Back = B
         }
 
         /// <summary>

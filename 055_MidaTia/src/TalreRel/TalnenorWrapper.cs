@@ -38,23 +38,23 @@ namespace TalreRel
                 type = 7;
             else if (field.Type == Zalbevio.Remark.Template.BarcodeFieldType.Code39)
                 type = 8;
-            else if (field.Type == Zalbevio.Remark.Template.BarcodeFieldType.Pharmacode)
+            else if (field.Type == Zalbevio.Remark.Template.BarcodeFieldType.Code32) // Code 32, the Italian Pharmacode
                 type = 10;
             else if (field.Type == Zalbevio.Remark.Template.BarcodeFieldType.Postnet)
                 type = 9;
-            else if (field.Type == Zalbevio.Remark.Template.BarcodeFieldType.UPC_A)
+            else if (field.Type == Zalbevio.Remark.Template.BarcodeFieldType.UPCA)
                 type = 5;
-            else if (field.Type == Zalbevio.Remark.Template.BarcodeFieldType.UPC_E)
+            else if (field.Type == Zalbevio.Remark.Template.BarcodeFieldType.UPCE)
                 type = 6;
-            else if (field.Type == Zalbevio.Remark.Template.BarcodeFieldType.Interleaved_2_of_5)
+            else if (field.Type == Zalbevio.Remark.Template.BarcodeFieldType.Interleaved2of5)
                 type = 2;
-            else if (field.Type == Zalbevio.Remark.Template.BarcodeFieldType.Ean13)
+            else if (field.Type == Zalbevio.Remark.Template.BarcodeFieldType.EAN13)
                 type = 1;
             else
                 type = 255;
 
             // Rotated fields start at 90 and all others at 0.
-            if (field.Orientation == Zalbevio.Remark.Template.FieldOrientation.ROTATED_BY_90)
+            if (field.Orientation == Zalbevio.Remark.Template.FieldOrientation.Vertical)
                 orientationInDegrees = 90;
             else
                 orientationInDegrees = 0;
