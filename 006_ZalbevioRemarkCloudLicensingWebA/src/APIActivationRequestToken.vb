@@ -10,6 +10,11 @@ Imports Newtonsoft.Json
 Public Class APIActivationRequestToken
     Inherits APIActivationToken
 
+    ''' <summary>
+    ''' File extension of a saved manual activation request.
+    ''' </summary>
+    Public Const Extension As String = "axreq"
+
     ' ***   PROPERTIES
     <JsonProperty(PropertyName:="ProductName", Required:=Required.Always)>
     <Required(AllowEmptyStrings:=False, ErrorMessage:="Value not specified for required data.")>
@@ -17,6 +22,7 @@ Public Class APIActivationRequestToken
     Public Property ProductName As String
 
     <JsonProperty(PropertyName:="ProductVersion", Required:=Required.Always)>
+    <JsonConverter(GetType(Converters.VersionConverter))>
     <Required(AllowEmptyStrings:=False, ErrorMessage:="Value not specified for required data.")>
     <DataMember(IsRequired:=True)>
     Public Property ProductVersion As Version

@@ -17,4 +17,32 @@ Public Enum ActivationError
     NoAvailableActivations
     SoftwareUseCountExceeded
     HardwareKeyMissing
+    ' Added for the client (011, 023): reasons that have no name above.
+    LicenseDeactivatedAnonymously
+    OfflineExpired
+    MaintenanceExpired
+    ' The same reasons under the names the client (011, 023) uses.
+    Unknown = None
+    Undefined = None
+    AccessTokenInvalid = ManualActivationKeyInvalid
+    BusyOrOffline = ServerError
+    NoResponse = ServerError
+    SoftwareNotActivated = ActivationRequired
+    SoftwareActivationRequired = ActivationRequired
+    InvalidCredentials = ActivationRequired
+    FingerprintChange = SystemConfigurationChangeDetected
+    SystemChanged = SystemConfigurationChangeDetected
+    RegistrationCodeChanged = CredentialsChangeDetected
+    CredentialsChanged = CredentialsChangeDetected
+    SystemClockRollback = SystemClockRollbackDetected
+    SystemClockTampered = SystemClockRollbackDetected
+    ClockRollback = SystemClockRollbackDetected
+    NoProductInSoftware = ProductNotFound
+    NoLicenseInSoftware = LicenseNotFound
+    SoftwareActivationExpired = LicenseExpired
+    LicenseDeactivated = SoftwareDeactivated
+    MaxActivationsReached = NoAvailableActivations
+    ReactivationRequired = OfflineExpired
+    MissingHardwareKey = HardwareKeyMissing
+    HardwareKeyNotAttached = HardwareKeyMissing
 End Enum

@@ -6,10 +6,16 @@ Imports System.Net.Http.Headers
 Imports System.Text
 Imports System.Threading
 Imports Zalbevio.Remark.Security
+Imports Zalbevio.Remark.Cloud.Licensing.SoftwareAuthentication
 
 Module [Cloud]
 
 #Region "Fields"
+
+    ''' <summary>
+    ''' Route of the licence service that returns its RSA public key (APIStringItem).
+    ''' </summary>
+    Friend Const ApiPublicKey As String = "RequestPublicKey"
 
     Friend isBusy As Boolean
     Friend isSynchronous As Boolean

@@ -17,7 +17,15 @@ Public Class Request : Implements IDisposable
         Failure = 1
         Success = 2
         ExitApplication = 4
+        ActivationError = 8
+        NotFound = 16
+        SilentExit = 32
     End Enum
+
+    ''' <summary>
+    ''' Route of the licence service that takes an activation request (APIActivationRequest).
+    ''' </summary>
+    Friend Const SoftwareActivationToken As String = "RequestActivation"
 
     Public Delegate Sub LicenseCredentialsChangedEventHandler(
         ByVal SerialNumber As String,
@@ -180,7 +188,7 @@ Public Class Request : Implements IDisposable
         ' Assigning the WithEvents fields attaches the Handles methods below, so events can
         ' reach this instance as soon as each component is created.
         AppUpdates = New SoftwareUpdates(Me)
-        AppAlerts = New CustomerAlerts()
+        AppAlerts = New CustomerAlerts(Me)
         AppActivation = New SoftwareAuthentication(Me)
         ' Computed once at construction and never recalculated.
         _SystemFingerprint = Utilities.GenerateFingerprint()
@@ -429,9 +437,9 @@ Public Class Request : Implements IDisposable
         ' loop is skipped as well.
         Dim bCancel As Boolean
         Try
-            ' Matches every process sharing this executable's name, including other running
-            ' instances, not just the current one.
-            aProcess = Process.GetProcessesByName(Process.GetCurrentProcess.ProcessName)
+            ' Only the calling process: other processes sharing its name (under Mono, every
+            ' mono process) are left running.
+            aProcess = {Process.GetCurrentProcess()}
             For nProcess = 0 To aProcess.Length - 1
                 Dim oProcess As Process = aProcess(nProcess)
                 If Not isForcedExit Then

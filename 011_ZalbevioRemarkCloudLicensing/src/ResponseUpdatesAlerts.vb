@@ -156,7 +156,7 @@ Public Class ResponseUpdatesAlerts
 
             ' we want the hide checkbox to have a plain and simple black font
             chkHideBanner.ForeColor = Color.Black
-            If Themes.Theme <> Themes.ThemeType.Normal Then
+            If Themes.Theme <> Themes.VisualTheme.Metro Then
                 lblExpiration.ForeColor = Color.IndianRed
             End If
         End Try

@@ -133,7 +133,7 @@ Public Class SoftwareUpdates
     ''' <returns>True if the request was made; otherwise, false.</returns>
     ''' <remarks>If IsSilent is true when an update is found, and IsSilent is true, the response could occur after this message returns. In some cases, the response is silent, but the action is not. Subscribe to the RequestComplete event to determine the status of any error conditions or automation of the action. Subscribe to the DownloadComplete event to get the local file for the installation. To avoid lockups, set IsModal to false in order not lock up the calling application until the response is complete. In some cases, events may be locked; therefore it's advisable to not put any code into the Handles for such things as ValidateLicense, RequestOnlineRefresh, RequestOnlineAdditivePack, or ApplyExpanedData.
     ''' </remarks>
-    Public Function RequestLatestVersion(ByVal IsSilent As Boolean, ByVal owner As Windows.Forms.IWin32Window) As Boolean
+    Public Function RequestLatestVersion(ByVal IsSilent As Boolean, ByVal owner As System.Windows.Forms.IWin32Window) As Boolean
         ' The owner is set before delegating, so the form opened on completion uses it.
         sourceRequester.hWnd = owner
         Return RequestLatestVersion(IsSilent)

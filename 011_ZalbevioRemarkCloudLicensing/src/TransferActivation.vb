@@ -38,7 +38,7 @@ Public Class TransferActivation
             ' Only a code of exactly 32 characters matches, and it becomes eight hyphen-separated
             ' blocks of four. Any other length is shown unchanged.
             lblAuthCode.Text = Regex.Replace(sourceRequester.AuthenticationCode, "^(....)(....)(....)(....)(....)(....)(....)(....)$", "$1-$2-$3-$4-$5-$6-$7-$8")
-            lblSystem.Text = IO.Path.Combine(sourceRequester.SystemDomain, sourceRequester.SystemName).ToUpper()
+            lblSystem.Text = System.IO.Path.Combine(sourceRequester.SystemDomain, sourceRequester.SystemName).ToUpper()
 
             'Move progress bar into the table
             MoveControlIntoTableLayoutCell(tlpFooter, pgbMain, New TableLayoutPanelCellPosition(0, 0))
@@ -60,11 +60,11 @@ Public Class TransferActivation
 
             _owner = owner
             chkAgree.Text = String.Format(chkAgree.Text, sourceRequester.ProductName)
-            Dim thisSystem As String = IO.Path.Combine(sourceRequester.SystemDomain, sourceRequester.SystemName)
+            Dim thisSystem As String = System.IO.Path.Combine(sourceRequester.SystemDomain, sourceRequester.SystemName)
             Dim itemName As String
             Dim metadata As String = String.Empty
             For Each oSystem As APISystem In oActivatedSystems
-                itemName = IO.Path.Combine(oSystem.Domain, oSystem.Name)
+                itemName = System.IO.Path.Combine(oSystem.Domain, oSystem.Name)
                 ' The current computer is matched by domain and name, ignoring case, so its entry
                 ' gets the extra metadata text.
                 metadata = If(thisSystem.Equals(itemName, StringComparison.InvariantCultureIgnoreCase), My.Resources.OldSystemMetaData, String.Empty)

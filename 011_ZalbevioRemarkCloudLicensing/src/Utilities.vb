@@ -342,8 +342,11 @@ Friend Module Utilities
 
     Friend Function GenerateFingerprint() As String
         Dim sPhysicalHarddiskDriveHWSerialNumber As String = GetSystemVolumeSerialNumber()
-        Dim sBiosSerialNumber As String = GetFingerPrintBiosData()
-        Dim sSystemUUID As String = GetSystemUUID()
+        ' WMI exists only on Windows (Mono throws NotImplementedException); elsewhere the volume
+        ' part alone identifies the system.
+        Dim bIsWindows As Boolean = Environment.OSVersion.Platform = PlatformID.Win32NT
+        Dim sBiosSerialNumber As String = If(bIsWindows, GetFingerPrintBiosData(), String.Empty)
+        Dim sSystemUUID As String = If(bIsWindows, GetSystemUUID(), String.Empty)
         ' The three values are concatenated without separators before hashing. Changing any source
         ' or their order changes every fingerprint.
         Return MD5Hash(sPhysicalHarddiskDriveHWSerialNumber & sBiosSerialNumber & sSystemUUID)
@@ -369,6 +372,10 @@ Friend Module Utilities
     ''' The implementation below doesn't use the typical WMI approach, instead it uses a directly PInvoke'd API call.
     ''' </remarks>
     Private Function GetSystemVolumeSerialNumber() As String
+
+        ' Outside Windows there is no system volume serial to read; the system's machine id
+        ' (systemd/D-Bus) stands for it.
+        If Environment.OSVersion.Platform <> PlatformID.Win32NT Then Return File.ReadAllText("/etc/machine-id").Trim()
 
         Dim sVolumeName As String = Path.GetPathRoot(Environment.SystemDirectory)
         Dim volumeSerialNumber As Integer

@@ -20,7 +20,7 @@ Class ExceptionHandler
             Dim owner As Form = Methods.GetMainForm(ownerHandle)
             ' File and access failures get the AccessError dialog; everything else goes to the
             ' shared handler.
-            If TypeOf (ex) Is IO.IOException OrElse TypeOf (ex) Is System.UnauthorizedAccessException OrElse TypeOf (ex) Is System.AccessViolationException Then
+            If TypeOf (ex) Is System.IO.IOException OrElse TypeOf (ex) Is System.UnauthorizedAccessException OrElse TypeOf (ex) Is System.AccessViolationException Then
                 Using errorMessage As New AccessError(ex)
                     errorMessage.ShowDialog(owner)
                 End Using

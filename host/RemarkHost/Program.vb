@@ -35,6 +35,7 @@ Module Program
         DataValidationCommands.Register()
         ExcelReportCommands.Register()
         ScannerCommands.Register()
+        LicensingCommands.Register()
 
         Dim rest As New List(Of String)(args)
         While rest.Count >= 2 AndAlso rest(0).StartsWith("--")

@@ -2,7 +2,7 @@
 ' table, style, colour name and theme setting it is given (the plain button look is used for all of them).
 Namespace DevComponents.DotNetBar
 
-    Public Class ButtonX
+    Partial Public Class ButtonX
         Inherits System.Windows.Forms.Button
 
         Public Property ColorTable As eButtonColor = eButtonColor.Orange

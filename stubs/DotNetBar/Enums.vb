@@ -135,3 +135,14 @@ Namespace DevComponents.DotNetBar
     End Enum
 
 End Namespace
+
+Namespace DevComponents.DotNetBar
+
+    Public Enum ePersonalizedMenus
+        Disabled
+        DisplayOnClick
+        DisplayOnHover
+        Both
+    End Enum
+
+End Namespace

@@ -76,6 +76,13 @@ Namespace DevComponents.DotNetBar
             End If
         End Sub
 
+        ''' <summary>A tab item or bar item shows the tip's body as its plain tooltip.</summary>
+        Public Sub SetSuperTooltip(ByVal item As System.ComponentModel.Component, ByVal info As SuperTooltipInfo)
+            Dim text As String = If(info Is Nothing, "", info.BodyText)
+            If TypeOf item Is TabItem Then CType(item, TabItem).Tooltip = text
+            If TypeOf item Is BaseItem Then CType(item, BaseItem).Tooltip = text
+        End Sub
+
         Public Sub HideTooltip()
             m_Delay.Stop()
             m_Duration.Stop()

@@ -7,6 +7,9 @@ Namespace DevComponents.DotNetBar.Controls
 
         Private ReadOnly m_Border As New ElementStyle()
 
+        ''' <summary>Font of the hint text shown while the box is empty; kept, the plain box shows no hint.</summary>
+        Public Property WatermarkFont As Font
+
         Public ReadOnly Property Border As ElementStyle
             Get
                 Return m_Border

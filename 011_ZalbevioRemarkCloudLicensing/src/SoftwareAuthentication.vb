@@ -9,6 +9,7 @@ Imports Zalbevio.Remark.Crypto
 Imports Zalbevio.Security
 Imports Zalbevio.Windows.Dialog
 Imports Zalbevio.Remark.Cloud.Common
+Imports Zalbevio.Remark.Licensing.Request.Domain
 
 ''' <summary>
 ''' The three GUIDs fix the COM identity of the class, its interface and its event interface, so
@@ -63,6 +64,56 @@ Public Class SoftwareAuthentication
             _IsAuthenticated = value
         End Set
     End Property
+
+    ''' <summary>
+    ''' The maintenance expiration of the stored activation; Nothing before the first
+    ''' authentication pass or when the licence has none.
+    ''' </summary>
+    Public ReadOnly Property MaintenanceExpiration() As Nullable(Of Date)
+        Get
+            If _ActivationIO Is Nothing OrElse _ActivationIO.MetaData Is Nothing Then Return Nothing
+
+            Return _ActivationIO.MetaData.DateLicenseMaintenanceExpires
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' Checks the credentials with the security manager, one check at a time in this process.
+    ''' </summary>
+    Friend Shared Function CheckAuthentication(securityManager As Security.Manager, productCode As String, serialNumber As String, authenticationCode As String) As Boolean
+        SyncLock oAuthenticationSemaphore
+            Return securityManager.Authenticate(productCode, serialNumber, authenticationCode)
+        End SyncLock
+    End Function
+
+    Friend Shared Function CheckAuthentication(securityManager As Security.Manager, requester As Requester) As Boolean
+        Return CheckAuthentication(securityManager, requester.ProductCode, requester.SerialNumber, requester.AuthenticationCode)
+    End Function
+
+    ''' <summary>
+    ''' Checks the product credentials locally, with no server contact, and says why they fail:
+    ''' the component itself not authenticated, a malformed or refused serial number and code, or
+    ''' an expired licence.
+    ''' </summary>
+    Public Function Authenticate() As AuthenticationResult
+        Dim sSerialNumber As String = If(Cloud.sourceRequester.SerialNumber, String.Empty)
+        Dim sAuthenticationCode As String = If(Cloud.sourceRequester.AuthenticationCode, String.Empty)
+
+        If _IsAuthenticated = False Then Return AuthenticationResult.AssemblyNotAuthenticated
+
+        If Not IsAuthenticationCodeFormatValid(sAuthenticationCode) OrElse Not IsSerialNumberFormatValid(sSerialNumber, If(Cloud.sourceRequester.SerialNumberPrefix, String.Empty)) Then
+            Return AuthenticationResult.NewInvalidCredentials(sSerialNumber, sAuthenticationCode)
+        End If
+
+        Dim oSecurityManager As New Security.Manager()
+        If CheckAuthentication(oSecurityManager, Cloud.sourceRequester) Then
+            Return AuthenticationResult.NewAuthenticated(oSecurityManager.Feature(Security.Manager.Features.SoftwareActivation))
+        ElseIf oSecurityManager.Expired Then
+            Return AuthenticationResult.NewLicenseExpired(oSecurityManager.ExpirationDate, oSecurityManager.Feature(Security.Manager.Features.SoftwareActivation))
+        End If
+
+        Return AuthenticationResult.NewInvalidCredentials(sSerialNumber, sAuthenticationCode)
+    End Function
 
     Friend ReadOnly Property ActivationID() As String
         Get

@@ -23,6 +23,7 @@ Public Class ActivationMetaData
         DateLastConfirmedLocal
         MaxDaysWithoutActivating
         FileVersion
+        DateLicenseMaintenanceExpires
     End Enum
     Public Property FileVersion As ActivationFileVersion
     Public Property LicenseID As String
@@ -33,6 +34,7 @@ Public Class ActivationMetaData
     Public Property IsActivated As Boolean
     Public Property DateActivated() As Date?
     Public Property DateLicenseExpires As Date?
+    Public Property DateLicenseMaintenanceExpires As Date?
     Public Property DateDeactivated As Date?
     Public Property DateLastConfirmedServer As Date?
     Public Property DateLastConfirmedLocal As Date?
@@ -50,6 +52,7 @@ Public Class ActivationMetaData
             stringBuilder.Append(MetaDataProperty.AuthenticationCode.ToString & KeyValueDelimiter & AuthenticationCode & vbVerticalTab)
             stringBuilder.Append(MetaDataProperty.DateActivated.ToString & KeyValueDelimiter & If(DateActivated Is Nothing, String.Empty, Utilities.DateToIsoString(DateActivated)) & vbVerticalTab)
             stringBuilder.Append(MetaDataProperty.DateLicenseExpires.ToString & KeyValueDelimiter & If(DateLicenseExpires Is Nothing, String.Empty, Utilities.DateToIsoString(DateLicenseExpires)) & vbVerticalTab)
+            stringBuilder.Append(MetaDataProperty.DateLicenseMaintenanceExpires.ToString & KeyValueDelimiter & If(DateLicenseMaintenanceExpires Is Nothing, String.Empty, Utilities.DateToIsoString(DateLicenseMaintenanceExpires)) & vbVerticalTab)
             stringBuilder.Append(MetaDataProperty.DateDeactivated.ToString & KeyValueDelimiter & If(DateDeactivated Is Nothing, String.Empty, Utilities.DateToIsoString(DateDeactivated)) & vbVerticalTab)
             stringBuilder.Append(MetaDataProperty.DateLastConfirmedServer.ToString & KeyValueDelimiter & If(DateLastConfirmedServer Is Nothing, String.Empty, Utilities.DateToIsoString(DateLastConfirmedServer)) & vbVerticalTab)
             stringBuilder.Append(MetaDataProperty.DateLastConfirmedLocal.ToString & KeyValueDelimiter & If(DateLastConfirmedLocal Is Nothing, String.Empty, Utilities.DateToIsoString(DateLastConfirmedLocal)) & vbVerticalTab)
@@ -94,6 +97,7 @@ Public Class ActivationMetaData
                         Case MetaDataProperty.ActivationID : ActivationID = metaValue
                         Case MetaDataProperty.AuthenticationCode : AuthenticationCode = metaValue
                         Case MetaDataProperty.DateLicenseExpires : DateLicenseExpires = Utilities.DateFromIsoString(metaValue)
+                        Case MetaDataProperty.DateLicenseMaintenanceExpires : DateLicenseMaintenanceExpires = Utilities.DateFromIsoString(metaValue)
                         Case MetaDataProperty.DateActivated : DateActivated = Utilities.DateFromIsoString(metaValue)
                         Case MetaDataProperty.DateDeactivated : DateDeactivated = Utilities.DateFromIsoString(metaValue)
                         Case MetaDataProperty.DateLastConfirmedServer : DateLastConfirmedServer = Utilities.DateFromIsoString(metaValue)
@@ -126,6 +130,7 @@ Public Class ActivationMetaData
         ActivationID = String.Empty
         AuthenticationCode = String.Empty
         DateLicenseExpires = Nothing
+        DateLicenseMaintenanceExpires = Nothing
         DateActivated = Nothing
         DateDeactivated = Nothing
         DateLastConfirmedServer = Nothing
