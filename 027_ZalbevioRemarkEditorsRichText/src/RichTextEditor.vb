@@ -103,6 +103,7 @@ Public Partial Class RichTextEditor
         Strikeout
         Languages
         LanguageAction
+        Email
     End Enum
 #End Region ' Event Handlers
 
@@ -567,7 +568,7 @@ Public Partial Class RichTextEditor
                 ' continues in the text.
                 If Me.Focused AndAlso Not rtbMain.Focused Then rtbMain.Focus()
 
-                If Not oSelectedFont Is Nothing Then oSelectedFont.Dispose()
+                ' SelectionFont is not disposed here: under Mono it is the font the text itself uses.
 
             End If
         Finally

@@ -284,7 +284,7 @@ Public Class Sender
                             oClient.UseDefaultCredentials = False
                             Dim oTDes As TDes = GetTDes()
                             If Not String.IsNullOrEmpty(Me.SMTPSettings.UserName) Then
-                                oClient.Credentials = New Net.NetworkCredential(oTDes.Decrypt(Me.SMTPSettings.UserName, "<TDES_KEY>", "<TDES_IV>", "<TDES_SALT>", False).Trim, oTDes.Decrypt(Me.SMTPSettings.Password, "<TDES_KEY>", "<TDES_IV>", "<TDES_SALT>", False).Trim)
+                                oClient.Credentials = New Net.NetworkCredential(oTDes.Decrypt(Me.SMTPSettings.UserName, basPublic.TDES1, basPublic.TDES2, basPublic.TDES3, False).Trim, oTDes.Decrypt(Me.SMTPSettings.Password, basPublic.TDES1, basPublic.TDES2, basPublic.TDES3, False).Trim)
                             End If
                         End If
                         oClient.EnableSsl = Me.SMTPSettings.EnableSSL
@@ -528,8 +528,8 @@ Public Class Sender
             Dim oTDes As TDes = GetTDes()
             fSendWizard.txtSMTPServer.Text = Me.SMTPSettings.Server
             fSendWizard.updSMTPPort.Value = Me.SMTPSettings.Port
-            fSendWizard.txtSMTPUsername.Text = oTDes.Decrypt(Me.SMTPSettings.UserName, "<TDES_KEY>", "<TDES_IV>", "<TDES_SALT>", False).Trim
-            fSendWizard.txtSMTPPassword.Text = oTDes.Decrypt(Me.SMTPSettings.Password, "<TDES_KEY>", "<TDES_IV>", "<TDES_SALT>", False).Trim
+            fSendWizard.txtSMTPUsername.Text = oTDes.Decrypt(Me.SMTPSettings.UserName, basPublic.TDES1, basPublic.TDES2, basPublic.TDES3, False).Trim
+            fSendWizard.txtSMTPPassword.Text = oTDes.Decrypt(Me.SMTPSettings.Password, basPublic.TDES1, basPublic.TDES2, basPublic.TDES3, False).Trim
 
             fSendWizard.updThrottle.Value = Me.SMTPSettings.ThrottleRate
             fSendWizard.chkEnableSSL.Checked = Me.SMTPSettings.EnableSSL
@@ -694,8 +694,8 @@ Public Class Sender
             Dim oTDes As TDes = GetTDes()
             fSendWizard.txtSMTPServer.Text = Me.SMTPSettings.Server
             fSendWizard.updSMTPPort.Value = Me.SMTPSettings.Port
-            fSendWizard.txtSMTPUsername.Text = oTDes.Decrypt(Me.SMTPSettings.UserName, "<TDES_KEY>", "<TDES_IV>", "<TDES_SALT>", False).Trim
-            fSendWizard.txtSMTPPassword.Text = oTDes.Decrypt(Me.SMTPSettings.Password, "<TDES_KEY>", "<TDES_IV>", "<TDES_SALT>", False).Trim
+            fSendWizard.txtSMTPUsername.Text = oTDes.Decrypt(Me.SMTPSettings.UserName, basPublic.TDES1, basPublic.TDES2, basPublic.TDES3, False).Trim
+            fSendWizard.txtSMTPPassword.Text = oTDes.Decrypt(Me.SMTPSettings.Password, basPublic.TDES1, basPublic.TDES2, basPublic.TDES3, False).Trim
             fSendWizard.updThrottle.Value = Me.SMTPSettings.ThrottleRate
             fSendWizard.chkEnableSSL.Checked = Me.SMTPSettings.EnableSSL
             fSendWizard.chkDefaultCredentials.Checked = Me.SMTPSettings.UseDefaultCredentials
@@ -778,7 +778,7 @@ Public Class Sender
 
             SetSpellCheckerProperties(oForm.rteBody.SpellChecker)
             oForm.txtSubject.Text = sSubject
-            CType(oForm.cmdInsert, DevComponents.DotNetBar.ButtonItem).SubItems.Clear()
+            CType(oForm.cmdInsert, DevComponents.DotNetBar.ButtonX).SubItems.Clear()
 
             Dim alMergeFieldChoices As List(Of String) = (From sMergeField In sMergeFieldsArr Select sMergeField).Distinct.ToList
             For Each sMergeField As String In alMergeFieldChoices
@@ -1040,15 +1040,15 @@ Public Class Sender
             Dim oDecrypt As TDes = GetTDes()
             fSendWizard.txtSMTPServer.Text = Me.SMTPSettings.Server
             fSendWizard.updSMTPPort.Value = Me.SMTPSettings.Port
-            fSendWizard.txtSMTPUsername.Text = oDecrypt.Decrypt(Me.SMTPSettings.UserName, "<TDES_KEY>", "<TDES_IV>", "<TDES_SALT>", False).Trim
-            fSendWizard.txtSMTPPassword.Text = oDecrypt.Decrypt(Me.SMTPSettings.Password, "<TDES_KEY>", "<TDES_IV>", "<TDES_SALT>", False).Trim
+            fSendWizard.txtSMTPUsername.Text = oDecrypt.Decrypt(Me.SMTPSettings.UserName, basPublic.TDES1, basPublic.TDES2, basPublic.TDES3, False).Trim
+            fSendWizard.txtSMTPPassword.Text = oDecrypt.Decrypt(Me.SMTPSettings.Password, basPublic.TDES1, basPublic.TDES2, basPublic.TDES3, False).Trim
             fSendWizard.updThrottle.Value = Me.SMTPSettings.ThrottleRate
             fSendWizard.chkEnableSSL.Checked = Me.SMTPSettings.EnableSSL
             fSendWizard.chkDefaultCredentials.Checked = Me.SMTPSettings.UseDefaultCredentials
 
             fSendWizard.txtServerAddress.Text = Me.FTPSettings.ServerAddress
-            fSendWizard.txtUsername.Text = oDecrypt.Decrypt(Me.FTPSettings.Username, "<TDES_KEY>", "<TDES_IV>", "<TDES_SALT>", False).Trim
-            fSendWizard.txtPassword.Text = oDecrypt.Decrypt(Me.FTPSettings.Password, "<TDES_KEY>", "<TDES_IV>", "<TDES_SALT>", False).Trim
+            fSendWizard.txtUsername.Text = oDecrypt.Decrypt(Me.FTPSettings.Username, basPublic.TDES1, basPublic.TDES2, basPublic.TDES3, False).Trim
+            fSendWizard.txtPassword.Text = oDecrypt.Decrypt(Me.FTPSettings.Password, basPublic.TDES1, basPublic.TDES2, basPublic.TDES3, False).Trim
 
             If Me.FTPSettings.TransferType > -1 And Me.FTPSettings.TransferType < fSendWizard.cboTransferType.Items.Count Then
                 fSendWizard.cboTransferType.SelectedIndex = Me.FTPSettings.TransferType

@@ -2,6 +2,7 @@ Imports System.ComponentModel
 Imports System.Diagnostics.EventLogEntryType
 Imports System.StringComparison
 Imports Zalbevio.Remark.Exceptions.Handler
+Imports Zalbevio.Transport.ExceptionHandler
 
 Public Class frmInsertHyperlink
 

@@ -43,8 +43,7 @@ Partial Friend Class frmSendWizard
                 End Select
             End If
 
-            Dim myTDes As New TDes
-            myTDes.Authenticate("AUTH_KEY_PLACEHOLDER")
+            Dim myTDes As TDes = GetTDes()
             Dim configDoc As New Xml.XmlDocument
             configDoc.XmlResolver = Nothing
 
@@ -252,7 +251,7 @@ Partial Friend Class frmSendWizard
             If DisplayErrors Then
                 ExceptionHandler.HandleException(ex, Me)
             Else
-                Call Zalbevio.Remark.Exceptions.Handler.ExceptionHandler.WriteExceptionToEventLog(ex, EventLogEntryType.Error)
+                Call ExceptionHandler.WriteExceptionToEventLog(ex, EventLogEntryType.Error)
             End If
         End Try
 
@@ -290,8 +289,7 @@ Partial Friend Class frmSendWizard
                     Return False
             End Select
 
-            Dim myTDes As New TDes
-            myTDes.Authenticate("AUTH_KEY_PLACEHOLDER")
+            Dim myTDes As TDes = GetTDes()
 
             Dim xmlDoc As New XmlDocument
             Dim sWriter As New StringWriter
@@ -400,7 +398,7 @@ Partial Friend Class frmSendWizard
             If DisplayErrors Then
                 ExceptionHandler.HandleException(ex, Me)
             Else
-                Call Zalbevio.Remark.Exceptions.Handler.ExceptionHandler.WriteExceptionToEventLog(ex, EventLogEntryType.Error)
+                Call ExceptionHandler.WriteExceptionToEventLog(ex, EventLogEntryType.Error)
             End If
         Finally
             If File.Exists(sTempFile) Then

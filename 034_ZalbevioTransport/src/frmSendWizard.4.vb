@@ -7,8 +7,6 @@ Partial Friend Class frmSendWizard
 
 #Region " Declarations "
 
-    Public Property DisplayErrors As Boolean
-
 #End Region
 
 #Region " Methods "

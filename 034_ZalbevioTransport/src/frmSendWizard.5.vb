@@ -146,7 +146,7 @@ Partial Friend Class frmSendWizard
                             txtTo.Focus()
                         End If
                         Return False
-                    Case Not (EmailAddress.IsValid(txtFrom.Text.Trim()) OrElse (eDisplayType = DisplayType.SMTP))
+                    Case EmailAddress.IsValid(txtFrom.Text.Trim()) OrElse (eDisplayType = DisplayType.SMTP)
                         'eDisplayType Type SMTP means we are using as an SMTP preview only, don't check sender address
                         If bLogErrors Then WriteEvent(My.Resources.resUIMessages.INVALID_FROM_EMAIL, EventLogEntryType.Error, 9121)
                         If bVerbose Then
@@ -156,7 +156,7 @@ Partial Friend Class frmSendWizard
                             txtFrom.Focus()
                         End If
                         Return False
-                    Case Not (Not String.IsNullOrEmpty(txtSubject.Text.Trim()) OrElse (eDisplayType = DisplayType.SMTP))
+                    Case Not String.IsNullOrEmpty(txtSubject.Text.Trim()) OrElse (eDisplayType = DisplayType.SMTP)
                         'eDisplayType Type SMTP means we are using as an SMTP preview only, don't check subject
                         If bLogErrors Then WriteEvent(My.Resources.resUIMessages.INVALID_EMAIL_SUBJECT, EventLogEntryType.Error, 9122)
                         If bVerbose Then

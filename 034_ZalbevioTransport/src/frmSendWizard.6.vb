@@ -123,6 +123,8 @@ Partial Friend Class frmSendWizard
         End Try
     End Sub
 
+    Private m_sRepositioned As Boolean
+
     Private Sub RepositionControls(ByVal e As System.Windows.Forms.PaintEventArgs)
         Try
             If m_sRepositioned Then Return
@@ -360,8 +362,7 @@ Partial Friend Class frmSendWizard
 
                 'Encrypt strResult
 
-                Dim tsec As New TDes
-                tsec.Authenticate("<tdes-auth-code>")
+                Dim tsec As TDes = GetTDes()
                 Return tsec.Encrypt(EightBytes(strResult.Trim, True), "<key-1>", "<key-2>", "<key-3>")
             Else 'Not String.IsNullOrEmpty(strResult)
                 Return strResult
@@ -381,8 +382,7 @@ Partial Friend Class frmSendWizard
             'Sequence must be maintained in Setftpinfo
 
             'Decrypt strFTPSites
-            Dim tsec As New TDes
-            tsec.Authenticate("<tdes-auth-code>")
+            Dim tsec As TDes = GetTDes()
             sFTPSites = tsec.Decrypt(sFTPSites, "<key-1>", "<key-2>", "<key-3>", False).Trim
 
             Dim Sites() As String = Split(sFTPSites, "<-#->")

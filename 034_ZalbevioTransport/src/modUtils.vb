@@ -65,12 +65,20 @@ Module modUtils
 
     End Sub
 
+    ''' <summary>
+    ''' One TDes serves every caller once the licence library has authenticated it; until then each
+    ''' call asks the library again.
+    ''' </summary>
+    Private oTDes As Zalbevio.Remark.Security.TDes
+
     Friend Function GetTDes() As Zalbevio.Remark.Security.TDes
 
-        Dim TDes As New Zalbevio.Remark.Security.TDes()
-        TDes.Authenticate("YOUR_TDES_AUTH_KEY")
+        If oTDes Is Nothing OrElse Not oTDes.Authenticated Then
+            oTDes = New Zalbevio.Remark.Security.TDes()
+            oTDes.Authenticate("YOUR_TDES_AUTH_KEY")
+        End If
 
-        Return TDes
+        Return oTDes
 
     End Function
 

@@ -32,45 +32,45 @@ Partial Friend NotInheritable Class FtpSiteConfigForm
     Friend Sub LoadSiteSettings(ByVal showEditor As Boolean, ByVal isNewSite As Boolean)
         Try
             'Turn on the form
-            _buttonStyle = New FtpSettingsPresenter
+            _buttonStyle = New ConnectionPropertiesForm
 
             If _buttonStyle IsNot Nothing Then
 
                 'Apply the look and feel that the main form was set up with
-                _buttonStyle.BackColor = _siteBackColor
-                _buttonStyle.ForeColor = _siteForeColor
-                _buttonStyle.Theme = _buttonTheme
-                _buttonStyle.DisplayFont = Me.Font
+                _buttonStyle.ThemeBackcolor = _siteBackColor
+                _buttonStyle.ThemeHeaderBackcolor = _siteForeColor
+                _buttonStyle.ButtonThemeColor = _buttonTheme
+                _buttonStyle.Font = Me.Font
 
                 'Copy the current properties into the editing form
-                _buttonStyle.ConfigName = CStr(SiteListBox.SelectedValue)
-                _buttonStyle.IsSecureConnection = showEditor
+                _buttonStyle.SiteID = CStr(SiteListBox.SelectedValue)
+                _buttonStyle.CancelEditVisible = showEditor
                 ' This is True only when an existing site is edited. The next flag is True only
                 ' when a new site is added.
-                _buttonStyle.IsPassiveMode = (showEditor = True And isNewSite = False)
-                _buttonStyle.IsSubfolderIncluded = (showEditor = True And isNewSite = True)
+                _buttonStyle.SavePropertiesVisible = (showEditor = True And isNewSite = False)
+                _buttonStyle.SaveNewSiteVisible = (showEditor = True And isNewSite = True)
 
                 If showEditor Then
                     If isNewSite Then
                         'Add new connection
-                        _buttonStyle.DisplayName = String.Empty
-                        _buttonStyle.HostAddress = String.Empty
-                        _buttonStyle.UserName = String.Empty
+                        _buttonStyle.Description = String.Empty
+                        _buttonStyle.ServerAddress = String.Empty
+                        _buttonStyle.Username = String.Empty
                         _buttonStyle.Password = String.Empty
-                        _buttonStyle.TransferType = GVCFTPUtility13.FTPConfigManager.TransType.PassiveASCII
-                        _buttonStyle.RemotePath = String.Empty
-                        _buttonStyle.FileExistsAction = GVCFTPUtility13.FTPConfigManager.FileExistsAct.OverwriteUploadFile
-                        _buttonStyle.FileMask = "*.*"
-                        _buttonStyle.Comment = String.Empty
-                        _buttonStyle.SizeLimit = 0D
-                        _buttonStyle.IsOptionChecked = True
-                        _buttonStyle.RetryCount = 10
-                        _buttonStyle.IsFeatureEnabled = False
-                        _buttonStyle.DelaySeconds = 1
-                        _buttonStyle.RetryInterval = GVCFTPUtility13.FTPConfigManager.RetryTimeSpans.Minutes
-                        _buttonStyle.ParallelCount = 1
-                        _buttonStyle.TimeoutSeconds = 0
-                        _buttonStyle.Title = UiStrings.NEW_HEADER & Space(1) & UiStrings.PROPERTIES_HEADER
+                        _buttonStyle.TransferType = GVCFTPUtility13.FTPConfigManager.TransType.ASCII
+                        _buttonStyle.TargetDirectory = String.Empty
+                        _buttonStyle.FileExistsAction = GVCFTPUtility13.FTPConfigManager.FileExistsAct.Overwrite
+                        _buttonStyle.FileFilter = "*.*"
+                        _buttonStyle.SourceDirectory = String.Empty
+                        _buttonStyle.MaxFileSize = 0D
+                        _buttonStyle.Active = True
+                        _buttonStyle.FileLockTimeout = 10
+                        _buttonStyle.UseRetries = False
+                        _buttonStyle.MaxRetries = 1
+                        _buttonStyle.RetryPeriod = GVCFTPUtility13.FTPConfigManager.RetryTimeSpans.Minutes
+                        _buttonStyle.RetryIntervalValue = 1
+                        _buttonStyle.UploadDelay = 0
+                        _buttonStyle.Text = UiStrings.NEW_HEADER & Space(1) & UiStrings.PROPERTIES_HEADER
                     Else
                         'Edit connection
                         'Load the existing settings from the XML file for the site..
@@ -78,25 +78,25 @@ Partial Friend NotInheritable Class FtpSiteConfigForm
 
                         If pFTPConfigManager.ConfigOK = True Then
                             'Take the existing site settings and load them into the Config Manager settings object
-                            _buttonStyle.DisplayName = pFTPConfigManager.Description
-                            _buttonStyle.HostAddress = pFTPConfigManager.ServerAddress
-                            _buttonStyle.UserName = pFTPConfigManager.Username
+                            _buttonStyle.Description = pFTPConfigManager.Description
+                            _buttonStyle.ServerAddress = pFTPConfigManager.ServerAddress
+                            _buttonStyle.Username = pFTPConfigManager.Username
                             _buttonStyle.Password = pFTPConfigManager.Password
                             _buttonStyle.TransferType = pFTPConfigManager.TransferType
-                            _buttonStyle.RemotePath = pFTPConfigManager.TargetDirectory
+                            _buttonStyle.TargetDirectory = pFTPConfigManager.TargetDirectory
                             _buttonStyle.FileExistsAction = pFTPConfigManager.FileExistsAction
-                            _buttonStyle.FileMask = pFTPConfigManager.FileFilter
-                            _buttonStyle.Comment = pFTPConfigManager.SourceDirectory
+                            _buttonStyle.FileFilter = pFTPConfigManager.FileFilter
+                            _buttonStyle.SourceDirectory = pFTPConfigManager.SourceDirectory
                             ' MaxFileSize is converted to Decimal to match SizeLimit.
-                            _buttonStyle.SizeLimit = CDec(pFTPConfigManager.MaxFileSize)
-                            _buttonStyle.IsOptionChecked = pFTPConfigManager.Active
-                            _buttonStyle.RetryCount = pFTPConfigManager.FileLockTimeOut
-                            _buttonStyle.IsFeatureEnabled = pFTPConfigManager.UseRetries
-                            _buttonStyle.DelaySeconds = pFTPConfigManager.MaxRetries
-                            _buttonStyle.RetryInterval = pFTPConfigManager.RetryPeriod
-                            _buttonStyle.ParallelCount = pFTPConfigManager.RetryIntervalValue
-                            _buttonStyle.TimeoutSeconds = pFTPConfigManager.UploadDelay
-                            _buttonStyle.Title = UiStrings.PROPERTIES_HEADER
+                            _buttonStyle.MaxFileSize = CDec(pFTPConfigManager.MaxFileSize)
+                            _buttonStyle.Active = pFTPConfigManager.Active
+                            _buttonStyle.FileLockTimeout = pFTPConfigManager.FileLockTimeOut
+                            _buttonStyle.UseRetries = pFTPConfigManager.UseRetries
+                            _buttonStyle.MaxRetries = pFTPConfigManager.MaxRetries
+                            _buttonStyle.RetryPeriod = pFTPConfigManager.RetryPeriod
+                            _buttonStyle.RetryIntervalValue = pFTPConfigManager.RetryIntervalValue
+                            _buttonStyle.UploadDelay = pFTPConfigManager.UploadDelay
+                            _buttonStyle.Text = UiStrings.PROPERTIES_HEADER
                         Else
                             'If the existing FTP site config can't be loaded then don't process edit
                             Dim answer As MsgBoxResult = MsgBox( _
@@ -111,12 +111,12 @@ Partial Friend NotInheritable Class FtpSiteConfigForm
 
                     'Display the form and get the user's input
                     If showEditor Then
-                        _buttonStyle.ShowSettingsDialog()
-                        _buttonStyle.HideSettingsDialog()
+                        _buttonStyle.ShowDialog()
+                        _buttonStyle.Hide()
 
                         ' This flag stays set after the dialog closes. LoadSiteList reads it to
                         ' decide whether RefreshSiteDetails runs.
-                        _dirtyConfigShown = _buttonStyle.DialogAccepted
+                        _dirtyConfigShown = _buttonStyle.DirtyConfig
 
                         If _dirtyConfigShown Then
                             'Reload the list
@@ -137,7 +137,7 @@ Partial Friend NotInheritable Class FtpSiteConfigForm
 
                         End If
                     Else
-                        _buttonStyle.HideSettingsDialog()
+                        _buttonStyle.Hide()
                     End If
                 End If
             End If
@@ -164,7 +164,7 @@ Partial Friend NotInheritable Class FtpSiteConfigForm
                 Catch ex As XmlException
                     'Look for invalid XML content
                     Dim sBackupFile As String = _
-                        _configFilePath.ToLower.Replace(".xml", GVCFTPUtility13.FTPConfigManager.DateToString(Date.Now) & ".xml.bak")
+                        Path.Combine(Path.GetDirectoryName(_configFilePath), Path.GetFileName(_configFilePath).ToLower.Replace(".xml", GVCFTPUtility13.FTPConfigManager.DateToString(Date.Now) & ".xml.bak"))
 
                     'Backup the existing file
                     File.Copy(_configFilePath, _
@@ -217,7 +217,7 @@ Partial Friend NotInheritable Class FtpSiteConfigForm
                             If TypeOf siteTable.Rows(n)("SiteID") Is System.DBNull Then
                                 'Look for invalid XML content
                                 Dim sBackupFile As String = _
-                                    _configFilePath.ToLower.Replace(".xml", GVCFTPUtility13.FTPConfigManager.DateToString(Date.Now) & ".xml.bak")
+                                    Path.Combine(Path.GetDirectoryName(_configFilePath), Path.GetFileName(_configFilePath).ToLower.Replace(".xml", GVCFTPUtility13.FTPConfigManager.DateToString(Date.Now) & ".xml.bak"))
 
                                 'Backup the existing file
                                 File.Copy(_configFilePath, _
@@ -354,10 +354,10 @@ Partial Friend NotInheritable Class FtpSiteConfigForm
     Private Sub OnNewSiteClicked(ByVal sender As Object, ByVal e As System.EventArgs)
         Try
             'Create a new connection
-            _buttonStyle = New FtpSettingsPresenter
-            _buttonStyle.BackColor = _siteBackColor
-            _buttonStyle.ForeColor = _siteForeColor
-            _buttonStyle.Theme = _buttonTheme
+            _buttonStyle = New ConnectionPropertiesForm
+            _buttonStyle.ThemeBackcolor = _siteBackColor
+            _buttonStyle.ThemeHeaderBackcolor = _siteForeColor
+            _buttonStyle.ButtonThemeColor = _buttonTheme
             LoadSiteSettings(True, True)
         Catch ex As Exception
             Dim myMELTEDORException As New MELTEDORException.clsException

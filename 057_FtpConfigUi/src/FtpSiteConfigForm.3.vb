@@ -1,18 +1,13 @@
 Imports System.ServiceProcess
-Imports GVCFTPUtility13
+Imports Zalbevio.Remark.Transport
 
 Partial Friend NotInheritable Class FtpSiteConfigForm
     Inherits DevComponents.DotNetBar.Office2007Form
 
-    Private _currentButtonTheme As AltaLia.clsPublic.ButtonTheme
     Private _isInitialized As Boolean
 
     Friend WithEvents ContextTooltip As DevComponents.DotNetBar.SuperTooltip
     Friend WithEvents ServiceToggleButton As DevComponents.DotNetBar.ButtonX
-
-    Public Property BaseColor As Color
-    Public Property AccentColor As Color
-    Public Property ButtonTheme As AltaLia.clsPublic.ButtonTheme
 
 #Region "   Methods"
 
@@ -333,10 +328,10 @@ Partial Friend NotInheritable Class FtpSiteConfigForm
                         If Me.SiteListBox.SelectedIndex >= 0 Then
                             ' A new presenter is built on each Enter press, carrying the current
                             ' site colours and button theme, before the settings are loaded.
-                            Me._buttonStyle = New FtpSettingsPresenter
-                            Me._buttonStyle.BackColor = Me._siteBackColor
-                            Me._buttonStyle.ForeColor = Me._siteForeColor
-                            Me._buttonStyle.Theme = Me._currentButtonTheme
+                            Me._buttonStyle = New ConnectionPropertiesForm
+                            Me._buttonStyle.ThemeBackcolor = Me._siteBackColor
+                            Me._buttonStyle.ThemeHeaderBackcolor = Me._siteForeColor
+                            Me._buttonStyle.ButtonThemeColor = Me._buttonTheme
                             Me.LoadSiteSettings(True, False)
                         Else
                             Dim result As MsgBoxResult = MsgBox(UiStrings.NO_SITE_SELECTED_MSG, _

@@ -1,9 +1,7 @@
-Imports GVCFTPUtility13.XMLSettingsModule
-Imports GVCFTPUtility13
+Imports Zalbevio.Remark.Transport
 Imports System.Security.Cryptography
 Imports System.Text
 Imports System.Runtime.InteropServices
-Imports FtpConfigUi.ServiceControlNative
 
 Partial Friend NotInheritable Class FtpSiteConfigForm
     Inherits DevComponents.DotNetBar.Office2007Form
@@ -22,7 +20,7 @@ Partial Friend NotInheritable Class FtpSiteConfigForm
         Dim lockHandle As IntPtr
         Dim serviceHandle As IntPtr
         Try
-            scmHandle = OpenSCManager(Nothing, Nothing, ServiceManagerAccess.AllAccess)
+            scmHandle = OpenSCManager(Nothing, Nothing, ServiceControlManagerType.AllAccess)
             If Not scmHandle.Equals(CType(0, IntPtr)) Then
                 ' The service database stays locked from here until the Finally block, across the
                 ' right grant and the config change.
@@ -30,7 +28,7 @@ Partial Friend NotInheritable Class FtpSiteConfigForm
                 If Not lockHandle.Equals(CType(0, IntPtr)) Then
                     serviceHandle = OpenService(scmHandle.ToInt32, _
                                                 "Remark FTP Utility", _
-                                                ServiceAccessRights.AllAccess)
+                                                AccessType.AllAccess)
                     If Not serviceHandle.Equals(CType(0, IntPtr)) Then
                         ' This comparison is case-sensitive, so only the exact spelling
                         ' "LocalSystem" skips the right grant and the domain prefix.
@@ -56,7 +54,7 @@ Partial Friend NotInheritable Class FtpSiteConfigForm
                         End If
                         ' With the NoChange values and Nothing for the other parameters, only the
                         ' account and password are changed.
-                        Dim _ChangeConfigResults As Boolean = ChangeServiceConfigA(serviceHandle.ToInt32, _
+                        Dim _ChangeConfigResults As Boolean = ChangeServiceConfig(serviceHandle.ToInt32, _
                                                                                    ServiceType.NoChange, _
                                                                                    ServiceStartType.NoChange, _
                                                                                    ServiceErrorControl.NoChange, _
@@ -144,7 +142,7 @@ Partial Friend NotInheritable Class FtpSiteConfigForm
             Dim _accntNameType As Integer = 0
             '1.  Obtain the SID size
             _success = _
-                LsaPolicyNative.LookupAccountName(String.Empty, accountName, pSID, _sidSize, pDomainName, _domainSize, _accntNameType)
+                LSAFunctions.LookupAccountName(String.Empty, accountName, pSID, _sidSize, pDomainName, _domainSize, _accntNameType)
             ' The first lookup only reports the sizes needed in _sidSize and _domainSize. The
             ' buffers are sized from them before the second lookup fills them.
             pDomainName = New StringBuilder(_domainSize)
@@ -152,29 +150,29 @@ Partial Friend NotInheritable Class FtpSiteConfigForm
             pSID = Marshal.AllocHGlobal(_sidSize)
             '2.  Get the SID 
             _success = _
-                LsaPolicyNative.LookupAccountName(String.Empty, accountName, pSID, _sidSize, pDomainName, _domainSize, _accntNameType)
+                LSAFunctions.LookupAccountName(String.Empty, accountName, pSID, _sidSize, pDomainName, _domainSize, _accntNameType)
             If _success Then
                 _domainName = pDomainName.ToString()
                 'Open the policy on the local system.
                 Dim _openStatus As UInteger
                 Dim PolicyHandle As IntPtr
-                Dim systemName As New LsaPolicyNative.LsaUnicodeString
+                Dim systemName As New LSAFunctions.LSA_UNICODE_STRING
                 PolicyHandle = IntPtr.Zero
-                Dim objectAttributes As New LsaPolicyNative.LsaObjectAttributes
+                Dim objectAttributes As New LSAFunctions.LSA_OBJECT_ATTRIBUTES
                 objectAttributes.Length = 0
                 objectAttributes.RootDirectory = IntPtr.Zero
                 objectAttributes.Attributes = 0
                 objectAttributes.SecurityDescriptor = IntPtr.Zero
                 objectAttributes.SecurityQualityOfService = IntPtr.Zero
                 _openStatus = _
-                    LsaPolicyNative.LsaOpenPolicy(systemName, objectAttributes, 2064, PolicyHandle)
+                    LSAFunctions.LsaOpenPolicy(systemName, objectAttributes, 2064, PolicyHandle)
 
                 If _openStatus = 0 Then
                     'Create an array of lsaStringObjects
                     'rights to hold each of the rights the user wants to set.
 
-                    Dim userRights(1) As LsaPolicyNative.LsaUnicodeString
-                    userRights(0) = New LsaPolicyNative.LsaUnicodeString
+                    Dim userRights(1) As LSAFunctions.LSA_UNICODE_STRING
+                    userRights(0) = New LSAFunctions.LSA_UNICODE_STRING
 
                     'Add the right that the user wants
 
@@ -186,7 +184,7 @@ Partial Friend NotInheritable Class FtpSiteConfigForm
 
                     'Add the rights to the account.
                     Dim _addStatus As UInteger = _
-                        LsaPolicyNative.LsaAddAccountRights(PolicyHandle, pSID, userRights, 1)
+                        LSAFunctions.LsaAddAccountRights(PolicyHandle, pSID, userRights, 1)
                     ' A failed add is reported with its status code. The policy handle is still
                     ' closed below.
                     If _addStatus <> 0 Then
@@ -195,12 +193,12 @@ Partial Friend NotInheritable Class FtpSiteConfigForm
                             MsgBoxStyle.Exclamation, UiStrings.SERVICE_ERROR_HEADER)
                     End If
                     ' Cleanup
-                    LsaPolicyNative.LsaClose(PolicyHandle)
+                    LSAFunctions.LsaClose(PolicyHandle)
                 Else
                     MsgBox(UiStrings.COULD_NOT_OPEN_POLICY_SETTINGS, _
                         MsgBoxStyle.Exclamation, UiStrings.SERVICE_ERROR_HEADER)
                 End If
-                LsaPolicyNative.FreeSid(pSID)
+                LSAFunctions.FreeSid(pSID)
             Else
                 ' The error is taken before MsgBox, whose own calls could replace it.
                 _lastError = Marshal.GetLastWin32Error()
@@ -226,7 +224,7 @@ Partial Friend NotInheritable Class FtpSiteConfigForm
         Dim serviceHandle As IntPtr
         Dim scmHandle As IntPtr
         Dim _bytesReq As Integer
-        Dim _qscResults As ServiceConfigInfo
+        Dim _qscResults As uQueryServiceConfig
         Dim _currUsername As String = String.Empty
 
         Try
@@ -238,33 +236,33 @@ Partial Friend NotInheritable Class FtpSiteConfigForm
             ' returned and no message is shown.
             If Not (service Is Nothing) Then
                 '1. Open the Service Control Manager and Use it to get a handle of the service
-                scmHandle = OpenSCManager(Nothing, Nothing, ServiceManagerAccess.Connect)
+                scmHandle = OpenSCManager(Nothing, Nothing, ServiceControlManagerType.Connect)
                 If Not scmHandle.Equals(CType(0, IntPtr)) Then
                     'Query the service configuration to get the account it runs as
 
                     serviceHandle = OpenService(scmHandle.ToInt32, _
                                                 "Remark FTP Utility", _
-                                                ServiceAccessRights.QueryConfig)
+                                                AccessType.QueryConfig)
 
                     If Not serviceHandle.Equals(CType(0, IntPtr)) Then
                         'Fast way to get need bytes
                         Dim _success = _
-                            QueryServiceConfigW(serviceHandle, _
+                            QueryServiceConfig(serviceHandle, _
                                                 configBuffer, _
                                                 _bytesReq, _bytesReq)
                         If _success OrElse _
                            Marshal.GetLastWin32Error = 122 Then
                             configBuffer = Marshal.AllocHGlobal(_bytesReq)
                             _success = _
-                                QueryServiceConfigW(serviceHandle, _
+                                QueryServiceConfig(serviceHandle, _
                                                     configBuffer, _
                                                     _bytesReq, _bytesReq)
                             If _success Then
                                 _qscResults = CType(Marshal.PtrToStructure(configBuffer, _
-                                                     GetType(ServiceConfigInfo)), ServiceConfigInfo)
+                                                     GetType(uQueryServiceConfig)), uQueryServiceConfig)
                                 ' StartName is copied to a managed string here, before the Finally
                                 ' block frees configBuffer.
-                                _currUsername = _qscResults.StartName
+                                _currUsername = _qscResults.lpServiceStartName
                             Else
                                 MsgBox(UiStrings.QUERY_SERVICE_CONFIG_FAILED_PREFIX & vbCrLf & vbCrLf & _
                                        New System.ComponentModel.Win32Exception(Marshal.GetLastWin32Error).Message & vbCrLf & vbCrLf & _
@@ -327,7 +325,7 @@ Partial Friend NotInheritable Class FtpSiteConfigForm
                     '1. Open the SC Manager
                     scmHandle = _
                         OpenSCManager(Nothing, Nothing, _
-                                      ServiceManagerAccess.AllAccess)
+                                      ServiceControlManagerType.AllAccess)
                     '2. If Success then lock the database
                     If Not scmHandle.Equals(CType(0, IntPtr)) Then
                         ' The lock is held only while the startup type is changed and is released
@@ -338,14 +336,14 @@ Partial Friend NotInheritable Class FtpSiteConfigForm
                         If Not lockHandle.Equals(CType(0, IntPtr)) Then
                             serviceHandle = OpenService(scmHandle.ToInt32, _
                                                         "Remark FTP Utility", _
-                                                        ServiceAccessRights.AllAccess)
+                                                        AccessType.AllAccess)
 
                             '4. If success then change the service config using serviceHandle
                             If Not serviceHandle.Equals(CType(0, IntPtr)) Then
                                 ' Account and password are passed as Nothing, so the startup type
                                 ' is the only setting changed.
                                 Dim _ChangeConfigResults As Boolean = _
-                                    ChangeServiceConfigA(serviceHandle.ToInt32, _
+                                    ChangeServiceConfig(serviceHandle.ToInt32, _
                                                          ServiceType.NoChange, _
                                                          CType(startupType, ServiceStartType), _
                                                          ServiceErrorControl.NoChange, _

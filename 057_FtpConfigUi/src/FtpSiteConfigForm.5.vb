@@ -18,7 +18,7 @@ Partial Friend NotInheritable Class FtpSiteConfigForm
         Try
             ' Cancels the tip when GetSelectedSiteId returns a negative value or while the context
             ' menu is open, so tip and menu never show together.
-            eventArgs.Cancel = Not ((GetSelectedSiteId() >= 0) AndAlso (Not ListContextMenu.Visible))
+            eventArgs.Cancel = Not ((GetSelectedSiteId(SiteListBox) >= 0) AndAlso (Not ListContextMenu.Visible))
             If Not eventArgs.Cancel Then
                 ' Places the tip 15 px right of and 10 px below the pointer, e.g. cursor (200,
                 ' 300) gives (215, 310).
@@ -36,7 +36,7 @@ Partial Friend NotInheritable Class FtpSiteConfigForm
         Try
             ' The combo lists the StartupOption enum; ApplySelectedOption later converts each
             ' chosen item's Tag to Integer.
-            FtpSettingsForm.PopulateEnumCombo(GetType(GVCFTPUtility13.FTPConfigManager.StartupOption), StartupComboBox)
+            frmConnectionProperties.PopulateEnumCombo(GetType(GVCFTPUtility13.FTPConfigManager.StartupOption), StartupComboBox)
         Catch ex As Exception
             ' Failures are shown in the shared exception dialog instead of being raised to the
             ' caller.

@@ -30,7 +30,7 @@ Partial Friend NotInheritable Class FtpSiteConfigForm
     ''' site is pending.
     ''' </summary>
     Private _pendingSiteId As String
-    Private _buttonStyle As FtpSettingsPresenter
+    Private _buttonStyle As ConnectionPropertiesForm
     ''' <summary>
     ''' Set to True when the dirty-config message is shown during form load.
     ''' </summary>
@@ -217,11 +217,11 @@ Partial Friend NotInheritable Class FtpSiteConfigForm
             ' "AppName.resUIMessages".
             resAssemblyStr = resAssemblyStr.Substring(0, resAssemblyStr.IndexOf(","c)) & "."
             Dim resourceMessages As New System.Resources.ResourceManager(resAssemblyStr & "resUIMessages", System.Reflection.Assembly.GetExecutingAssembly())
-            ' The enum value's name, upper-cased and passed through FtpSettingsForm.DEC, is the
+            ' The enum value's name, upper-cased and passed through frmConnectionProperties.SpaceCamelCase, is the
             ' key into resUIMessages, and the looked-up text goes through DEC again before it is
             ' matched. FindStringExact returns -1 when no combo entry matches exactly, which
             ' leaves the startup dropdown with no selection.
-            Dim startOptionValue As String = FtpSettingsForm.DEC(resourceMessages.GetString(FtpSettingsForm.DEC(CType(startOption, GVCFTPUtility13.FTPConfigManager.StartupOption).ToString().ToUpper)))
+            Dim startOptionValue As String = frmConnectionProperties.SpaceCamelCase(resourceMessages.GetString(frmConnectionProperties.SpaceCamelCase(CType(startOption, GVCFTPUtility13.FTPConfigManager.StartupOption).ToString().ToUpper)))
             Me.StartupComboBox.SelectedIndex = Me.StartupComboBox.FindStringExact(startOptionValue)
 
             'disable change service option button - has no current option
@@ -319,10 +319,10 @@ Partial Friend NotInheritable Class FtpSiteConfigForm
         Try
             ' The presenter is rebuilt on every call, so changes to BaseColor, AccentColor and
             ' ButtonTheme take effect the next time this handler runs.
-            Me._buttonStyle = New FtpSettingsPresenter
-            Me._buttonStyle.BackColor = Me._siteBackColor
-            Me._buttonStyle.ForeColor = Me._siteForeColor
-            Me._buttonStyle.Theme = Me._buttonTheme
+            Me._buttonStyle = New ConnectionPropertiesForm
+            Me._buttonStyle.ThemeBackcolor = Me._siteBackColor
+            Me._buttonStyle.ThemeHeaderBackcolor = Me._siteForeColor
+            Me._buttonStyle.ButtonThemeColor = Me._buttonTheme
 
             ' If we have any items, we can check if one was clicked.
             ' Just double clicking on point outside of the range of items won't activate editing.

@@ -223,10 +223,12 @@ Module ServiceControlManagerAPI
     ' Establishes a connection to the service control manager (SCM) on the
     ' specified computer and opens the specified SCM database. This function
     ' must be called before any other service function calls.
-    Friend Declare Auto Function OpenSCManager Lib "advapi32.dll" ( _
+    ' A DllImport, not a Declare: Mono cannot marshal a Nothing string through a Declare.
+    <DllImport("advapi32.dll", CharSet:=CharSet.Auto, SetLastError:=True)> Friend Function OpenSCManager( _
         ByVal sMachineName As String, _
         ByVal sDatabaseName As String, _
         ByVal eDesiredAccess As ServiceControlManagerType) As Integer
+    End Function
 
 
     ' LockServiceDatabase
@@ -252,8 +254,7 @@ Module ServiceControlManagerAPI
                      As Integer
 
     ' ChangeServiceConfig
-    Friend Declare Ansi Function ChangeServiceConfig Lib "advapi32.dll" Alias _
-                    "ChangeServiceConfigA" ( _
+    <DllImport("advapi32.dll", EntryPoint:="ChangeServiceConfigA", CharSet:=CharSet.Ansi, SetLastError:=True)> Friend Function ChangeServiceConfig( _
                      ByVal iServiceHandle As Integer, _
                      ByVal eServiceType As ServiceType, _
                      ByVal eStartType As ServiceStartType, _
@@ -266,6 +267,7 @@ Module ServiceControlManagerAPI
                      ByVal sPassword As String, _
                      ByVal sDisplayName As String) _
                      As Boolean
+    End Function
     ' CloseServiceHandle
     'Closes a handle to the specified service control manager or service.
     'Call this function when you are finished using the service control manager

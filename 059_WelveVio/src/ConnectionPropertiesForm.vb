@@ -382,9 +382,9 @@ Friend Class ConnectionPropertiesForm
                 oPropertiesForm.txtUsername.Text = String.Empty
                 oPropertiesForm.txtPassword.Text = String.Empty
 
-                oPropertiesForm.cboTransferType.SelectedIndex = oPropertiesForm.cboTransferType.FindStringExact(frmConnectionProperties.SpaceCamelCase(rm.GetString(FTPConfigManager.TransType.Passive.ToString.ToUpper)))
+                oPropertiesForm.cboTransferType.SelectedIndex = oPropertiesForm.cboTransferType.FindStringExact(frmConnectionProperties.SpaceCamelCase(rm.GetString(FTPConfigManager.TransType.Binary.ToString.ToUpper)))
                 oPropertiesForm.txtTargetDirectory.Text = String.Empty
-                oPropertiesForm.cboFileExistsAction.SelectedIndex = oPropertiesForm.cboFileExistsAction.FindStringExact(frmConnectionProperties.SpaceCamelCase(rm.GetString(FTPConfigManager.FileExistsAct.Rename.ToString.ToUpper)))
+                oPropertiesForm.cboFileExistsAction.SelectedIndex = oPropertiesForm.cboFileExistsAction.FindStringExact(frmConnectionProperties.SpaceCamelCase(rm.GetString(FTPConfigManager.FileExistsAct.Overwrite.ToString.ToUpper)))
                 oPropertiesForm.txtFileFilter.Text = "*.*"
                 oPropertiesForm.txtSourceDirectory.Text = String.Empty
                 ' This value is replaced by the size-limit block below in every case.

@@ -16,7 +16,7 @@ Imports System.Runtime.InteropServices
 #Region "Private Variables"
     Private oFont As Drawing.Font
     Private oStdFont As stdole.StdFont
-    Private oFTPConfigForm As frmFTPUtilityConfig
+    Private oFTPConfigForm As FtpSiteConfigForm
     Private bAuthenticated As Boolean
     Private sAuthenticationStatus As String
     Private sHeaderText As String
@@ -151,11 +151,11 @@ Imports System.Runtime.InteropServices
             ' Without a successful Authenticate call, this returns without showing anything or
             ' reporting why.
             If bAuthenticated Then
-                oFTPConfigForm = New frmFTPUtilityConfig
+                oFTPConfigForm = New FtpSiteConfigForm
                 InheritTheme(oFTPConfigForm, oThemeBackcolor, oThemeHeaderBackcolor, oButtonTheme)
-                oFTPConfigForm.ThemeBackcolor = oThemeBackcolor
-                oFTPConfigForm.ThemeHeaderBackcolor = oThemeHeaderBackcolor
-                oFTPConfigForm.ButtonThemeColor = oButtonTheme
+                oFTPConfigForm.BaseColor = oThemeBackcolor
+                oFTPConfigForm.AccentColor = oThemeHeaderBackcolor
+                oFTPConfigForm.ButtonTheme = oButtonTheme
 
                 If oFont IsNot Nothing Then
                     oFTPConfigForm.Font = oFont
@@ -163,16 +163,16 @@ Imports System.Runtime.InteropServices
                     ' The header font is the caller's family, bold, 1.25 points larger; for
                     ' example, 8.25 becomes 9.5.
                     Dim oNewFont As New Drawing.Font(oFamily, oFont.Size + 1.25F, FontStyle.Bold)
-                    oFTPConfigForm.HeaderLabelFont = oNewFont
+                    oFTPConfigForm.TitleFont = oNewFont
                     oNewFont = New Drawing.Font(oFamily, oFont.Size, FontStyle.Italic)
-                    oFTPConfigForm.DirtyConfigLabelFont = oNewFont
-                    oFTPConfigForm.StatusBarFont = oFont
+                    oFTPConfigForm.MessageFont = oNewFont
+                    oFTPConfigForm.StatusFont = oFont
                 End If
 
                 ' An empty or unset header text leaves the form's own caption and header label
                 ' unchanged.
                 If Not String.IsNullOrEmpty(sHeaderText) Then
-                    oFTPConfigForm.lblHeader.Text = sHeaderText
+                    oFTPConfigForm.TitleLabel.Text = sHeaderText
                     oFTPConfigForm.Text = sHeaderText
                 End If
                 oFTPConfigForm.ShowDialog()

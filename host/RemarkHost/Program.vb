@@ -36,6 +36,8 @@ Module Program
         ExcelReportCommands.Register()
         ScannerCommands.Register()
         LicensingCommands.Register()
+        SendCommands.Register()
+        FtpUtilityCommands.Register()
 
         Dim rest As New List(Of String)(args)
         While rest.Count >= 2 AndAlso rest(0).StartsWith("--")

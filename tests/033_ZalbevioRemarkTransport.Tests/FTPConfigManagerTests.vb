@@ -1,0 +1,108 @@
+Imports System.Net.Sockets
+
+''' <summary>
+''' 033: the settings file FTPConfigManager writes is the one FTPController reads, and an upload
+''' goes to a local FTP server (Debian's python3-pyftpdlib on 127.0.0.1, started here).
+''' </summary>
+Public Class FTPConfigManagerTests
+    Implements IDisposable
+
+    Private ReadOnly _dir As String = Path.Combine(Path.GetTempPath(), "ftpcfg-" & Guid.NewGuid().ToString("N"))
+    Private _server As Process
+
+    Public Sub New()
+        Directory.CreateDirectory(Path.Combine(_dir, "root"))
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        If _server IsNot Nothing AndAlso Not _server.HasExited Then _server.Kill()
+        Directory.Delete(_dir, True)
+    End Sub
+
+    ''' <summary>Starts pyftpdlib with a user "tester"/"secret" writing to root; returns its port.</summary>
+    Private Function StartServer() As Integer
+        Dim listener As New TcpListener(Net.IPAddress.Loopback, 0)
+        listener.Start()
+        Dim port As Integer = CType(listener.LocalEndpoint, Net.IPEndPoint).Port
+        listener.Stop()
+        Dim script As String = "from pyftpdlib.authorizers import DummyAuthorizer" & vbLf &
+            "from pyftpdlib.handlers import FTPHandler" & vbLf & "from pyftpdlib.servers import FTPServer" & vbLf &
+            "a=DummyAuthorizer(); a.add_user('tester','secret',r'" & Path.Combine(_dir, "root") & "',perm='elradfmw')" & vbLf &
+            "h=FTPHandler; h.authorizer=a; FTPServer(('127.0.0.1'," & port & "),h).serve_forever()"
+        _server = Process.Start(New ProcessStartInfo("/usr/bin/python3", "-c """ & script.Replace("""", "\""") & """") With {.UseShellExecute = False})
+        For i As Integer = 1 To 50
+            Try
+                Using c As New TcpClient("127.0.0.1", port)
+                    Return port
+                End Using
+            Catch
+                Threading.Thread.Sleep(100)
+            End Try
+        Next
+        Throw New Exception("FTP server did not start")
+    End Function
+
+    Private Function WriteSite(ByVal server As String, ByVal action As FTPConfigManager.FileExistsAct) As String
+        Dim file As String = Path.Combine(_dir, "FTPUtilityConfig.xml")
+        Dim manager As New FTPConfigManager With {.ServerAddress = server, .Username = "tester", .Password = "secret",
+            .FileExistsAction = action, .FileLockTimeOut = 5, .Description = "Local"}
+        Assert.True(manager.CreateBlankXMLFile(file, "Config", True))
+        Assert.True(manager.UpdateConfigFlag(file, "ThrowErrors", True))
+        Assert.True(manager.CreateNewSite(file), manager.ErrorMessage)
+        Return manager.SiteID
+    End Function
+
+    <Fact>
+    Public Sub SiteIsReadBackWithDecryptedCredentials()
+        Dim siteId As String = WriteSite("127.0.0.1:2121", FTPConfigManager.FileExistsAct.DoNotUpload)
+        Dim file As String = Path.Combine(_dir, "FTPUtilityConfig.xml")
+        Dim text As String = IO.File.ReadAllText(file)
+        Assert.DoesNotContain("secret", text)
+        Assert.Contains("EncryptedData", text)
+
+        Dim read As New FTPConfigManager(file, siteId)
+        Assert.True(read.ConfigOK, read.ErrorMessage)
+        Assert.Equal("tester", read.Username)
+        Assert.Equal("secret", read.Password)
+        Assert.Equal("127.0.0.1:2121", read.ServerAddress)
+        Assert.Equal(FTPConfigManager.FileExistsAct.DoNotUpload, read.FileExistsAction)
+        Assert.True(read.ThrowErrors)
+
+        Assert.False(New FTPConfigManager(file, "no-such-site").ConfigOK)
+        Assert.True(read.DeleteSite(file, siteId))
+        Assert.False(New FTPConfigManager(file, siteId).ConfigOK)
+    End Sub
+
+    <Fact>
+    Public Sub UploadGoesToServerAndExistingFileFollowsAction()
+        Dim port As Integer = StartServer()
+        Dim siteId As String = WriteSite("127.0.0.1:" & port, FTPConfigManager.FileExistsAct.DoNotUpload)
+        Dim local As String = Path.Combine(_dir, "report.txt")
+        IO.File.WriteAllText(local, "first")
+
+        Dim controller As New FTPController()
+        controller.ReadConfigFile(Path.Combine(_dir, "FTPUtilityConfig.xml"), siteId)
+        Assert.True(controller.ConfigOK)
+        controller.UploadFile(local, True)
+        Assert.True(controller.TransferOK)
+        Assert.Equal("first", IO.File.ReadAllText(Path.Combine(_dir, "root", "report.txt")))
+
+        ' DoNotUpload: the copy on the server stays, and the skip counts as done.
+        IO.File.WriteAllText(local, "second")
+        controller.UploadFile(local, True)
+        Assert.True(controller.TransferOK)
+        Assert.Equal("first", IO.File.ReadAllText(Path.Combine(_dir, "root", "report.txt")))
+    End Sub
+
+    <Fact>
+    Public Sub UnreachableServerIsReported()
+        Dim siteId As String = WriteSite("127.0.0.1:1", FTPConfigManager.FileExistsAct.Overwrite)
+        Dim controller As New FTPController()
+        controller.ReadConfigFile(Path.Combine(_dir, "FTPUtilityConfig.xml"), siteId)
+        ' The site's ThrowErrors flag is on, so the failure comes back as an exception.
+        Dim ex As Exception = Assert.ThrowsAny(Of Exception)(Sub() controller.TestConnection(False))
+        Assert.Contains("Test connection error", ex.Message)
+        Assert.False(controller.ConnectivityOK)
+    End Sub
+
+End Class

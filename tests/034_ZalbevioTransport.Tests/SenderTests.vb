@@ -1,0 +1,151 @@
+Imports System.Net.Sockets
+Imports System.Reflection
+
+''' <summary>
+''' 034: a saved send configuration is executed against a local SMTP server (Debian's python3-aiosmtpd)
+''' and a local FTP server (python3-pyftpdlib), both started here on 127.0.0.1. Each test begins behind
+''' the licence check: it sets the state a passed Sender.Authenticate and TDes.Authenticate leave.
+''' </summary>
+Public Class SenderTests
+    Implements IDisposable
+
+    Private ReadOnly _dir As String = Path.Combine(Path.GetTempPath(), "send-" & Guid.NewGuid().ToString("N"))
+    Private ReadOnly _servers As New List(Of Process)
+
+    Public Sub New()
+        Directory.CreateDirectory(Path.Combine(_dir, "ftproot"))
+        Directory.CreateDirectory(Path.Combine(_dir, "files"))
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        For Each p As Process In _servers
+            If Not p.HasExited Then p.Kill()
+        Next
+        Directory.Delete(_dir, True)
+    End Sub
+
+    Private Shared Function FreePort() As Integer
+        Dim listener As New TcpListener(Net.IPAddress.Loopback, 0)
+        listener.Start()
+        Dim port As Integer = CType(listener.LocalEndpoint, Net.IPEndPoint).Port
+        listener.Stop()
+        Return port
+    End Function
+
+    ''' <summary>Runs python3 with the arguments and waits until the port answers.</summary>
+    Private Function StartServer(ByVal arguments As String, ByVal port As Integer) As Integer
+        _servers.Add(Process.Start(New ProcessStartInfo("/usr/bin/python3", arguments) With {.UseShellExecute = False}))
+        For i As Integer = 1 To 50
+            Try
+                Using c As New TcpClient("127.0.0.1", port)
+                    Return port
+                End Using
+            Catch
+                Threading.Thread.Sleep(100)
+            End Try
+        Next
+        Throw New Exception("Server did not start: " & arguments)
+    End Function
+
+    ''' <summary>aiosmtpd keeps every message it receives in the maildir "mail".</summary>
+    Private Function StartSmtp() As Integer
+        Dim port As Integer = FreePort()
+        Return StartServer("-m aiosmtpd -n -l 127.0.0.1:" & port & " -c aiosmtpd.handlers.Mailbox " & Path.Combine(_dir, "mail"), port)
+    End Function
+
+    Private Function StartFtp() As Integer
+        Dim port As Integer = FreePort()
+        Dim script As String = "from pyftpdlib.authorizers import DummyAuthorizer;from pyftpdlib.handlers import FTPHandler;" &
+            "from pyftpdlib.servers import FTPServer;a=DummyAuthorizer();a.add_user('tester','secret',r'" & Path.Combine(_dir, "ftproot") &
+            "',perm='elradfmw');h=FTPHandler;h.authorizer=a;FTPServer(('127.0.0.1'," & port & "),h).serve_forever()"
+        Return StartServer("-c """ & script & """", port)
+    End Function
+
+    ''' <summary>A Sender past its licence check, as Authenticate leaves it when the licence library accepts.</summary>
+    Private Shared Function AuthenticatedSender() As Sender
+        Dim oSender As New Sender With {.DisplayErrors = False}
+        GetType(Sender).GetField("_Authenticated", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(oSender, True)
+        Dim oTDes As Object = GetType(Sender).Assembly.GetType("Zalbevio.Transport.modUtils").
+            GetMethod("GetTDes", BindingFlags.NonPublic Or BindingFlags.Static).Invoke(Nothing, Nothing)
+        oTDes.GetType().GetField("_Authenticated", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(oTDes, True)
+        Return oSender
+    End Function
+
+    Private Function WriteConfig(ByVal smtpPort As Integer, ByVal ftpPort As Integer, ByVal deleteLocal As Boolean) As String
+        Dim a As String = Path.Combine(_dir, "files", "scores.csv")
+        Dim b As String = Path.Combine(_dir, "files", "names.csv")
+        File.WriteAllText(a, "id,score" & vbLf & "1,17" & vbLf)
+        File.WriteAllText(b, "id,name" & vbLf & "1,Ann" & vbLf)
+        Dim config As New XElement("SendConfig",
+            New XElement("SendFiles", New XAttribute("ZipCompress", True), New XAttribute("SingleZipFile", True),
+                New XAttribute("SingleZipFileName", "results"), New XAttribute("ZipEncrypt", True),
+                New XAttribute("ZipPassword", "pa55word"), New XAttribute("DeleteLocalFiles", deleteLocal),
+                New XElement("SendFile", a), New XElement("SendFile", b)),
+            New XElement("EmailSettings", New XAttribute("Active", True),
+                New XElement("EmailToList", "teacher@example.org"), New XElement("EmailFrom", "remark@example.org"),
+                New XElement("EmailSubject", "Scores"), New XElement("EmailBody", "{\rtf1\ansi Scores attached.\par}"),
+                New XElement("SMTPSettings", New XAttribute("Server", "127.0.0.1"), New XAttribute("Port", smtpPort),
+                    New XAttribute("SSL", False), New XAttribute("UseDefaultCredentials", False), New XAttribute("ThrottleRate", 0))),
+            New XElement("FTPSettings", New XAttribute("Active", True), New XAttribute("ServerAddress", "127.0.0.1:" & ftpPort),
+                New XAttribute("TargetDirectory", ""), New XAttribute("UserName", "tester"), New XAttribute("Password", "secret"),
+                New XAttribute("TransferType", 0), New XAttribute("FileExists", 0), New XAttribute("FileLockTimeout", 5)))
+        Dim sFile As String = Path.Combine(_dir, "send.xml")
+        config.Save(sFile)
+        Return sFile
+    End Function
+
+    <Fact>
+    Public Sub ExecuteZipsMailsAndUploadsThenDeletes()
+        Dim smtpPort As Integer = StartSmtp()
+        Dim ftpPort As Integer = StartFtp()
+        Dim oSender As Sender = AuthenticatedSender()
+
+        Assert.True(oSender.LoadConfig(WriteConfig(smtpPort, ftpPort, True)))
+        Assert.True(oSender.Execute(False))
+
+        Dim uploaded As String = Path.Combine(_dir, "ftproot", "results.zip")
+        Assert.True(File.Exists(uploaded))
+        Using zip As Ionic.Zip.ZipFile = Ionic.Zip.ZipFile.Read(uploaded)
+            Assert.Equal(2, zip.Count)
+            Dim entry As Ionic.Zip.ZipEntry = zip.First(Function(e) e.FileName.EndsWith("scores.csv"))
+            Assert.True(entry.UsesEncryption)
+            Assert.ThrowsAny(Of Exception)(Sub() entry.Extract(New MemoryStream()))
+            Using ms As New MemoryStream()
+                entry.ExtractWithPassword(ms, "pa55word")
+                Assert.Contains("1,17", Text.Encoding.ASCII.GetString(ms.ToArray()))
+            End Using
+        End Using
+
+        Dim mails As String() = Directory.GetFiles(Path.Combine(_dir, "mail", "new"))
+        Assert.Single(mails)
+        Dim mail As String = File.ReadAllText(mails(0))
+        Assert.Contains("Subject: Scores", mail)
+        Assert.Contains("teacher@example.org", mail)
+        Assert.Contains("results.zip", mail)
+
+        Assert.False(File.Exists(Path.Combine(_dir, "files", "scores.csv")))
+    End Sub
+
+    <Fact>
+    Public Sub FailedSendKeepsLocalFiles()
+        ' Nothing listens on these ports: the email and the upload fail, and the files stay.
+        Dim oSender As Sender = AuthenticatedSender()
+        Assert.True(oSender.LoadConfig(WriteConfig(FreePort(), FreePort(), True)))
+        Assert.False(oSender.Execute(False))
+        Assert.True(File.Exists(Path.Combine(_dir, "files", "scores.csv")))
+    End Sub
+
+    <Fact>
+    Public Sub NotAuthenticatedSendsNothing()
+        Dim smtpPort As Integer = StartSmtp()
+        Dim oSender As New Sender With {.DisplayErrors = False}
+        Assert.False(oSender.Authenticate("serial", "code"))
+        Dim message As New EmailMessage()
+        message.ToList.Add(New EmailAddress("teacher@example.org"))
+        oSender.SMTPSettings.Server = "127.0.0.1"
+        oSender.SMTPSettings.Port = smtpPort
+        Assert.False(oSender.SendEmail(message))
+        Assert.False(Directory.Exists(Path.Combine(_dir, "mail", "new")) AndAlso Directory.GetFiles(Path.Combine(_dir, "mail", "new")).Length > 0)
+    End Sub
+
+End Class
