@@ -239,6 +239,12 @@ Public Class Answers
     Public Function CodesAsString(Optional ByVal delimiter As String = vbTab, Optional ByVal includeParens As Boolean = False) As String
         Return _Base.CodesAsString(delimiter, includeParens)
     End Function
+    Public Function HighCode(Optional ByRef codeIndex As Integer = 0) As Double
+        Return _Base.HighCode(codeIndex)
+    End Function
+    Public Function LowCode(Optional ByRef codeIndex As Integer = 0) As Double
+        Return _Base.LowCode(codeIndex)
+    End Function
     Public Function Copy() As Answers
         Return New Answers(_Base.Copy)
     End Function

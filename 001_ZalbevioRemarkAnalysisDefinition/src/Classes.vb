@@ -52,7 +52,7 @@ Public Class CorrectAnswers
         End Get
     End Property
 
-    Public Property Item(ByVal id As Object) As CorrectAnswer
+    Default Public Property Item(ByVal id As Object) As CorrectAnswer
         Get
             ' Each read returns a new wrapper around the stored entry. Two reads of the same
             ' id are therefore never the same object by reference on the client side.

@@ -84,7 +84,7 @@ Public Class Versions
     ''' </summary>
     ''' <param name="id">Version ID</param>
     ''' <returns>Version specified by the given ID.  If not found, a System.KeyNotFoundException is thrown.</returns>
-    Property Item(id As Object) As [Version]
+    Default Property Item(id As Object) As [Version]
         Get
             ' Each read wraps the element in a new Version object, so two reads of the same id are
             ' never the same object under Is. Edits made through the returned wrapper reach

@@ -80,7 +80,7 @@ Partial Public Class Excel36
             Throw New Exception(My.Resources.ExceptionNotInitialized)
         End If
 
-        Return oRDD.ReportType = Key.RQSReportType.rqsTest OrElse oRDD.ReportType = Key.RQSReportType.rqsAdvancedTest
+        Return oRDD.ReportType = Key.RQSReportType.Grade OrElse oRDD.ReportType = Key.RQSReportType.GenericGrade
     End Function
 
     Private Function IsAnswerCorrect(ByVal oQuestion As Question, ByVal sAnswer As String) As Boolean

@@ -1,5 +1,4 @@
 Imports System.Runtime.InteropServices
-Imports AnswerKeyInterop107
 
 Partial Public Class Excel36
 

@@ -1,10 +1,5 @@
-Imports Zalbevio.Framework107.excel.interop
-Imports ExcelCodeHelper
-Imports Microsoft.Office.Interop
 
 Imports Syncfusion.XlsIO
-Imports Syncfusion.Drawing
-Imports AnswerKeyInterop107
 
 Imports System.Reflection
 

@@ -2,12 +2,10 @@
 
 Imports System.IO
 Imports System.Runtime.InteropServices
-Imports AnswerKeyInterop107
 Imports Syncfusion.XlsIO
 Imports Scripting
 Imports System.Threading
 Imports System.Globalization
-Imports Zalbevio.Remark.Analysis.Definition.Enums
 Imports System.Reflection
 Imports Zalbevio.Remark.Analysis.Definition.Interop
 
@@ -363,7 +361,7 @@ Partial Public Class Excel36
             ' versions differ only by leaving out StudentResponse. Objetivo is not offered for
             ' any form type.
             If IsTest() Then
-                If oRDD.Versions.VersionType = Key.RQSVersionType.rqsCOMPOSITE Then
+                If oRDD.Versions.VersionType = Key.RQSVersionType.Advanced Then
                     Return ReportType.StudentStats Or ReportType.ClassFrequency Or ReportType.TestStatistics Or
                            ReportType.CondensedTest Or ReportType.LearningObjectives Or ReportType.StudentAchievement Or
                            ReportType.DetailedItemAnalysisGrade Or ReportType.ItemAnalysisGraph Or ReportType.CondensedItemAnalysis Or
@@ -501,7 +499,7 @@ Partial Public Class Excel36
                 ' The All expansion for tests includes StudentResponse for every version type,
                 ' so this check is what keeps a composite version from getting a Student
                 ' Response sheet. It also blocks it when the caller asks for it explicitly.
-                If eReportTypes.HasFlag(ReportType.StudentResponse) AndAlso oRDD.Versions.VersionType <> Key.RQSVersionType.rqsCOMPOSITE Then
+                If eReportTypes.HasFlag(ReportType.StudentResponse) AndAlso oRDD.Versions.VersionType <> Key.RQSVersionType.Advanced Then
                     oSheet = oWorkbook.Worksheets.Create()
                     If Not ExportStudentResponse(oSheet) Then oWorkbook.Worksheets.Remove(oWorkbook.Worksheets.Count - 1)
                 End If

@@ -38,6 +38,7 @@ Module Program
         LicensingCommands.Register()
         SendCommands.Register()
         FtpUtilityCommands.Register()
+        Excel36Commands.Register()
 
         Dim rest As New List(Of String)(args)
         While rest.Count >= 2 AndAlso rest(0).StartsWith("--")
