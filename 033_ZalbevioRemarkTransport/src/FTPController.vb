@@ -537,7 +537,7 @@ Public Class FTPController
                                                     ftpResponse = ftpRequest.GetResponse()
                                                     eStatusCode = ftpResponse.StatusCode
 
-                                                    If (eStatusCode = FtpStatusCode.ClosingData OrElse eStatusCode = FtpStatusCode.OpeningData) Then
+                                                    If (eStatusCode = FtpStatusCode.ClosingData OrElse eStatusCode = FtpStatusCode.OpeningData OrElse eStatusCode = FtpStatusCode.DataAlreadyOpen) Then
                                                         'do not upload - close the response
                                                         iProceed = False
                                                         bTransferOK = True

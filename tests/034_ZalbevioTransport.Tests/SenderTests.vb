@@ -136,6 +136,29 @@ Public Class SenderTests
     End Sub
 
     <Fact>
+    Public Sub MergeFieldFillsTemplateAndParsesBack()
+        ' The template editor without its modal loop: the merge-field handler ShowEmailTemplates wires
+        ' to each field button, then the editor's Save, then ParseEmailTemplate.
+        Using oForm As New frmEmailTemplates With {.EmailTemplateDirectory = _dir, .DialogMode = frmEmailTemplates.DialogModes.Create}
+            oForm.Show()
+            Dim rte As Zalbevio.Remark.Editors.RichText.RichTextEditor = oForm.Controls.Find("rteBody", True)(0)
+            rte.RichTextBox.Text = "Dear "
+            rte.RichTextBox.SelectionStart = 5
+            GetType(frmEmailTemplates).GetMethod("cmdInsertMergeField", BindingFlags.NonPublic Or BindingFlags.Instance).
+                Invoke(oForm, {New DevComponents.DotNetBar.ButtonItem("FirstName", "FirstName"), EventArgs.Empty})
+            oForm.Controls.Find("txtName", True)(0).Text = "Welcome"
+            oForm.Controls.Find("txtSubject", True)(0).Text = "Your scores"
+            CType(oForm.Controls.Find("cmdUpdate", True)(0), Button).PerformClick()
+        End Using
+
+        Dim sBody As String = Nothing, sSubject As String = Nothing
+        Assert.True(AuthenticatedSender().ParseEmailTemplate(Path.Combine(_dir, "Welcome.xml"), sBody, sSubject))
+        Assert.Equal("Your scores", sSubject)
+        Dim rtb As New RichTextBox With {.Rtf = sBody}
+        Assert.Equal("Dear [+FirstName+]", rtb.Text.TrimEnd())
+    End Sub
+
+    <Fact>
     Public Sub NotAuthenticatedSendsNothing()
         Dim smtpPort As Integer = StartSmtp()
         Dim oSender As New Sender With {.DisplayErrors = False}
