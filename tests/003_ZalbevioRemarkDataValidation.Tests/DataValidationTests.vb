@@ -1,4 +1,3 @@
-Imports System.Reflection
 Imports System.Windows.Forms
 Imports Zalbevio.Remark.Data.Validation.Persistence
 
@@ -7,26 +6,12 @@ Imports Zalbevio.Remark.Data.Validation.Persistence
 ''' window. Both begin behind the template's licence check.
 ''' </summary>
 Public Class DataValidationTests
-    Implements IDisposable
-
-    Private ReadOnly _Folder As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString())
-
-    Public Sub New()
-        Directory.CreateDirectory(_Folder)
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        Try
-            Directory.Delete(_Folder, True)
-        Catch
-        End Try
-    End Sub
+    Inherits TempFolderTest
 
     ' A template of one OMR field with questions of choices A to C, in the state a passed
     ' Template.Authenticate leaves, set from the test.
     Private Shared Function MakeTemplate(ParamArray names As String()) As Template
-        Dim t As New Template()
-        GetType(Template).GetField("_Authenticated", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(t, True)
+        Dim t As Template = AuthenticatedTemplate()
         Dim p As New Page()
         t.Pages.Add(p)
         Dim f As New OMRField() With {.FieldName = "Answers", .Type = Template.OMRFieldType.Mult, .Orientation = Template.FieldOrientation.Horizontal,

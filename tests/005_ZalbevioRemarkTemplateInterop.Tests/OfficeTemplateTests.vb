@@ -1,34 +1,13 @@
-Imports System.Reflection
-
 ''' <summary>
 ''' The macro job: open a saved template through OfficeTemplate, walk its pages, fields, questions
 ''' and answers by one-based positions, change an answer and save.
 ''' </summary>
 Public Class OfficeTemplateTests
-    Implements IDisposable
-
-    Private ReadOnly _Folder As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString())
-
-    Public Sub New()
-        Directory.CreateDirectory(_Folder)
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        Try
-            Directory.Delete(_Folder, True)
-        Catch
-        End Try
-    End Sub
-
-    ' The state a passed Template.Authenticate leaves, set from the test.
-    Private Shared Function Authenticated(t As Template) As Template
-        GetType(Template).GetField("_Authenticated", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(t, True)
-        Return t
-    End Function
+    Inherits TempFolderTest
 
     ' A saved template: one page, one OMR field of two questions with choices A to C.
     Private Function SavedTemplate() As String
-        Dim t As Template = Authenticated(New Template())
+        Dim t As Template = AuthenticatedTemplate()
         Dim p As New Page()
         t.Pages.Add(p)
         Dim f As New OMRField() With {.FieldName = "Answers", .Type = Template.OMRFieldType.Mult, .Orientation = Template.FieldOrientation.Horizontal,

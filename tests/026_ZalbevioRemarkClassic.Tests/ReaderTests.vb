@@ -1,5 +1,4 @@
 Imports System.Drawing
-Imports System.Reflection
 Imports System.Resources
 Imports System.Threading
 
@@ -58,8 +57,7 @@ Public Class ReaderTests
     ' The state a passed Template.Authenticate leaves, set from the test: a template of 4 mark
     ' columns with two barcode fields on its first page.
     Private Shared Function MakeTemplate(Optional duplex As Boolean = False, Optional pages As Integer = 1) As OfficeTemplate
-        Dim t As New Template() With {.Columns = 4, .Duplex = duplex}
-        GetType(Template).GetField("_Authenticated", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(t, True)
+        Dim t As Template = Authenticated(New Template() With {.Columns = 4, .Duplex = duplex})
         For i As Integer = 1 To pages
             t.Pages.Add(New Page())
         Next

@@ -1,14 +1,5 @@
-Imports System.Reflection
-
 ''' <summary>028's Generator on the host's IO settings, grid and error object.</summary>
 Public Class GeneratorTests
-
-    ' The state a passed Template.Authenticate leaves, set from the test.
-    Private Shared Function AuthenticatedTemplate() As Template
-        Dim t As New Template()
-        GetType(Template).GetField("_Authenticated", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(t, True)
-        Return t
-    End Function
 
     ' One page: an ID field, a test-version field, and three questions of choices 1 to 4, the
     ' third not graded. Template items 0 to 4 are grid columns 1 to 5.

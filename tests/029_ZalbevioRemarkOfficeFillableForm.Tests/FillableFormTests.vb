@@ -1,5 +1,4 @@
 Imports System.Drawing
-Imports System.Reflection
 Imports iTextSharp.text.pdf
 
 ''' <summary>
@@ -8,30 +7,11 @@ Imports iTextSharp.text.pdf
 ''' without a passed licence check is refused.
 ''' </summary>
 Public Class FillableFormTests
-    Implements IDisposable
+    Inherits TempFolderTest
 
     ' One OMR field of 2 rows by 3 bubbles and one OCR field; the page image is drawn at 100 dpi,
     ' so pixels are the template's hundredths of an inch.
     Private Const Cell As Integer = 50
-    Private ReadOnly _Folder As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString())
-
-    Public Sub New()
-        Directory.CreateDirectory(_Folder)
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        Try
-            Directory.Delete(_Folder, True)
-        Catch
-        End Try
-    End Sub
-
-    ' The state a passed Template.Authenticate leaves, set from the test.
-    Private Shared Function AuthenticatedTemplate() As Template
-        Dim t As New Template()
-        GetType(Template).GetField("_Authenticated", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(t, True)
-        Return t
-    End Function
 
     Private Function MakeTemplate() As Template
         Dim image As String = Path.Combine(_Folder, "page.png")

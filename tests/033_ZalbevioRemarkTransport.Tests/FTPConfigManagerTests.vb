@@ -1,5 +1,3 @@
-Imports System.Net.Sockets
-
 ''' <summary>
 ''' 033: the settings file FTPConfigManager writes is the one FTPController reads, and an upload
 ''' goes to a local FTP server (Debian's python3-pyftpdlib on 127.0.0.1, started here).
@@ -8,39 +6,16 @@ Public Class FTPConfigManagerTests
     Implements IDisposable
 
     Private ReadOnly _dir As String = Path.Combine(Path.GetTempPath(), "ftpcfg-" & Guid.NewGuid().ToString("N"))
-    Private _server As Process
+    Private _server As LocalFtpServer
 
     Public Sub New()
         Directory.CreateDirectory(Path.Combine(_dir, "root"))
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        If _server IsNot Nothing AndAlso Not _server.HasExited Then _server.Kill()
+        _server?.Dispose()
         Directory.Delete(_dir, True)
     End Sub
-
-    ''' <summary>Starts pyftpdlib with a user "tester"/"secret" writing to root; returns its port.</summary>
-    Private Function StartServer() As Integer
-        Dim listener As New TcpListener(Net.IPAddress.Loopback, 0)
-        listener.Start()
-        Dim port As Integer = CType(listener.LocalEndpoint, Net.IPEndPoint).Port
-        listener.Stop()
-        Dim script As String = "from pyftpdlib.authorizers import DummyAuthorizer" & vbLf &
-            "from pyftpdlib.handlers import FTPHandler" & vbLf & "from pyftpdlib.servers import FTPServer" & vbLf &
-            "a=DummyAuthorizer(); a.add_user('tester','secret',r'" & Path.Combine(_dir, "root") & "',perm='elradfmw')" & vbLf &
-            "h=FTPHandler; h.authorizer=a; FTPServer(('127.0.0.1'," & port & "),h).serve_forever()"
-        _server = Process.Start(New ProcessStartInfo("/usr/bin/python3", "-c """ & script.Replace("""", "\""") & """") With {.UseShellExecute = False})
-        For i As Integer = 1 To 50
-            Try
-                Using c As New TcpClient("127.0.0.1", port)
-                    Return port
-                End Using
-            Catch
-                Threading.Thread.Sleep(100)
-            End Try
-        Next
-        Throw New Exception("FTP server did not start")
-    End Function
 
     Private Function WriteSite(ByVal server As String, ByVal action As FTPConfigManager.FileExistsAct) As String
         Dim file As String = Path.Combine(_dir, "FTPUtilityConfig.xml")
@@ -75,7 +50,8 @@ Public Class FTPConfigManagerTests
 
     <Fact>
     Public Sub UploadGoesToServerAndExistingFileFollowsAction()
-        Dim port As Integer = StartServer()
+        _server = LocalFtpServer.Start(Path.Combine(_dir, "root"))
+        Dim port As Integer = _server.Port
         Dim siteId As String = WriteSite("127.0.0.1:" & port, FTPConfigManager.FileExistsAct.DoNotUpload)
         Dim local As String = Path.Combine(_dir, "report.txt")
         IO.File.WriteAllText(local, "first")

@@ -1,4 +1,3 @@
-Imports System.Net.Sockets
 Imports System.Reflection
 
 ''' <summary>
@@ -24,41 +23,17 @@ Public Class SenderTests
         Directory.Delete(_dir, True)
     End Sub
 
-    Private Shared Function FreePort() As Integer
-        Dim listener As New TcpListener(Net.IPAddress.Loopback, 0)
-        listener.Start()
-        Dim port As Integer = CType(listener.LocalEndpoint, Net.IPEndPoint).Port
-        listener.Stop()
+    ''' <summary>aiosmtpd keeps every message it receives in the maildir "mail".</summary>
+    Private Function StartSmtp() As Integer
+        Dim port As Integer = LocalFtpServer.FreePort()
+        _servers.Add(LocalFtpServer.StartPython("-m aiosmtpd -n -l 127.0.0.1:" & port & " -c aiosmtpd.handlers.Mailbox " & Path.Combine(_dir, "mail"), port))
         Return port
     End Function
 
-    ''' <summary>Runs python3 with the arguments and waits until the port answers.</summary>
-    Private Function StartServer(ByVal arguments As String, ByVal port As Integer) As Integer
-        _servers.Add(Process.Start(New ProcessStartInfo("/usr/bin/python3", arguments) With {.UseShellExecute = False}))
-        For i As Integer = 1 To 50
-            Try
-                Using c As New TcpClient("127.0.0.1", port)
-                    Return port
-                End Using
-            Catch
-                Threading.Thread.Sleep(100)
-            End Try
-        Next
-        Throw New Exception("Server did not start: " & arguments)
-    End Function
-
-    ''' <summary>aiosmtpd keeps every message it receives in the maildir "mail".</summary>
-    Private Function StartSmtp() As Integer
-        Dim port As Integer = FreePort()
-        Return StartServer("-m aiosmtpd -n -l 127.0.0.1:" & port & " -c aiosmtpd.handlers.Mailbox " & Path.Combine(_dir, "mail"), port)
-    End Function
-
     Private Function StartFtp() As Integer
-        Dim port As Integer = FreePort()
-        Dim script As String = "from pyftpdlib.authorizers import DummyAuthorizer;from pyftpdlib.handlers import FTPHandler;" &
-            "from pyftpdlib.servers import FTPServer;a=DummyAuthorizer();a.add_user('tester','secret',r'" & Path.Combine(_dir, "ftproot") &
-            "',perm='elradfmw');h=FTPHandler;h.authorizer=a;FTPServer(('127.0.0.1'," & port & "),h).serve_forever()"
-        Return StartServer("-c """ & script & """", port)
+        Dim server As LocalFtpServer = LocalFtpServer.Start(Path.Combine(_dir, "ftproot"))
+        _servers.Add(server.Process)
+        Return server.Port
     End Function
 
     ''' <summary>A Sender past its licence check, as Authenticate leaves it when the licence library accepts.</summary>
@@ -130,7 +105,7 @@ Public Class SenderTests
     Public Sub FailedSendKeepsLocalFiles()
         ' Nothing listens on these ports: the email and the upload fail, and the files stay.
         Dim oSender As Sender = AuthenticatedSender()
-        Assert.True(oSender.LoadConfig(WriteConfig(FreePort(), FreePort(), True)))
+        Assert.True(oSender.LoadConfig(WriteConfig(LocalFtpServer.FreePort(), LocalFtpServer.FreePort(), True)))
         Assert.False(oSender.Execute(False))
         Assert.True(File.Exists(Path.Combine(_dir, "files", "scores.csv")))
     End Sub

@@ -1,4 +1,3 @@
-Imports System.Data.SQLite
 Imports OfficeOpenXml
 Imports OfficeOpenXml.ConditionalFormatting
 
@@ -6,29 +5,7 @@ Imports OfficeOpenXml.ConditionalFormatting
 ' choices A-D). A survey needs no answer key, so these exports run through Export itself; a
 ' graded test loads its key file, whose key the licence check of 045 guards (see the last test).
 Public Class Excel102Tests
-    Implements IDisposable
-
-    Private ReadOnly _Folder As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid.ToString)
-    Private ReadOnly _Connection As String
-
-    Public Sub New()
-        Directory.CreateDirectory(_Folder)
-        Dim here = AppDomain.CurrentDomain.BaseDirectory
-        Dim target = Path.Combine(_Folder, "scored.db")
-        Using connection As New SQLiteConnection("Data Source=" & target)
-            connection.Open()
-            Dim rows = Path.Combine(here, "..", "..", "..", "..", "..", "host", "RemarkHost", "samples", "scored-rows.sql")
-            Using command As New SQLiteCommand(File.ReadAllText(Path.Combine(here, "ScoredDataSet.sql")) & File.ReadAllText(rows), connection)
-                command.ExecuteNonQuery()
-            End Using
-        End Using
-        _Connection = "Data Source=" & target & ";FailIfMissing=True"
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        SQLiteConnection.ClearAllPools()
-        Directory.Delete(_Folder, True)
-    End Sub
+    Inherits ScoredDataSet
 
     Private Function Export(kinds As ReportType, Optional connection As String = Nothing) As ExcelPackage
         Dim target = Path.Combine(_Folder, kinds.ToString().Replace(", ", "_") & ".xlsx")

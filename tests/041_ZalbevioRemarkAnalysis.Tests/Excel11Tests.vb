@@ -1,6 +1,3 @@
-Imports System.Data.SQLite
-Imports System.Reflection
-Imports System.Runtime.Serialization
 Imports OfficeOpenXml
 Imports OfficeOpenXml.ConditionalFormatting
 Imports RQSReportType = Zalbevio.Remark.AnswerKey.Key.RQSReportType
@@ -9,60 +6,12 @@ Imports RQSReportType = Zalbevio.Remark.AnswerKey.Key.RQSReportType
 ' choices A-D, key B, C, A). Its report sheets are formulas over a hidden Data sheet; the tests
 ' let EPPlus calculate them.
 Public Class Excel11Tests
-    Implements IDisposable
+    Inherits ScoredDataSet
 
-    Private ReadOnly _Folder As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid.ToString)
-    Private ReadOnly _Connection As String
-
-    Public Sub New()
-        Directory.CreateDirectory(_Folder)
-        Dim here = AppDomain.CurrentDomain.BaseDirectory
-        Dim target = Path.Combine(_Folder, "scored.db")
-        Using connection As New SQLiteConnection("Data Source=" & target)
-            connection.Open()
-            Dim rows = Path.Combine(here, "..", "..", "..", "..", "..", "host", "RemarkHost", "samples", "scored-rows.sql")
-            Using command As New SQLiteCommand(File.ReadAllText(Path.Combine(here, "ScoredDataSet.sql")) & File.ReadAllText(rows), connection)
-                command.ExecuteNonQuery()
-            End Using
-        End Using
-        _Connection = "Data Source=" & target & ";FailIfMissing=True"
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        SQLiteConnection.ClearAllPools()
-        Directory.Delete(_Folder, True)
-    End Sub
-
-    Private Shared Sub SetField(key As Key, name As String, value As Object)
-        GetType(Key).GetField(name, BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(key, value)
-    End Sub
-
-    ' Key's constructor reads strings the original program hid, so the test builds the state the
-    ' constructor leaves and the state a passed licence check leaves, as 045's tests do.
+    ' The state Key's constructor and a passed licence check leave, as 045's tests build it
+    ' (see AnswerKeyState), graded with the key B, C, A.
     Private Shared Function NewKey(type As RQSReportType) As Key
-        Dim key = CType(FormatterServices.GetUninitializedObject(GetType(Key)), Key)
-        Dim questions As New Questions
-        SetField(key, "_Questions", questions)
-        SetField(key, "_Versions", New Versions(questions))
-        SetField(key, "_Objectives", New Objectives(questions))
-        SetField(key, "_OverallGradeScale", New GradeScale)
-        SetField(key, "_ObjectivesGradeScale", New GradeScale)
-        SetField(key, "_OverallScaledScore", New ScaledScore)
-        SetField(key, "_ObjectivesScaledScore", New ScaledScore)
-        SetField(key, "_ReportHeader", New ReportHeader)
-        SetField(key, "_Type", type)
-        SetField(key, "_IsAuthenticated", True)
-        For index = 0 To 2
-            Dim question As New Question With {.Name = "Q" & (index + 1), .IsGradedObjective = True}
-            question.Points.CorrectResponse = 1
-            question.Answers.Add("A,B,C,D", "1,2,3,4", ","c)
-            Dim choice = CStr("BCA"(index))
-            question.CorrectAnswers.Add(choice, question.Answers.FindByChoice(choice).NumericValue, 0)
-            key.Questions.Add(question)
-        Next
-        key.Objectives.AddOverallObjective()
-        key.Versions.AddDefaultVersion()
-        Return key
+        Return AnswerKeyState.AddQuestions(AnswerKeyState.AuthenticatedKey(type), "BCA")
     End Function
 
     Private Function Export(kinds As ReportType, type As RQSReportType) As ExcelPackage

@@ -10,7 +10,7 @@ Public Class Excel36Tests
 
     Public Sub New()
         Directory.CreateDirectory(_Folder)
-        File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "..", "..", "host", "RemarkHost", "samples", "scored-rows.sql"), _Rows)
+        File.Copy(ScoredDataSet.SampleRows, _Rows)
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose

@@ -1,6 +1,5 @@
 Imports System.Reflection
 Imports ReportType = Zalbevio.Remark.AnswerKey.Key.RQSReportType
-Imports System.Runtime.Serialization
 Imports Zalbevio.Remark.Security
 
 Public Class AnswerKeyTests
@@ -24,44 +23,16 @@ Public Class AnswerKeyTests
         GetType(Key).Assembly.GetType("Zalbevio.Remark.AnswerKey.Utilities").GetField("_TDes", BindingFlags.NonPublic Or BindingFlags.Static).SetValue(Nothing, tdes)
     End Sub
 
-    Private Shared Sub SetField(key As Key, name As String, value As Object)
-        GetType(Key).GetField(name, BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(key, value)
-    End Sub
-
-    ' Key's constructor reads strings the original program hid (its version text, the report
-    ' header's names), which are not in the repository. The test builds the state the constructor
-    ' leaves, with an empty report header, and the state a passed licence check leaves.
+    ' The state Key's constructor and a passed licence check leave (see AnswerKeyState).
     Private Shared Function NewKey() As Key
-        Dim key = CType(FormatterServices.GetUninitializedObject(GetType(Key)), Key)
-        Dim questions As New Questions
-        SetField(key, "_Questions", questions)
-        SetField(key, "_Versions", New Versions(questions))
-        SetField(key, "_Objectives", New Objectives(questions))
-        SetField(key, "_OverallGradeScale", New GradeScale)
-        SetField(key, "_ObjectivesGradeScale", New GradeScale)
-        SetField(key, "_OverallScaledScore", New ScaledScore)
-        SetField(key, "_ObjectivesScaledScore", New ScaledScore)
-        SetField(key, "_ReportHeader", New ReportHeader)
-        SetField(key, "_Type", ReportType.Survey)
-        SetField(key, "_IsAuthenticated", True)
-        Return key
+        Return AnswerKeyState.AuthenticatedKey(ReportType.Survey)
     End Function
 
     ' A graded key: one question per letter of correct, choices A-D, 1 point each.
     Private Shared Function NewKey(correct As String) As Key
         Dim key = NewKey()
         key.Type = ReportType.Grade
-        For index = 0 To correct.Length - 1
-            Dim question As New Question With {.Name = "Q" & (index + 1), .IsGradedObjective = True}
-            question.Points.CorrectResponse = 1
-            question.Answers.Add("A,B,C,D", "1,2,3,4", ","c)
-            Dim choice = CStr(correct(index))
-            question.CorrectAnswers.Add(choice, question.Answers.FindByChoice(choice).NumericValue, 0)
-            key.Questions.Add(question)
-        Next
-        key.Objectives.AddOverallObjective()
-        key.Versions.AddDefaultVersion()
-        Return key
+        Return AnswerKeyState.AddQuestions(key, correct)
     End Function
 
     Private Shared Function Res(name As String) As String

@@ -1,37 +1,17 @@
 Imports System.Drawing
-Imports System.Reflection
 
 ''' <summary>
 ''' The template model's jobs: save and read a template, read marks from a page image, align a
 ''' shifted page, and the licence gates in front of them.
 ''' </summary>
 Public Class TemplateTests
-    Implements IDisposable
+    Inherits TempFolderTest
 
     ' One OMR field: 3 questions (rows) of 4 choices (columns). Page images are drawn at 96 dpi,
     ' the resolution the image library reads back from a PNG; field coordinates are in hundredths
     ' of an inch, so 24 pixels are 25 units.
     Private Const Dpi As Integer = 96
     Private Const FieldLeft As Integer = 96, FieldTop As Integer = 96, CellWidth As Integer = 48, CellHeight As Integer = 24
-    Private ReadOnly _Folder As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString())
-
-    Public Sub New()
-        Directory.CreateDirectory(_Folder)
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        Try
-            Directory.Delete(_Folder, True)
-        Catch
-        End Try
-    End Sub
-
-    ' The state a passed Template.Authenticate leaves, set from the test.
-    Private Shared Function AuthenticatedTemplate() As Template
-        Dim t As New Template()
-        GetType(Template).GetField("_Authenticated", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(t, True)
-        Return t
-    End Function
 
     ' Draws a page: every bubble outlined, the bubbles of filled (row, column) pairs filled in,
     ' the whole moved by (shiftX, shiftY) pixels.

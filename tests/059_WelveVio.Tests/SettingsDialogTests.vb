@@ -1,4 +1,3 @@
-Imports System.Net.Sockets
 Imports System.Reflection
 
 ''' <summary>
@@ -12,7 +11,7 @@ Public Class SettingsDialogTests
     Private ReadOnly _dir As String = Path.Combine(Path.GetTempPath(), "ftpui-" & Guid.NewGuid().ToString("N"))
     Private ReadOnly _config As String = frmConnectionProperties.ConfigFile
     Private ReadOnly _state As String = Path.Combine(_dir, "service.state")
-    Private _server As Process
+    Private _server As LocalFtpServer
     Private WithEvents _answer As New System.Windows.Forms.Timer With {.Interval = 200}
     Private _button As String = "Yes"
 
@@ -24,7 +23,7 @@ Public Class SettingsDialogTests
 
     Public Sub Dispose() Implements IDisposable.Dispose
         _answer.Stop()
-        If _server IsNot Nothing AndAlso Not _server.HasExited Then _server.Kill()
+        _server?.Dispose()
         For Each f As String In Directory.GetFiles(Path.GetDirectoryName(_config))
             File.Delete(f)
         Next
@@ -129,7 +128,8 @@ Public Class SettingsDialogTests
 
     <Fact>
     Public Sub ConnectionTestReportsConnectWriteAndDelete()
-        Dim siteId As String = AddSite("127.0.0.1:" & StartServer(), "Local")
+        _server = LocalFtpServer.Start(Path.Combine(_dir, "root"))
+        Dim siteId As String = AddSite("127.0.0.1:" & _server.Port, "Local")
         Using oTest As New frmConnectionTest With {.SiteID = siteId}
             oTest.RunTests()
             For Each oLabel As Label In {oTest.lblConnectivityStatus, oTest.lblWritePermissionsStatus, oTest.lblDeletePermissionsStatus}
@@ -137,8 +137,8 @@ Public Class SettingsDialogTests
             Next
         End Using
         Assert.Empty(Directory.GetFiles(Path.Combine(_dir, "root")))
-        _server.Kill()
-        _server.WaitForExit()
+        _server.Process.Kill()
+        _server.Process.WaitForExit()
         Using oTest As New frmConnectionTest With {.SiteID = siteId}
             oTest.RunTests()
             Assert.StartsWith("Failed", oTest.lblConnectivityStatus.Text)
@@ -169,28 +169,5 @@ Public Class SettingsDialogTests
             Assert.Equal("LocalSystem", State("Account"))
         End Using
     End Sub
-
-    ''' <summary>Starts pyftpdlib with a user "tester"/"secret" writing to root; returns its port.</summary>
-    Private Function StartServer() As Integer
-        Dim listener As New TcpListener(Net.IPAddress.Loopback, 0)
-        listener.Start()
-        Dim port As Integer = CType(listener.LocalEndpoint, Net.IPEndPoint).Port
-        listener.Stop()
-        Dim script As String = "from pyftpdlib.authorizers import DummyAuthorizer" & vbLf &
-            "from pyftpdlib.handlers import FTPHandler" & vbLf & "from pyftpdlib.servers import FTPServer" & vbLf &
-            "a=DummyAuthorizer(); a.add_user('tester','secret',r'" & Path.Combine(_dir, "root") & "',perm='elradfmw')" & vbLf &
-            "h=FTPHandler; h.authorizer=a; FTPServer(('127.0.0.1'," & port & "),h).serve_forever()"
-        _server = Process.Start(New ProcessStartInfo("/usr/bin/python3", "-c """ & script.Replace("""", "\""") & """") With {.UseShellExecute = False})
-        For i As Integer = 1 To 50
-            Try
-                Using c As New TcpClient("127.0.0.1", port)
-                    Return port
-                End Using
-            Catch
-                Threading.Thread.Sleep(100)
-            End Try
-        Next
-        Throw New Exception("FTP server did not start")
-    End Function
 
 End Class
