@@ -11,6 +11,6 @@ rm -rf TestResults; mkdir -p TestResults
 status=0
 for dll in tests/*/bin/Debug/net48/*.Tests.dll; do
   name=$(basename "$dll" .dll)
-  xvfb-run -a mono "$runner" "$dll" -parallel none -noshadow -xml "TestResults/$name.xml" || status=1
+  xvfb-run -a mono "$runner" "$dll" -parallel none -noshadow -appdomains denied -xml "TestResults/$name.xml" || status=1
 done
 exit $status
