@@ -103,7 +103,7 @@ Friend Class EditorDialog
 
         CheckRunOnExit = New CheckBox() With {.Text = "Run the profile when the editor closes", .AutoSize = True, .Location = New Point(12, 10)}
         ButtonClose = New Button() With {.Text = "Close", .Anchor = AnchorStyles.Top Or AnchorStyles.Right, .Location = New Point(800, 6), .Size = New Size(88, 26), .DialogResult = DialogResult.OK}
-        Dim panelBottom As New Panel() With {.Dock = DockStyle.Bottom, .Height = 40}
+        Dim panelBottom As New Panel() With {.Dock = DockStyle.Bottom, .Size = New Size(900, 40)}
         panelBottom.Controls.AddRange(New Control() {CheckRunOnExit, ButtonClose})
 
         Name = "EditorDialog"

@@ -115,7 +115,7 @@ Public Class Validator
 			' changes.
 			For Each rule As Persistence.Rule In LoadedProfile.Rules
 				If rule.IsSatisfied(lstData, lstFlags, Me.TemplateReferences) Then
-					returnTrue = rule.ApplyActions(lstData, lstFlags, Me.TemplateReferences).Any()
+					returnTrue = rule.ApplyActions(lstData, lstFlags, Me.TemplateReferences).Any() OrElse returnTrue
 				End If
 			Next
 

@@ -82,6 +82,17 @@ Public Class DataValidationTests
     End Sub
 
     <Fact>
+    Public Sub AnEarlierRulesChangeIsKeptWhenALaterSatisfiedRuleChangesNothing()
+        Dim t As Template = MakeTemplate("Q1", "Q2")
+        Dim noActions As New Rule() With {.Conditions = New List(Of Condition) From {Cond(Q(t, "Q1"), "A")}}
+        Dim v As Validator = Initialized(t, SaveProfile(t, FlagRule(t), noActions), Nothing)
+
+        Dim data As String() = {"A", ""}, flags As String() = {"0", "0"}
+        Assert.True(v.Validate(data, flags))
+        Assert.Equal({"2048", "0"}, flags)
+    End Sub
+
+    <Fact>
     Public Sub AProfileIsMatchedToAnotherTemplateByNameOrReportedIncompatible()
         Dim t As Template = MakeTemplate("Q1", "Q2", "Q3")
         Dim file As String = SaveProfile(t, FlagRule(t), DataRule(t))
@@ -112,10 +123,11 @@ Public Class DataValidationTests
         Dim t As Template = MakeTemplate("Q1", "Q2", "Q3")
         Dim file As String = SaveProfile(t, FlagRule(t))
         Dim failure As Exception = Nothing
-        Dim listed As Integer, tips As String = Nothing
+        Dim listed As Integer, tips As String = Nothing, closeShown As Boolean
 
-        ' The window is modal: a timer on its message loop opens the value tips, fills
-        ' in rule 2 as a user would, keeps it, saves, ticks "run on exit" and closes.
+        ' The window is modal: a timer on its message loop sees the Close button inside the
+        ' window, opens the value tips, fills in rule 2 as a user would, keeps it, saves, ticks
+        ' "run on exit" and closes.
         Dim timer As New Timer() With {.Interval = 200}
         AddHandler timer.Tick,
             Sub()
@@ -124,6 +136,7 @@ Public Class DataValidationTests
                 timer.Stop()
                 Try
                     Dim q2 As String = Q(t, "Q2").Id
+                    closeShown = dialog.ButtonClose.Right <= dialog.ButtonClose.Parent.ClientSize.Width
                     dialog.ButtonTips.PerformClick()
                     tips = Application.OpenForms.OfType(Of CriteriaTips)().First().RichTextBoxTip.Text
                     With dialog.GridConditions.Rows(0)
@@ -152,6 +165,7 @@ Public Class DataValidationTests
         editor.Show(t, file)
         timer.Dispose()
         Assert.Null(failure)
+        Assert.True(closeShown)
         Assert.Equal(2, listed)
         Assert.Contains("[DATE+7]", tips)
         Assert.Equal(file, editor.ActiveProfileName)

@@ -9,7 +9,7 @@ Public Class GeneratorTests
         Dim p As New Page()
         t.Pages.Add(p)
         For Each name In {"ID", "Version", "Answers"}
-            Dim f As New OMRField() With {.FieldName = name, .Orientation = Template.FieldOrientation.Horizontal, .NumRows = If(name = "Answers", 3S, 1S), .NumCols = 4}
+            Dim f As New OMRField() With {.FieldName = name, .Type = Template.OMRFieldType.Mult, .Orientation = Template.FieldOrientation.Horizontal, .NumRows = If(name = "Answers", 3S, 1S), .NumCols = 4}
             p.Fields.Add(f)
             For i = 1 To If(name = "Answers", 3, 1)
                 Dim q As New Question() With {.QuestionName = If(name = "Answers", "Q" & i, name),
@@ -27,7 +27,7 @@ Public Class GeneratorTests
     Public Sub SaveWritesIDVersionAndLetteredAnswers()
         Dim oIO As Object = New HostIO With {.TemplateName = SavedTemplate(), .FileName = Path.GetTempFileName(), .LastRow = 2}
         Dim oGrid As New HostGrid()
-        Dim rows = {({"1001", "A", "2", "(1,3)", "x"}), ({"1002", "E", "4", "", "y"})}
+        Dim rows = {({"1001", "A", "2", "(1,3)", "1"}), ({"1002", "E", "4", "", "2"})}
         For c = 1 To 5
             oIO.Columns(c).FieldName = {"ID", "Version", "Q1", "Q2", "Q3"}(c - 1)
             oIO.Columns(c).FieldInclude = True
