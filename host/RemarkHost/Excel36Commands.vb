@@ -70,7 +70,7 @@ Public Module Excel36Commands
         Using connection As New SQLiteConnection("Data Source=" & file)
             connection.Open()
             If file <> dataSet Then
-                Dim schema = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "ScoredDataSet.sql")
+                Dim schema = IO.Path.Combine(IO.Path.GetDirectoryName(Reflection.Assembly.GetExecutingAssembly().Location), "ScoredDataSet.sql")
                 Using command As New SQLiteCommand(IO.File.ReadAllText(schema) & IO.File.ReadAllText(dataSet), connection)
                     command.ExecuteNonQuery()
                 End Using

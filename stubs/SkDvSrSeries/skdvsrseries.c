@@ -152,13 +152,18 @@ static void eject(const sheet *s, int reject)
     rename(from, to);
 }
 
+/* Each face reads as the sheet's whole mark grid (the larger rows and columns of the two faces);
+ * rows and columns a face does not list read as 0. */
 static int copy_marks(const sheet *s, int face, mark_info *info, unsigned char *buffer, int *size)
 {
-    int r, c, n = 0;
-    if (!s || face < 0 || face > 1 || (face == 1 && marks.back_side_reading != 1) || s->rows[face] == 0) return 0;
-    for (r = 0; r < s->rows[face]; r++)
-        for (c = 0; c < s->cols[face] && n < *size; c++) buffer[n++] = s->marks[face][r * MAX_COLS + c];
-    info->type = 1; info->rows = s->rows[face]; info->columns = s->cols[face];
+    int r, c, n = 0, rows, cols;
+    if (!s || face < 0 || face > 1 || (face == 1 && marks.back_side_reading != 1)) return 0;
+    rows = s->rows[0] > s->rows[1] ? s->rows[0] : s->rows[1];
+    cols = s->cols[0] > s->cols[1] ? s->cols[0] : s->cols[1];
+    if (rows == 0) return 0;
+    for (r = 0; r < rows; r++)
+        for (c = 0; c < cols && n < *size; c++) buffer[n++] = s->marks[face][r * MAX_COLS + c];
+    info->type = 1; info->rows = rows; info->columns = cols;
     *size = n;
     return 1;
 }

@@ -55,8 +55,9 @@ Namespace Syncfusion.XlsIO
             Return Item(row, column)
         End Function
 
+        ''' <summary>The cells between the two corners; as in Excel, an inverted range is the same cells in order.</summary>
         Public Function Range(row As Integer, column As Integer, lastRow As Integer, lastColumn As Integer) As IRange
-            Return Item(row, column, lastRow, lastColumn)
+            Return Item(Math.Min(row, lastRow), Math.Min(column, lastColumn), Math.Max(row, lastRow), Math.Max(column, lastColumn))
         End Function
 
         ''' <summary>The cells that hold values; an empty sheet gives row 1 to 0 and column 1 to 0.</summary>

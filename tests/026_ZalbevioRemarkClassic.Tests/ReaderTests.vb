@@ -169,27 +169,34 @@ Public Class ReaderTests
         Assert.Equal({"001.sheet", "002.sheet", "003.sheet"}, Pocket("accept"))
     End Sub
 
-    <Fact>
-    Public Sub SR8000ContinuousFeedReadsBothSidesAndRejectsASheet()
+    <Theory>
+    <InlineData(Config.Model.SekonicSR8000Hybrid, True)>
+    <InlineData(Config.Model.SekonicSR3500Hybrid, False)>
+    Public Sub SekonicReadsBothSidesAndRejectsASheet(model As Config.Model, continuous As Boolean)
         For i As Integer = 1 To 3
             PrepareSheet("00" & i, i, back:=True, barcodes:={"C" & i})
         Next
+        ' A front of one row before a back of two: each side reads as the sheet's whole grid.
+        File.WriteAllText(Path.Combine(_Hopper, "004.sheet"), String.Join(vbLf, "front", "15 0 0 0 0", "back", "0 15 0 0 0", "0 0 15 0 9", "barcode C4"))
         _RejectSheet = 2
 
-        Scan(Config.Model.SekonicSR8000Hybrid, 2, Sub(c)
-                                                       c.Continuous = True
-                                                       c.Duplex = True
-                                                       c.DuplexForm = True
-                                                   End Sub)
+        Scan(model, 3, Sub(c)
+                           c.Continuous = continuous
+                           c.Duplex = True
+                           c.DuplexForm = True
+                       End Sub)
 
-        Assert.Equal({1, 3}, _Sheets.Select(Function(s) s.Number).OrderBy(Function(n) n))
-        For Each sheet In _Sheets
+        Assert.Equal({1, 3, 4}, _Sheets.Select(Function(s) s.Number).OrderBy(Function(n) n))
+        For Each sheet In _Sheets.Where(Function(s) s.Number < 4)
             Assert.Equal(Expected(Marks(sheet.Number)), sheet.Front)
             Assert.Equal(Expected(Marks(sheet.Number + 10)), sheet.Back)
             Assert.Equal({Nothing, "C" & sheet.Number}, sheet.Barcodes)
         Next
+        Dim fourth = _Sheets.Single(Function(s) s.Number = 4)
+        Assert.Equal(New Short(,) {{15, 0, 0, 0}, {0, 0, 0, 0}}, fourth.Front)
+        Assert.Equal(New Short(,) {{0, 15, 0, 0}, {0, 0, 15, 0}}, fourth.Back)
         Assert.Equal({"002.sheet"}, Pocket("reject"))
-        Assert.Equal({"001.sheet", "003.sheet"}, Pocket("accept"))
+        Assert.Equal({"001.sheet", "003.sheet", "004.sheet"}, Pocket("accept"))
     End Sub
 
     <Fact>

@@ -27,6 +27,13 @@ Public Class Excel11Tests
             Assert.Equal("Data", names(0))
             Assert.Equal(12, names.Count)
             Assert.DoesNotContain("Question Mean", names)
+            ' The Data sheet holds the key and every respondent row, and goes on past the
+            ' objective's grade scale (it has none) to the totals and benchmark the reports name.
+            Dim data = book.Workbook.Worksheets("Data")
+            Assert.Equal({"Answer Key", "B", "C", "A"}, data.Names("AnswerKey").Select(Function(c) c.Text))
+            Assert.Equal({"R1 B C A", "R2 B D A", "R3 A C A", "R4 C C B"}, data.Names("Respondent").Select(Function(c) String.Join(" ", data.Cells(c.Start.Row, 1, c.Start.Row, 4).Select(Function(x) x.Text))))
+            Assert.Equal(3.0, data.Names("Possible_Points_Overall").Value)
+            Assert.Equal("AVERAGE(Overall)/(Possible_Points_Overall)*100", data.Names("Benchmark_Overall").Formula)
         End Using
     End Sub
 

@@ -8,7 +8,7 @@ Public MustInherit Class ScoredDataSet
     Implements IDisposable
 
     ''' <summary>The host's sample rows, host/RemarkHost/samples/scored-rows.sql.</summary>
-    Public Shared ReadOnly SampleRows As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "..", "..", "host", "RemarkHost", "samples", "scored-rows.sql")
+    Public Shared ReadOnly SampleRows As String = Path.Combine(Path.GetDirectoryName(GetType(ScoredDataSet).Assembly.Location), "..", "..", "..", "..", "..", "host", "RemarkHost", "samples", "scored-rows.sql")
 
     Protected ReadOnly _Folder As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid.ToString)
     Protected ReadOnly _Connection As String
@@ -18,7 +18,7 @@ Public MustInherit Class ScoredDataSet
         Dim target = Path.Combine(_Folder, "scored.db")
         Using connection As New SQLiteConnection("Data Source=" & target)
             connection.Open()
-            Using command As New SQLiteCommand(File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "ScoredDataSet.sql")) & File.ReadAllText(SampleRows), connection)
+            Using command As New SQLiteCommand(File.ReadAllText(Path.Combine(Path.GetDirectoryName(GetType(ScoredDataSet).Assembly.Location), "ScoredDataSet.sql")) & File.ReadAllText(SampleRows), connection)
                 command.ExecuteNonQuery()
             End Using
         End Using
