@@ -63,7 +63,7 @@ namespace Zalbevio.Remark.Cloud.Vision
 
             // Blocks on the task, so a failure arrives wrapped in an AggregateException, and no
             // timeout is applied on this path beyond the one inside the private ReadAsync.
-            Result result = ReadAsync(Image.FromFile(imageFile), taskId, options).Result;
+            Result result = ReadAsync(() => Image.FromFile(imageFile), taskId, options).Result;
 
             if (this.Tracing)
             {
@@ -77,7 +77,7 @@ namespace Zalbevio.Remark.Cloud.Vision
         {
             Guid taskId = Guid.NewGuid();
 
-            Result result = ReadAsync(Image.FromStream(imageStream), taskId, options).Result;
+            Result result = ReadAsync(() => Image.FromStream(imageStream), taskId, options).Result;
 
             if (this.Tracing)
             {
@@ -93,7 +93,7 @@ namespace Zalbevio.Remark.Cloud.Vision
 
             // Timeout is applied twice, here and around the service call, so a caller can see a
             // TimeoutException either from here or mapped to a TimeOut result inside.
-            Result result = await ReadAsync(Image.FromFile(imageFile), taskId, options).TimeoutAfter(this.Timeout).ConfigureAwait(continueOnCapturedContext: false);
+            Result result = await ReadAsync(() => Image.FromFile(imageFile), taskId, options).TimeoutAfter(this.Timeout).ConfigureAwait(continueOnCapturedContext: false);
 
             if (this.Tracing)
             {
@@ -107,7 +107,7 @@ namespace Zalbevio.Remark.Cloud.Vision
         {
             Guid taskId = Guid.NewGuid();
 
-            Result result = await ReadAsync(Image.FromStream(imageStream), taskId, options).TimeoutAfter(this.Timeout).ConfigureAwait(continueOnCapturedContext: false);
+            Result result = await ReadAsync(() => Image.FromStream(imageStream), taskId, options).TimeoutAfter(this.Timeout).ConfigureAwait(continueOnCapturedContext: false);
 
             if (this.Tracing)
             {
@@ -123,19 +123,19 @@ namespace Zalbevio.Remark.Cloud.Vision
         /// </summary>
         public async Task ReadAsyncEventBased(string imageFile, Guid taskId, GoogleOptions options)
         {
-            await ReadAsyncEventBased(Image.FromFile(imageFile), taskId, options).TimeoutAfter(this.Timeout).ConfigureAwait(continueOnCapturedContext: false);
+            await ReadAsyncEventBased(() => Image.FromFile(imageFile), taskId, options).TimeoutAfter(this.Timeout).ConfigureAwait(continueOnCapturedContext: false);
         }
 
         public async Task ReadAsyncEventBased(Stream imageStream, Guid taskId, GoogleOptions options)
         {
-            await ReadAsyncEventBased(Image.FromStream(imageStream), taskId, options).TimeoutAfter(this.Timeout).ConfigureAwait(continueOnCapturedContext: false);
+            await ReadAsyncEventBased(() => Image.FromStream(imageStream), taskId, options).TimeoutAfter(this.Timeout).ConfigureAwait(continueOnCapturedContext: false);
         }
 
         /// <summary>
         /// Every failure is mapped to a status, raised as a results event, and then rethrown unless
         /// throwExceptions is false; the public overloads use the default and so always rethrow.
         /// </summary>
-        private async Task<Result> ReadAsync(Image image, Guid taskId, GoogleOptions options, bool throwExceptions = true)
+        private async Task<Result> ReadAsync(Func<Image> image, Guid taskId, GoogleOptions options, bool throwExceptions = true)
         {
             try
             {
@@ -154,7 +154,7 @@ namespace Zalbevio.Remark.Cloud.Vision
                     }
                 }
 
-                TextAnnotation recognitionResult = await googleClient.DetectDocumentTextAsync(image, imageContext).TimeoutAfter(this.Timeout).ConfigureAwait(continueOnCapturedContext: false);
+                TextAnnotation recognitionResult = await googleClient.DetectDocumentTextAsync(image(), imageContext).TimeoutAfter(this.Timeout).ConfigureAwait(continueOnCapturedContext: false);
 
                 if (this.Tracing)
                 {
@@ -175,7 +175,7 @@ namespace Zalbevio.Remark.Cloud.Vision
             }
         }
 
-        private async Task ReadAsyncEventBased(Image image, Guid taskId, GoogleOptions options)
+        private async Task ReadAsyncEventBased(Func<Image> image, Guid taskId, GoogleOptions options)
         {
             await ReadAsync(image, taskId, options).TimeoutAfter(this.Timeout).ConfigureAwait(continueOnCapturedContext: false);
 

@@ -277,9 +277,19 @@ namespace Zalbevio.Remark.Cloud.Vision
 		/// </summary>
 		public async Task ReadICRAsyncEventBased(string imageFile, Guid taskId, MicrosoftOptions options, int pollMilliseconds = DefaultPollMilliseconds)
 		{
+			Stream imageStream;
+			try
+			{
+				imageStream = new FileInfo(imageFile).OpenRead();
+			}
+			catch (Exception ex)
+			{
+				HandleException(ex, taskId, false, EngineType.Microsoft);
+				return;
+			}
 			// The outer TimeoutAfter limits the whole poll loop, on top of the per-call timeouts
 			// inside it.
-			await ReadICRAsyncEventBased(new FileInfo(imageFile).OpenRead(), taskId, options, pollMilliseconds).TimeoutAfter(Timeout).ConfigureAwait(false);
+			await ReadICRAsyncEventBased(imageStream, taskId, options, pollMilliseconds).TimeoutAfter(Timeout).ConfigureAwait(false);
 		}
 
 		/// <summary>

@@ -29,6 +29,7 @@ namespace Zalbevio.Remark.DeepCloning
 
 		public void Enforce()
 		{
+			if (MissingProperties.Any()) throw new InvalidOperationException(CreateErrorMessage());
 		}
 
 		private string CreateErrorMessage()

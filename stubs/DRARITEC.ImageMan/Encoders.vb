@@ -28,7 +28,10 @@ Namespace DRARITEC.ImageMan.Codecs
         Protected Overrides ReadOnly Property Format As ImageFormat = ImageFormat.Png
         Public Overrides ReadOnly Property SupportedPixelFormats As PixelFormat() = {PixelFormat.Format1bppIndexed, PixelFormat.Format8bppIndexed, PixelFormat.Format24bppRgb, PixelFormat.Format32bppArgb}
 
-        ''' <summary>Writes the PNG with Copyright and Source as tEXt chunks after the header chunk.</summary>
+        ''' <summary>
+        ''' Writes the PNG with the page's resolution as a pHYs chunk (libgdiplus writes none) and
+        ''' Copyright and Source as tEXt chunks, after the header chunk.
+        ''' </summary>
         Protected Overrides Sub Write(ByVal stream As Stream, ByVal bitmap As Bitmap)
             Dim png As Byte()
             Using memory As New MemoryStream
@@ -36,15 +39,20 @@ Namespace DRARITEC.ImageMan.Codecs
                 png = memory.ToArray()
             End Using
             stream.Write(png, 0, 33)
+            Dim perMetre = Function(dpi As Single) BitConverter.GetBytes(CInt(Math.Round(dpi / 0.0254))).Reverse()
+            WriteChunk(stream, Text.Encoding.ASCII.GetBytes("pHYs").Concat(perMetre(bitmap.HorizontalResolution)).Concat(perMetre(bitmap.VerticalResolution)).Concat({CByte(1)}).ToArray())
             For Each item In {Tuple.Create("Copyright", Copyright), Tuple.Create("Source", Source)}
                 If String.IsNullOrEmpty(item.Item2) Then Continue For
-                Dim body As Byte() = Text.Encoding.GetEncoding(28591).GetBytes("tEXt" & item.Item1 & ChrW(0) & item.Item2)
-                Dim length As Byte() = BitConverter.GetBytes(body.Length - 4).Reverse().ToArray()
-                stream.Write(length, 0, 4)
-                stream.Write(body, 0, body.Length)
-                stream.Write(BitConverter.GetBytes(Crc32(body)).Reverse().ToArray(), 0, 4)
+                WriteChunk(stream, Text.Encoding.GetEncoding(28591).GetBytes("tEXt" & item.Item1 & ChrW(0) & item.Item2))
             Next
             stream.Write(png, 33, png.Length - 33)
+        End Sub
+
+        ''' <summary>Writes a chunk whose body is its type and data, with its length and CRC.</summary>
+        Private Shared Sub WriteChunk(ByVal stream As Stream, ByVal body As Byte())
+            stream.Write(BitConverter.GetBytes(body.Length - 4).Reverse().ToArray(), 0, 4)
+            stream.Write(body, 0, body.Length)
+            stream.Write(BitConverter.GetBytes(Crc32(body)).Reverse().ToArray(), 0, 4)
         End Sub
 
         Private Shared Function Crc32(ByVal data As Byte()) As UInteger
@@ -63,6 +71,17 @@ Namespace DRARITEC.ImageMan.Codecs
         Inherits GdiEncoder
         Protected Overrides ReadOnly Property Format As ImageFormat = ImageFormat.Bmp
         Public Overrides ReadOnly Property SupportedPixelFormats As PixelFormat() = Common
+
+        ''' <summary>Puts the page's resolution in the header, where libgdiplus always writes 96 dpi.</summary>
+        Protected Overrides Sub Write(ByVal stream As Stream, ByVal bitmap As Bitmap)
+            Using memory As New MemoryStream
+                bitmap.Save(memory, Format)
+                Dim bmp As Byte() = memory.ToArray()
+                BitConverter.GetBytes(CInt(Math.Round(bitmap.HorizontalResolution / 0.0254))).CopyTo(bmp, 38)
+                BitConverter.GetBytes(CInt(Math.Round(bitmap.VerticalResolution / 0.0254))).CopyTo(bmp, 42)
+                stream.Write(bmp, 0, bmp.Length)
+            End Using
+        End Sub
     End Class
 
     Public Class GifEncoder

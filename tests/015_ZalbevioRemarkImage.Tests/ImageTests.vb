@@ -76,6 +76,20 @@ Public Class ImageTests
     End Sub
 
     <Fact>
+    Public Sub APageKeepsItsResolutionSavedAsPngOrBmp()
+        For Each type In {ImageFileType.PNG, ImageFileType.BMP}
+            Dim file As String = Path.Combine(_Folder, "page." & type.ToString())
+            Using images = Engine()
+                Assert.True(images.Load(Draw("a.png", 50, 40)))
+                images.XDPI = 100 : images.YDPI = 100
+                Assert.True(images.SavePage(file, type))
+                Assert.True(images.Load(file))
+                Assert.Equal(New Single() {100, 100}, New Single() {images.XDPI, images.YDPI})
+            End Using
+        Next
+    End Sub
+
+    <Fact>
     Public Sub PagesSaveAsPdfAndRenderBack()
         Dim files = {Draw("1.png", 200, 100, Box(Color.Black, 20, 20, 50, 20)), Draw("2.png", 200, 100)}
         Dim pdf As String = Path.Combine(_Folder, "all.pdf")

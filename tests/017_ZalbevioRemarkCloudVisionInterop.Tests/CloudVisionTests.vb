@@ -81,6 +81,15 @@ Public Class CloudVisionTests
         Assert.Equal(Results.OperationStatus.Unauthorized, results.Status)
     End Sub
 
+    <Theory>
+    <InlineData(Engine.ReadType.Abbyy)>
+    <InlineData(Engine.ReadType.Google)>
+    <InlineData(Engine.ReadType.Microsoft)>
+    Public Sub AMissingImageIsReportedAsFailed(type As Engine.ReadType)
+        Dim results = ReadAndWait(cloud.NewEngine(cloud.Key), type, Path.Combine(Path.GetTempPath(), "nope.png"))
+        Assert.Equal(Results.OperationStatus.Failed, results.Status)
+    End Sub
+
     <Fact>
     Public Sub EndReadCancelsAReadInProgress()
         Dim engine = cloud.NewEngine(cloud.Key)

@@ -124,6 +124,13 @@ Public Class OverprintTests
     End Sub
 
     <Fact>
+    Public Sub AnInvariantThatLeavesOutAWritablePropertyThrowsOnEnforce()
+        Dim invariant As New DeepCloneInvariant(Of FillableElement)({"BubbleShape", "Fields", "LocationOffset", "Orientation", "SchemaLength", "SizeOffset", "Style"})
+        Dim ex = Assert.Throws(Of InvalidOperationException)(AddressOf invariant.Enforce)
+        Assert.Contains("FillableElement.DeepClone does not copy over the following properties: IsPresluggable.", ex.Message)
+    End Sub
+
+    <Fact>
     Public Sub PreviewOpens()
         Using preview As New frmPrintPreview()
             preview.Show()

@@ -115,6 +115,29 @@ Public Class TemplateTests
     End Sub
 
     <Fact>
+    Public Sub ATemplateMadeFromA100DpiPngRegistersAFieldNearTheBottomRight()
+        ' The image engine saves the drawn page as a 100-dpi PNG, on which a pixel is one unit.
+        Dim png As String = Path.Combine(_Folder, "page100.png")
+        Using images As New Zalbevio.Remark.Image.ImageCollection()
+            GetType(Zalbevio.Remark.Image.ImageCollection).GetField("_Authenticated", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(images, True)
+            Assert.True(images.Load(DrawPage("marked", {(0, 1), (2, 3)}, 500, 800)))
+            images.XDPI = 100 : images.YDPI = 100
+            Assert.True(images.SavePage(png, Zalbevio.Remark.Image.ImageFileType.PNG))
+        End Using
+        ' As template-create makes it: the size is read from the image when the template is saved.
+        Dim t As Template = MakeTemplate(png)
+        t.Pages(0).XDPI = 100 : t.Pages(0).YDPI = 100 : t.Pages(0).ImageWidth = 0 : t.Pages(0).ImageHeight = 0
+        Dim f = DirectCast(t.Pages(0).Fields(0), OMRField)
+        f.Left = FieldLeft + 500 : f.Top = FieldTop + 800 : f.Right = f.Left + 4 * CellWidth : f.Bottom = f.Top + 3 * CellHeight
+
+        Dim invalid As Boolean, warning As String = Nothing
+        Assert.True(t.Save(Path.Combine(_Folder, "test.omr"), invalid, warning))
+        Assert.False(invalid, warning)
+        Assert.Equal(100, t.Pages(0).XDPI)
+        Assert.Equal({"Q1=B", "Q2=", "Q3=D"}, FilledAnswers(f))
+    End Sub
+
+    <Fact>
     Public Sub AFieldOutsideItsBubblesFailsToRegister()
         Dim t As Template = MakeTemplate(DrawPage("blank", {}))
         Dim f = DirectCast(t.Pages(0).Fields(0), OMRField)
