@@ -25,11 +25,11 @@ Public Enum ActivationError
     Unknown = None
     Undefined = None
     AccessTokenInvalid = ManualActivationKeyInvalid
+    InvalidCredentials = ManualActivationKeyInvalid
     BusyOrOffline = ServerError
     NoResponse = ServerError
     SoftwareNotActivated = ActivationRequired
     SoftwareActivationRequired = ActivationRequired
-    InvalidCredentials = ActivationRequired
     FingerprintChange = SystemConfigurationChangeDetected
     SystemChanged = SystemConfigurationChangeDetected
     RegistrationCodeChanged = CredentialsChangeDetected

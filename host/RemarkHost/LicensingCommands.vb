@@ -12,6 +12,7 @@ Module LicensingCommands
         Add("licence-authenticate", Function(a) RunJob(Function(l) l.AuthenticateLicense()))
         Add("licence-activate", Function(a) RunJob(Function(l) l.Authenticate(False)))
         Add("licence-manual-activation", Function(a) RunJob(Function(l)
+                                                                 l.Authenticate(False)
                                                                  l.ShowManualActivationDialog()
                                                                  Return Nothing
                                                              End Function))
@@ -20,9 +21,29 @@ Module LicensingCommands
                                                          Return Nothing
                                                      End Function))
         Add("licence-change-credentials", Function(a) RunJob(Function(l) l.ValidateCredentials(a(0), a(1))))
-        Add("licence-check-updates", Function(a) RunJob(Function(l) l.RequestLatestVersion(False)))
-        Add("licence-alerts", Function(a) RunJob(Function(l) l.RequestAlerts(False)))
+        Add("licence-check-updates", Function(a) RunJob(Function(l)
+                                                             Dim found As Boolean? = Nothing
+                                                             AddHandler l.RequestUpdatesCompleted, Sub(exists) found = exists
+                                                             Return If(l.RequestLatestVersion(False), WaitFor(Function() found), False)
+                                                         End Function))
+        Add("licence-alerts", Function(a) RunJob(Function(l)
+                                                      Dim found As Boolean? = Nothing
+                                                      AddHandler l.RequestAlertsCompleted, Sub(exists) found = exists
+                                                      Return If(l.RequestAlerts(False), WaitFor(Function() found), False)
+                                                  End Function))
     End Sub
+
+    ''' <summary>
+    ''' The update check and the alerts run in the background: pumps events until the request
+    ''' reports (at most 30 seconds) and returns what it reported, Nothing when it did not.
+    ''' </summary>
+    Private Function WaitFor(found As Func(Of Boolean?)) As Object
+        Dim until As DateTime = DateTime.Now.AddSeconds(30)
+        While Not found().HasValue AndAlso DateTime.Now < until
+            Application.DoEvents()
+        End While
+        Return found()
+    End Function
 
     ''' <summary>
     ''' Sets up licensing as the main program does, with the serial number and code of the command

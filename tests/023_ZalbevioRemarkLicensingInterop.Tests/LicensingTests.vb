@@ -57,6 +57,18 @@ Public Class LicensingTests
         GetType(LinkLabel).GetMethod("OnLinkClicked", Flags).Invoke(link, {New LinkLabelLinkClickedEventArgs(link.Links(0))})
     End Sub
 
+    ''' <summary>The control a click at the middle of the given one reaches.</summary>
+    Private Shared Function ControlAt(control As Control) As Control
+        Dim point = control.PointToScreen(New Drawing.Point(control.Width \ 2, control.Height \ 2))
+        Dim target As Control = control.FindForm()
+        Dim child = target.GetChildAtPoint(target.PointToClient(point), GetChildAtPointSkip.Invisible)
+        While child IsNot Nothing
+            target = child
+            child = target.GetChildAtPoint(target.PointToClient(point), GetChildAtPointSkip.Invisible)
+        End While
+        Return target
+    End Function
+
     Private Shared Sub WaitUntil(condition As Func(Of Boolean))
         Dim until = DateTime.Now.AddSeconds(20)
         While Not condition() AndAlso DateTime.Now < until
@@ -185,6 +197,28 @@ Public Class LicensingTests
     End Sub
 
     <Fact>
+    Public Sub ButtonsOfTheActivationWindowsAreReachedByAClick()
+        Using server As New RefusingLicenseServer(), closer As New DialogCloser(), licensing = NewLicensing(server)
+            SetSoftwareActivation(True)
+            Dim windows As New HashSet(Of String), covered As New List(Of String)
+            closer.Respond = Function(form)
+                                 If Not windows.Add(form.Name) Then Return False
+                                 covered.AddRange(form.Controls.Find("tlpFooter", True).Single().Controls.OfType(Of Button)() _
+                                     .Where(Function(b) b.Visible AndAlso ControlAt(b) IsNot b).Select(Function(b) form.Name & "." & b.Name))
+                                 If TypeOf form IsNot ResponseActivations Then Return False
+                                 ClickLink(form, "lnkManualToken")
+                                 Return True
+                             End Function
+
+            licensing.Authenticate(False)
+            licensing.Deactivate()
+
+            Assert.Equal({"DeactivateSoftware", "ManualActivation", "ResponseActivations"}, windows.OrderBy(Function(n) n))
+            Assert.Empty(covered)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub DeactivationIsRefusedAndTheActivationIsKept()
         Using server As New RefusingLicenseServer(), closer As New DialogCloser(), licensing = NewLicensing(server)
             ' An earlier activation leaves its ID in the activation data.
@@ -247,7 +281,7 @@ Public Class LicensingTests
             GetType(SoftwareAuthentication).GetMethod("RequestManualActivation", Flags).Invoke(ActivationOf(licensing), {keyFile})
 
             Assert.Equal(isKept, File.Exists(keyFile))
-            Assert.True(closer.Saw("ResponseActivations"), String.Join(" / ", closer.Shown))
+            Assert.True(closer.Saw("ResponseActivations", "Thank you for choosing Remark."), String.Join(" / ", closer.Shown))
             Assert.True(shutdown())
         End Using
     End Sub
