@@ -16,7 +16,7 @@ Module ExcelReportCommands
         If path.EndsWith(".sql", StringComparison.OrdinalIgnoreCase) Then
             Dim file = IO.Path.ChangeExtension(path, ".db")
             If IO.File.Exists(file) Then IO.File.Delete(file)
-            Dim schema = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "ScoredDataSet.sql")
+            Dim schema = IO.Path.Combine(IO.Path.GetDirectoryName(Reflection.Assembly.GetExecutingAssembly().Location), "ScoredDataSet.sql")
             Using connection As New System.Data.SQLite.SQLiteConnection("Data Source=" & file)
                 connection.Open()
                 Using command As New System.Data.SQLite.SQLiteCommand(IO.File.ReadAllText(schema) & IO.File.ReadAllText(path), connection)
@@ -26,6 +26,20 @@ Module ExcelReportCommands
             path = file
         End If
         Return "Data Source=" & path & ";FailIfMissing=True"
+    End Function
+
+    ''' <summary>The first data set the file holds, or Nothing (a file that can't be read is left to the report's own error).</summary>
+    Private Function FirstDataSet(connection As String) As String
+        Try
+            Using c As New System.Data.SQLite.SQLiteConnection(connection)
+                c.Open()
+                Using command As New System.Data.SQLite.SQLiteCommand("select [Data Set] from QuestionStats limit 1", c)
+                    Return CStr(command.ExecuteScalar())
+                End Using
+            End Using
+        Catch ex As System.Data.SQLite.SQLiteException
+            Return Nothing
+        End Try
     End Function
 
     Private Function Flags(reportType As Type, text As String) As Integer
@@ -42,23 +56,28 @@ Module ExcelReportCommands
     End Function
 
     Sub Register()
-        ' excel102-export REPORTS OUT.xlsx DATASET [test|survey] [KEYFILE]: a survey needs no key;
-        ' a test loads its key file, which the licence check of the answer key guards.
+        ' excel102-export REPORTS OUT.xlsx DATASET [test|survey] [KEYFILE [NAME]]: a survey needs no key
+        ' ("" before a NAME); a test loads its key file, which the licence check of the answer key
+        ' guards. NAME is the data set the reports read, by default the first in the file.
         Add("excel102-export", Function(a)
                                    Dim report As New Excel102()
                                    report.SetError(New HostError())
                                    report.IsTest = a.Length > 3 AndAlso a(3) = "test"
                                    Dim kinds = Flags(GetType(Excel102).Assembly.GetType("Zalbevio.Remark.Analysis.ReportType"), a(0))
-                                   Dim done = report.Export(kinds, a(1), DataSetConnection(a(2)), If(a.Length > 4, a(4), Nothing))
+                                   Dim connection = DataSetConnection(a(2))
+                                   report.DataSet = If(a.Length > 5, a(5), If(FirstDataSet(connection), report.DataSet))
+                                   Dim done = report.Export(kinds, a(1), connection, If(a.Length > 4, a(4), Nothing))
                                    Console.WriteLine("Export {0}: {1}", If(done, "done", "failed"), Sheets(a(1)))
                                    Return If(done, 0, 1)
                                End Function)
-        ' excel11-export REPORTS OUT.xlsx DATASET KEYFILE
+        ' excel11-export REPORTS OUT.xlsx DATASET KEYFILE [NAME]
         Add("excel11-export", Function(a)
                                   Dim report As New Excel11()
                                   report.SetError(New HostError())
                                   Dim kinds = Flags(GetType(Excel11).Assembly.GetType("Zalbevio.Remark.Analysis.ReportType"), a(0))
-                                  Dim done = report.Export(kinds, a(1), DataSetConnection(a(2)), a(3))
+                                  Dim connection = DataSetConnection(a(2))
+                                  report.DataSet = If(a.Length > 4, a(4), If(FirstDataSet(connection), report.DataSet))
+                                  Dim done = report.Export(kinds, a(1), connection, a(3))
                                   Console.WriteLine("Export {0}: {1}", If(done, "done", "failed"), Sheets(a(1)))
                                   Return If(done, 0, 1)
                               End Function)

@@ -8,9 +8,11 @@ Public Class HostError
     ''' <summary>Whether errors are kept from the user.</summary>
     Public Property Silent As Boolean
 
-    Public Sub RaiseError(number As Integer, errorType As Integer, description As String, source As String, title As String, ParamArray rest As Object())
+    ''' <summary>The user's answer: the default button (after the three button texts in rest), as a message box left at its default.</summary>
+    Public Function RaiseError(number As Integer, errorType As Integer, description As String, source As String, title As String, ParamArray rest As Object()) As Integer
         Console.WriteLine(title & ": " & description & " (" & source & ", #" & number & ")")
-    End Sub
+        Return If(rest.Length > 3, CInt(rest(3)), 0)
+    End Function
 
     ''' <summary>A warning or message with no source or title.</summary>
     Public Sub RaiseError(number As Integer, errorType As Integer, description As String)

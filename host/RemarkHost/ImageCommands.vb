@@ -6,7 +6,11 @@ Module ImageCommands
     ''' <summary>A new engine authenticated with --serial/--code, or Nothing (the refusal is printed).</summary>
     Private Function Engine() As ImageCollection
         Dim images As New ImageCollection()
-        If images.Authenticate(Serial, Code) Then Return images
+        Try
+            If images.Authenticate(Serial, Code) Then Return images
+        Catch ex As ArgumentException
+            ' A serial or code of the wrong length: AuthenticatedStatus says so.
+        End Try
         Console.WriteLine("Not authenticated: " & images.AuthenticatedStatus)
         images.Dispose()
         Return Nothing

@@ -45,6 +45,8 @@ Module ScannerCommands
             File.Copy(f, Path.Combine(hopper, Path.GetFileName(f)))
         Next
         Environment.SetEnvironmentVariable("SCANNER_HOPPER", hopper)
+        ' The Datawin driver writes its device log into the current folder when a scan stops.
+        Environment.CurrentDirectory = hopper
 
         _RejectSheet = rejectSheet
         _StopSheet = stopSheet

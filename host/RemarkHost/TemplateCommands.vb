@@ -2,8 +2,9 @@ Imports Zalbevio.Remark
 
 ''' <summary>
 ''' 053: print a template's pages, fields and questions; create a small template and save it;
-''' read a scanned page image against a template and print the answers found. Each job starts
-''' with Template.Authenticate on --serial/--code, the suite's licence check.
+''' read a scanned page image against a template and print the answers found; save a batch
+''' template and show it; search a field's bubbles. Each job but the batch save starts with
+''' Template.Authenticate on --serial/--code, the suite's licence check.
 ''' </summary>
 Module TemplateCommands
 
@@ -13,17 +14,24 @@ Module TemplateCommands
                                  Dim t = OpenTemplate()
                                  If t Is Nothing Then Return 1
                                  t.Read(a(0))
-                                 For Each p In t.Pages.Values
-                                     Console.WriteLine("Page {0}: {1} field(s), {2} x {3} px at {4} dpi", p.ReturnIndex() + 1, p.Fields.Count, p.ImageWidth, p.ImageHeight, p.XDPI)
-                                     For Each f In p.Fields.Values
-                                         Console.WriteLine("  Field {0} ({1}) at {2},{3}-{4},{5}", f.FieldName, f.RecognitionType, f.Left, f.Top, f.Right, f.Bottom)
-                                         For Each q In f.Questions.Values
-                                             Console.WriteLine("    {0}: {1}", q.QuestionName, q.Answers.ValuesAsString(" "))
-                                         Next
-                                     Next
-                                 Next
-                                 Return 0
+                                 Return Show(t)
                              End Function)
+        ' template-batch-save <batch file> <template.omr> <header.omr>...: a batch template, the
+        ' form's template under one or more header templates, named by full path (no licence check:
+        ' a shared method). Every template of a batch needs a page ID field to be read back.
+        Add("template-batch-save", Function(a)
+                                       Dim files = a.Skip(1).Select(Function(f) Path.GetFullPath(f)).ToArray()
+                                       If Not Template.SaveBatch(a(0), files(0), files.Skip(1).ToArray()) Then Return 1
+                                       Console.WriteLine("Saved " & a(0))
+                                       Return 0
+                                   End Function)
+        ' template-batch-show <batch file>: the headers' pages and the form's, merged into one template.
+        Add("template-batch-show", Function(a)
+                                       Dim t = OpenTemplate()
+                                       If t Is Nothing Then Return 1
+                                       If Not t.ReadBatch(a(0)) Then Return 1
+                                       Return Show(t)
+                                   End Function)
         ' template-create <template.omr> <page image> <dpi>: one page with a field of 10 questions
         ' of choices A to E in rows of bubbles 0.5 x 0.3 inch apart, from 1 inch in and down.
         Add("template-create", Function(a)
@@ -46,6 +54,22 @@ Module TemplateCommands
                                    Console.WriteLine("Saved {0}{1}", a(0), If(invalid, ": " & warning, ""))
                                    Return If(invalid, 1, 0)
                                End Function)
+        ' template-bubble-search <page image> <dpi> <left> <top> <right> <bottom>: on a new template
+        ' of that page, the columns and rows of bubbles found in a field drawn over that box
+        ' (hundredths of an inch), as the template editor sizes a new field.
+        Add("template-bubble-search", Function(a)
+                                          Dim t = OpenTemplate()
+                                          If t Is Nothing Then Return 1
+                                          Dim p As New Page()
+                                          t.Pages.Add(p)
+                                          p.ImportImage(a(0), CInt(a(1)))
+                                          Dim f As New OMRField() With {.FieldName = "Search", .Left = CShort(a(2)), .Top = CShort(a(3)), .Right = CShort(a(4)), .Bottom = CShort(a(5))}
+                                          p.Fields.Add(f)
+                                          Dim cols, rows, result As Short
+                                          Dim found = f.BubbleSearch(cols, rows, result)
+                                          Console.WriteLine("{0} column(s), {1} row(s) of bubbles{2}", cols, rows, If(found, "", " (search result " & result & ")"))
+                                          Return If(found, 0, 1)
+                                      End Function)
         ' template-read <template.omr> <scanned page image> <dpi> [page number]: aligns the page's
         ' fields on the image, registers them and prints the choices whose bubbles are filled.
         Add("template-read", Function(a)
@@ -67,6 +91,20 @@ Module TemplateCommands
                                  Return 0
                              End Function)
     End Sub
+
+    ''' <summary>Prints the template's pages, fields and questions.</summary>
+    Private Function Show(t As Template) As Integer
+        For Each p In t.Pages.Values
+            Console.WriteLine("Page {0}: {1} field(s), {2} x {3} px at {4} dpi", p.ReturnIndex() + 1, p.Fields.Count, p.ImageWidth, p.ImageHeight, p.XDPI)
+            For Each f In p.Fields.Values
+                Console.WriteLine("  Field {0} ({1}) at {2},{3}-{4},{5}", f.FieldName, f.RecognitionType, f.Left, f.Top, f.Right, f.Bottom)
+                For Each q In f.Questions.Values
+                    Console.WriteLine("    {0}: {1}", q.QuestionName, q.Answers.ValuesAsString(" "))
+                Next
+            Next
+        Next
+        Return 0
+    End Function
 
     ''' <summary>A template authenticated with the command line's serial and code, or Nothing.</summary>
     Private Function OpenTemplate() As Template

@@ -14,6 +14,12 @@ Module XLSIo14Commands
 
     ''' <summary>The Excel and text commands of 012 (no prefix) and 051 ("12" after the job name).</summary>
     Sub RegisterSpreadsheet(suffix As String, excel As Func(Of Object), text As Func(Of Object))
+        ' The queries' plug-in, handed the error object as for a save or an open.
+        Dim query = Function()
+                        Dim plugIn = excel()
+                        plugIn.SetError(New HostError())
+                        Return plugIn
+                    End Function
         ' excel-save <input.csv> <out.xlsx|out.xls> [sheet] [append]
         Add("excel-save" & suffix, Function(a) SaveGrid(excel(), a(0), a(1), If(a(1).EndsWith(".xls", StringComparison.OrdinalIgnoreCase), 23, 60),
                                                         If(a.Length > 2, a(2), ""), a.Length > 3))
@@ -23,11 +29,11 @@ Module XLSIo14Commands
                                        Dim sheet = If(a.Length > 1, a(1), CType(plugIn.GetSheets(a(0)), String())(0))
                                        Return OpenGrid(plugIn, a(0), sheet, plugIn.GetColumns(a(0), sheet), 60)
                                    End Function)
-        Add("excel-sheets" & suffix, Function(a) Print(excel().GetSheets(a(0))))
-        Add("excel-columns" & suffix, Function(a) Print(excel().GetColumns(a(0), a(1))))
+        Add("excel-sheets" & suffix, Function(a) Print(query().GetSheets(a(0))))
+        Add("excel-columns" & suffix, Function(a) Print(query().GetColumns(a(0), a(1))))
         ' excel-column-values <file> <sheet> <column> [max]: the column's distinct values.
-        Add("excel-column-values" & suffix, Function(a) Print(excel().GetColumnValues(a(0), a(1), a(2), If(a.Length > 3, CInt(a(3)), 0))))
-        Add("excel-valid-sheet-name" & suffix, Function(a) Print({CStr(excel().IsValidSheetName(a(0)))}))
+        Add("excel-column-values" & suffix, Function(a) Print(query().GetColumnValues(a(0), a(1), a(2), If(a.Length > 3, CInt(a(3)), 0))))
+        Add("excel-valid-sheet-name" & suffix, Function(a) Print({CStr(query().IsValidSheetName(a(0)))}))
         ' text-save <input.csv> <out.txt> [tab] [append]
         Add("text-save" & suffix, Function(a) SaveGrid(text(), a(0), a(1), If(a.Length > 2 AndAlso a(2) = "tab", 4, 3), "", a.Length > 3))
         ' text-open <file> <column>...: the grid's columns are named on the command line.
