@@ -33,6 +33,29 @@ Module SendCommands
                               If a.Length > 5 Then oMessage.Attachments.Add(a(5))
                               Return Report(oSender.SendEmail(oMessage), "Email to " & a(3))
                           End Function)
+        ' send-email-window <to> <from> <subject> <body> [zip] <file>...: the email window, which sends through the SMTP settings.
+        Add("send-email-window", Function(a)
+                                     Dim bZip As Boolean = a.Length > 4 AndAlso a(4) = "zip"
+                                     Return Report(NewSender().ShowEmail(a.Skip(If(bZip, 5, 4)).ToArray(), a(0), a(1), a(2), a(3), bZip), "Email to " & a(0))
+                                 End Function)
+        ' send-client-show <to> <subject> <html body> [zip] <file>...: the message opened in the mail client.
+        ' ShowEmailClient returns no result; the mail client tells where the message went.
+        Add("send-client-show", Function(a)
+                                    Dim bZip As Boolean = a.Length > 3 AndAlso a(3) = "zip"
+                                    NewSender().ShowEmailClient(a.Skip(If(bZip, 4, 3)).ToArray(), Zalbevio.Transport.Sender.EmailClients.Outlook, a(0), a(1), a(2), bZip)
+                                    Return 0
+                                End Function)
+        ' send-client-send <to> <subject> <body> <file>...: the message sent through the mail client; to is ";"-separated.
+        Add("send-client-send", Function(a)
+                                    Dim oMessage As New Zalbevio.Transport.EmailMessage With {.Subject = a(1), .Body = a(2)}
+                                    For Each sTo In a(0).Split(";"c)
+                                        oMessage.ToList.Add(New Zalbevio.Transport.EmailAddress(sTo))
+                                    Next
+                                    For Each sFile In a.Skip(3)
+                                        oMessage.Attachments.Add(sFile)
+                                    Next
+                                    Return Report(NewSender().SendEmailClient(oMessage), "Mail client to " & a(0))
+                                End Function)
         ' send-ftp <server[:port]> <user> <password> <file>...
         Add("send-ftp", Function(a)
                             Dim oSender = NewSender()

@@ -134,6 +134,27 @@ Public Class SenderTests
     End Sub
 
     <Fact>
+    Public Sub MailClientMessageHoldsZippedAttachments()
+        ' The mail client's stand-in writes the message it is shown into REMARK_MAIL_FOLDER.
+        Environment.SetEnvironmentVariable("REMARK_MAIL_FOLDER", Path.Combine(_dir, "outbox"))
+        Dim sFile As String = Path.Combine(_dir, "files", "scores.csv")
+        File.WriteAllText(sFile, "id,score" & vbLf & "1,17" & vbLf)
+        AuthenticatedSender().ShowEmailClient({sFile}, Sender.EmailClients.Outlook, "teacher@example.org;head@example.org", "Scores", "<p>Attached.</p>", True)
+        Environment.SetEnvironmentVariable("REMARK_MAIL_FOLDER", Nothing)
+
+        Dim mail As String = File.ReadAllText(Directory.GetFiles(Path.Combine(_dir, "outbox"), "*.eml").Single())
+        Assert.Contains("To: teacher@example.org, head@example.org", mail)
+        Assert.Contains("Subject: Scores", mail)
+        Assert.Contains("<p>Attached.</p>", mail)
+        Dim part As String = mail.Substring(mail.IndexOf("filename=""scores.csv.zip""", StringComparison.Ordinal))
+        Dim data As Byte() = Convert.FromBase64String(part.Split({vbCrLf & vbCrLf}, 2, StringSplitOptions.None)(1).Split("-"c)(0))
+        Using zip As Ionic.Zip.ZipFile = Ionic.Zip.ZipFile.Read(New MemoryStream(data)), ms As New MemoryStream()
+            zip("scores.csv").Extract(ms)
+            Assert.Contains("1,17", Text.Encoding.ASCII.GetString(ms.ToArray()))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub NotAuthenticatedSendsNothing()
         Dim smtpPort As Integer = StartSmtp()
         Dim oSender As New Sender With {.DisplayErrors = False}

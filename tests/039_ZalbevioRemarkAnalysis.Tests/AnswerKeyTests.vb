@@ -83,6 +83,27 @@ Public Class AnswerKeyTests
     End Sub
 
     <Fact>
+    Public Sub LegacyKeyOpensThroughTheLegacyReader()
+        Dim file = Path.Combine(_Folder, "old.key")
+        IO.File.WriteAllLines(file, {"[REPORT]", "TemplateName=quiz.omr",
+            "[GRADESCALE]", "ScaleName=Letter", "Grades=A" & vbTab & "F", "StartValues=60" & vbTab & "0",
+            "[SUBTEST]", "SubtestName=Overall", "[SUBTEST]", "SubtestName=Algebra",
+            "[QUESTION]", "QuestionName=Q1", "IncludeGrade=1", "CorrectPoints=1", "AnswerValues=A" & vbTab & "B" & vbTab & "C", "CorrectAnswers=B", "Subtests=1" & vbTab & "2",
+            "[QUESTION]", "QuestionName=Q2", "IncludeGrade=1", "CorrectPoints=3", "PartialCredit=1", "AnswerValues=A" & vbTab & "B" & vbTab & "C",
+            "CorrectAnswers=(A,C)", "CorrectAnswerPoints=2,1", "Subtests=1"})
+        Using key As New AK.Key()
+            Assert.True(key.OpenFile(file))
+            Assert.Equal("quiz.omr", key.Template)
+            Assert.Equal("B,A,C", String.Join(",", key.Questions.Items().Select(Function(q) q.CorrectAnswers.ValuesAsString(","))))
+            Assert.Equal("Overall,Algebra", key.Groups.First.Name & "," & key.Groups.Last.Name)
+            ' The key's scale goes to the first subtest; Q1 weighs 2 in the second, Q2 is not in it.
+            Assert.Equal("Letter", key.GradeScales(key.Groups.First.GradeScaleID).Name)
+            Assert.Equal(2.0, key.Questions.First.Groups(key.Groups.LastKey).Weight)
+            Assert.False(key.Questions.Last.Groups.Exists(key.Groups.LastKey))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub LegacyKeyFailsThroughTheLegacyReader()
         Dim file = Path.Combine(_Folder, "old.key")
         IO.File.WriteAllText(file, "[REPORT]" & vbCrLf & "Name=Old" & vbCrLf)
