@@ -2,7 +2,8 @@ Imports System.Drawing
 
 ''' <summary>
 ''' The template model's jobs: save and read a template, read marks from a page image, align a
-''' shifted page, and the licence gates in front of them.
+''' shifted page, save and read a batch template, search a field's bubbles, and the licence gates
+''' in front of them.
 ''' </summary>
 Public Class TemplateTests
     Inherits TempFolderTest
@@ -135,6 +136,45 @@ Public Class TemplateTests
         Assert.False(invalid, warning)
         Assert.Equal(100, t.Pages(0).XDPI)
         Assert.Equal({"Q1=B", "Q2=", "Q3=D"}, FilledAnswers(f))
+    End Sub
+
+    ' A saved one-page template with its field named as given, its first question the page ID
+    ' that every template of a batch needs.
+    Private Function SaveBatchPart(fieldName As String) As String
+        Dim t As Template = MakeTemplate(DrawPage(fieldName, {}))
+        Dim f = t.Pages(0).Fields(0)
+        f.FieldName = fieldName
+        f.Questions.Values.First().IDType = Template.IDType.Page
+        Dim file As String = Path.Combine(_Folder, fieldName & ".omr"), invalid As Boolean, warning As String = Nothing
+        Assert.True(t.Save(file, invalid, warning), warning)
+        Return file
+    End Function
+
+    <Fact>
+    Public Sub ABatchTemplateReadsBackAsTheHeadersOverTheForm()
+        Dim form As String = SaveBatchPart("Answers"), header As String = SaveBatchPart("Header")
+        Dim batch As String = Path.Combine(_Folder, "batch.rbt")
+        Assert.True(Template.SaveBatch(batch, form, {header}))
+
+        Dim t As Template = AuthenticatedTemplate()
+        Assert.True(t.ReadBatch(batch))
+        Assert.Equal({"Header", "Answers"}, t.Pages.Values.Select(Function(p) p.Fields(0).FieldName))
+        Assert.Equal(1, t.HeaderCount)
+        Assert.Equal(1, t.HeaderPageCount)
+        Assert.Equal({"Q1", "Q2", "Q3"}, t.Pages(1).Fields(0).Questions.Values.Select(Function(q) q.QuestionName))
+    End Sub
+
+    <Fact>
+    Public Sub BubbleSearchCountsTheBubblesInAFieldsBox()
+        Dim f = DirectCast(MakeTemplate(DrawPage("search", {})).Pages(0).Fields(0), OMRField)
+        Dim cols, rows, result As Short
+        Assert.True(f.BubbleSearch(cols, rows, result))
+        Assert.Equal(New Short() {4, 3, 0}, New Short() {cols, rows, result})
+
+        ' A box with no bubbles in it finds none.
+        f.Left = 500 : f.Right = 700
+        Assert.False(f.BubbleSearch(cols, rows, result))
+        Assert.Equal(New Short() {0, 0, 7}, New Short() {cols, rows, result})
     End Sub
 
     <Fact>
