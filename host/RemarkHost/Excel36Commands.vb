@@ -62,19 +62,8 @@ Public Module Excel36Commands
     ''' over the schema), graded with those correct answers or, with none, a survey.
     ''' </summary>
     Public Function Load(dataSet As String, correct As String, ByRef key As AK.Key, ByRef responses As HostResponses) As clsRQSGroupsStats
-        Dim file = dataSet
-        If dataSet.EndsWith(".sql", StringComparison.OrdinalIgnoreCase) Then
-            file = IO.Path.ChangeExtension(dataSet, ".db")
-            If IO.File.Exists(file) Then IO.File.Delete(file)
-        End If
-        Using connection As New SQLiteConnection("Data Source=" & file)
+        Using connection As New SQLiteConnection("Data Source=" & ExcelReportCommands.DataSetFile(dataSet))
             connection.Open()
-            If file <> dataSet Then
-                Dim schema = IO.Path.Combine(IO.Path.GetDirectoryName(Reflection.Assembly.GetExecutingAssembly().Location), "ScoredDataSet.sql")
-                Using command As New SQLiteCommand(IO.File.ReadAllText(schema) & IO.File.ReadAllText(dataSet), connection)
-                    command.ExecuteNonQuery()
-                End Using
-            End If
 
             ' The definition: the main program's grade scale, the questions with their answers, one
             ' analysis group a subtest keyed by its number, and one form version.

@@ -9,23 +9,26 @@ Imports Zalbevio.Remark.Analysis
 Module ExcelReportCommands
 
     ''' <summary>
-    ''' The connection string of the data set: a SQLite file as it is, or a rows file (.sql) loaded
-    ''' over the data set's schema into a new file beside it.
+    ''' The data set's SQLite file: the file as it is, or a rows file (.sql) loaded over the data
+    ''' set's schema into a new file beside it.
     ''' </summary>
-    Private Function DataSetConnection(path As String) As String
-        If path.EndsWith(".sql", StringComparison.OrdinalIgnoreCase) Then
-            Dim file = IO.Path.ChangeExtension(path, ".db")
-            If IO.File.Exists(file) Then IO.File.Delete(file)
-            Dim schema = IO.Path.Combine(IO.Path.GetDirectoryName(Reflection.Assembly.GetExecutingAssembly().Location), "ScoredDataSet.sql")
-            Using connection As New System.Data.SQLite.SQLiteConnection("Data Source=" & file)
-                connection.Open()
-                Using command As New System.Data.SQLite.SQLiteCommand(IO.File.ReadAllText(schema) & IO.File.ReadAllText(path), connection)
-                    command.ExecuteNonQuery()
-                End Using
+    Friend Function DataSetFile(path As String) As String
+        If Not path.EndsWith(".sql", StringComparison.OrdinalIgnoreCase) Then Return path
+        Dim file = IO.Path.ChangeExtension(path, ".db")
+        If IO.File.Exists(file) Then IO.File.Delete(file)
+        Dim schema = IO.Path.Combine(IO.Path.GetDirectoryName(Reflection.Assembly.GetExecutingAssembly().Location), "ScoredDataSet.sql")
+        Using connection As New System.Data.SQLite.SQLiteConnection("Data Source=" & file)
+            connection.Open()
+            Using command As New System.Data.SQLite.SQLiteCommand(IO.File.ReadAllText(schema) & IO.File.ReadAllText(path), connection)
+                command.ExecuteNonQuery()
             End Using
-            path = file
-        End If
-        Return "Data Source=" & path & ";FailIfMissing=True"
+        End Using
+        Return file
+    End Function
+
+    ''' <summary>The connection string of the data set (see DataSetFile).</summary>
+    Private Function DataSetConnection(path As String) As String
+        Return "Data Source=" & DataSetFile(path) & ";FailIfMissing=True"
     End Function
 
     ''' <summary>The first data set the file holds, or Nothing (a file that can't be read is left to the report's own error).</summary>
