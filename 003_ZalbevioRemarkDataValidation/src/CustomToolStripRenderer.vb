@@ -9,16 +9,16 @@ Public Class CustomToolStripRenderer
     ''' Only selected buttons listed in DangerButtons get the pink fill and red border. Every
     ''' other item gets the default background.
     ''' </summary>
-    Private Sub CustomToolStripRenderer_RenderButtonBackground(sender As Object, e As ToolStripItemRenderEventArgs) Handles MyBase.RenderButtonBackground
+    Protected Overrides Sub OnRenderButtonBackground(e As ToolStripItemRenderEventArgs)
         If Not e.Item.Selected OrElse Not DangerButtons.Any() Then
-            OnRenderButtonBackground(e)
+            MyBase.OnRenderButtonBackground(e)
             Return
         End If
 
         ' TryCast yields Nothing for non-button items, and Nothing is never in the list.
         Dim button As ToolStripButton = TryCast(e.Item, ToolStripButton)
         If Not DangerButtons.Contains(button) Then
-            OnRenderButtonBackground(e)
+            MyBase.OnRenderButtonBackground(e)
         Else
             ' Width and height are one less because DrawRectangle draws one pixel past them,
             ' which keeps the right and bottom border inside the item.

@@ -69,8 +69,9 @@ Friend Class EditorDialog
         ButtonResetGroups = New ToolStripButton("Reset grouping")
         ButtonTips = New ToolStripButton("Value tips")
         ButtonHelp = New ToolStripButton("Help") With {.Alignment = ToolStripItemAlignment.Right}
-        ToolStripMain = New ToolStrip(ButtonOpen, ButtonSave, New ToolStripSeparator(), ButtonNewRule, ButtonKeepRule, ButtonRemoveRule, New ToolStripSeparator(),
-                                      ButtonGroup, ButtonUngroup, ButtonResetGroups, New ToolStripSeparator(), ButtonTips, ButtonHelp)
+        ToolStripMain = New ToolStrip()
+        ToolStripMain.Items.AddRange(New ToolStripItem() {ButtonOpen, ButtonSave, New ToolStripSeparator(), ButtonNewRule, ButtonKeepRule, ButtonRemoveRule, New ToolStripSeparator(),
+                                     ButtonGroup, ButtonUngroup, ButtonResetGroups, New ToolStripSeparator(), ButtonTips, ButtonHelp})
         ToolStripMain.Renderer = New CustomToolStripRenderer() With {.DangerButtons = New List(Of ToolStripButton) From {ButtonRemoveRule}}
 
         ProgressSave = New ToolStripProgressBar() With {.Visible = False}

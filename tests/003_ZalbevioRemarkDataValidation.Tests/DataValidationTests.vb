@@ -123,11 +123,11 @@ Public Class DataValidationTests
         Dim t As Template = MakeTemplate("Q1", "Q2", "Q3")
         Dim file As String = SaveProfile(t, FlagRule(t))
         Dim failure As Exception = Nothing
-        Dim listed As Integer, tips As String = Nothing, closeShown As Boolean
+        Dim listed As Integer, tips As String = Nothing, closeShown, owned As Boolean
 
         ' The window is modal: a timer on its message loop sees the Close button inside the
-        ' window, opens the value tips, fills in rule 2 as a user would, keeps it, saves, ticks
-        ' "run on exit" and closes.
+        ' window, draws the tool strip and finds its buttons on it, opens the value tips, fills
+        ' in rule 2 as a user would, keeps it, saves, ticks "run on exit" and closes.
         Dim timer As New Timer() With {.Interval = 200}
         AddHandler timer.Tick,
             Sub()
@@ -137,6 +137,12 @@ Public Class DataValidationTests
                 Try
                     Dim q2 As String = Q(t, "Q2").Id
                     closeShown = dialog.ButtonClose.Right <= dialog.ButtonClose.Parent.ClientSize.Width
+                    Dim strip As ToolStrip = dialog.ToolStripMain
+                    Using picture As New Drawing.Bitmap(strip.Width, strip.Height)
+                        strip.DrawToBitmap(picture, strip.ClientRectangle)
+                    End Using
+                    owned = {dialog.ButtonOpen, dialog.ButtonSave, dialog.ButtonNewRule, dialog.ButtonKeepRule, dialog.ButtonRemoveRule, dialog.ButtonGroup,
+                             dialog.ButtonUngroup, dialog.ButtonResetGroups, dialog.ButtonTips, dialog.ButtonHelp}.All(Function(b) strip.Items.Contains(b) AndAlso b.Owner Is strip)
                     dialog.ButtonTips.PerformClick()
                     tips = Application.OpenForms.OfType(Of CriteriaTips)().First().RichTextBoxTip.Text
                     With dialog.GridConditions.Rows(0)
@@ -166,6 +172,7 @@ Public Class DataValidationTests
         timer.Dispose()
         Assert.Null(failure)
         Assert.True(closeShown)
+        Assert.True(owned)
         Assert.Equal(2, listed)
         Assert.Contains("[DATE+7]", tips)
         Assert.Equal(file, editor.ActiveProfileName)
