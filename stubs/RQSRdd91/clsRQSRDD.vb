@@ -113,7 +113,11 @@ Namespace RQSRdd91
                 Case isList
                     Dim list = CType(prop.GetValue(owner), Items)
                     For Each field As String In text.Split(ControlChars.Tab)
-                        list.Add(If(field = "", Nothing, If(name = "Subtests", CObj(New QuestionSubtest(Double.Parse(field, NumberStyles.Float, CultureInfo.InvariantCulture))), field)))
+                        If name = "Subtests" Then
+                            list.Add(If(field = "", New QuestionSubtest(0, False), New QuestionSubtest(Double.Parse(field, NumberStyles.Float, CultureInfo.InvariantCulture))))
+                        Else
+                            list.Add(If(field = "", Nothing, field))
+                        End If
                     Next
                 Case prop.PropertyType Is GetType(Boolean)
                     prop.SetValue(owner, If(text = "1" OrElse text = "0", text = "1", Boolean.Parse(text)))
@@ -125,7 +129,7 @@ Namespace RQSRdd91
 
     End Class
 
-    ''' <summary>A 1-based list; a field left empty in the file is held as Nothing and does not exist.</summary>
+    ''' <summary>A 1-based list; a field left empty in the file is held as Nothing and does not exist, except in Subtests, where it is a subtest the question is not in.</summary>
     <ComVisible(True)>
     Public Class Items
         Private ReadOnly _Items As New List(Of Object)
@@ -220,11 +224,12 @@ Namespace RQSRdd91
 
     <ComVisible(True)>
     Public Class QuestionSubtest
-        Public Sub New(ByVal weight As Double)
+        Public Sub New(ByVal weight As Double, Optional ByVal include As Boolean = True)
             Me.Weight = weight
+            Me.Include = include
         End Sub
 
-        Public ReadOnly Property Include As Boolean = True
+        Public ReadOnly Property Include As Boolean
         Public ReadOnly Property Weight As Double
     End Class
 

@@ -90,16 +90,20 @@ Public Class AnswerKeyTests
             "[SUBTEST]", "SubtestName=Overall", "[SUBTEST]", "SubtestName=Algebra",
             "[QUESTION]", "QuestionName=Q1", "IncludeGrade=1", "CorrectPoints=1", "AnswerValues=A" & vbTab & "B" & vbTab & "C", "CorrectAnswers=B", "Subtests=1" & vbTab & "2",
             "[QUESTION]", "QuestionName=Q2", "IncludeGrade=1", "CorrectPoints=3", "PartialCredit=1", "AnswerValues=A" & vbTab & "B" & vbTab & "C",
-            "CorrectAnswers=(A,C)", "CorrectAnswerPoints=2,1", "Subtests=1"})
+            "CorrectAnswers=(A,C)", "CorrectAnswerPoints=2,1", "Subtests=1",
+            "[QUESTION]", "QuestionName=Q3", "AnswerValues=A" & vbTab & "B", "CorrectAnswers=A", "Subtests=" & vbTab & "1"})
         Using key As New AK.Key()
             Assert.True(key.OpenFile(file))
             Assert.Equal("quiz.omr", key.Template)
-            Assert.Equal("B,A,C", String.Join(",", key.Questions.Items().Select(Function(q) q.CorrectAnswers.ValuesAsString(","))))
+            Assert.Equal("B,A,C,A", String.Join(",", key.Questions.Items().Select(Function(q) q.CorrectAnswers.ValuesAsString(","))))
             Assert.Equal("Overall,Algebra", key.Groups.First.Name & "," & key.Groups.Last.Name)
-            ' The key's scale goes to the first subtest; Q1 weighs 2 in the second, Q2 is not in it.
+            ' The key's scale goes to the first subtest; Q1 weighs 2 in the second, Q2 is not in it,
+            ' Q3 is in the second only.
             Assert.Equal("Letter", key.GradeScales(key.Groups.First.GradeScaleID).Name)
             Assert.Equal(2.0, key.Questions.First.Groups(key.Groups.LastKey).Weight)
-            Assert.False(key.Questions.Last.Groups.Exists(key.Groups.LastKey))
+            Assert.False(key.Questions.Items().ElementAt(1).Groups.Exists(key.Groups.LastKey))
+            Assert.Equal(key.Groups.LastKey, key.Questions.Last.Groups.KeyFromIndex(0))
+            Assert.Equal(1, key.Questions.Last.Groups.Count)
         End Using
     End Sub
 
