@@ -354,10 +354,10 @@ internal partial class Module1
         // each other are kept.
         if ((masks[0] & masks[1] & masks[2]) != 0U || masks[0] == 0U || masks[1] == 0U || masks[2] == 0U)
         {
-          masks[0] = 0xFF000000U;
-          masks[1] = 0x00FF0000U;
-          masks[2] = 0x0000FF00U;
-          masks[3] = 0x000000FFU;
+          masks[0] = 0x00FF0000U;
+          masks[1] = 0x0000FF00U;
+          masks[2] = 0x000000FFU;
+          masks[3] = 0xFF000000U;
         }
         else if ((masks[0] & masks[1] & masks[2] & masks[3]) != 0U || masks[3] == 0U)
         {
@@ -904,7 +904,7 @@ internal partial class Module1
             for (uint index = 0; index < 16U; ++index)
             {
               uint red = (uint) palette[index * 4U + 2U];
-              if (red < (index - 1U) * 16U && red > (index + 1U) * 16U)
+              if (red + 16U < index * 16U || red > (index + 1U) * 16U)
                 return false;
             }
           }
@@ -913,7 +913,7 @@ internal partial class Module1
             for (uint index = 0; index < 16U; ++index)
             {
               uint red = (uint) palette[index * 4U + 2U];
-              if (red < (15U - index) * 16U && red > (17U - index) * 16U)
+              if (red < (15U - index) * 16U || red > (17U - index) * 16U)
                 return false;
             }
           }
