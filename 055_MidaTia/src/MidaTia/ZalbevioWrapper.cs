@@ -186,7 +186,8 @@ namespace MidaTia
             device.SetImageParameter((int)camera, 0, 35329, 100);
 
             int cell_shift = 0;
-            device.SetImageParameter((int)camera, 0, 35344, cell_shift);
+            if (index == -1)
+                device.SetImageParameter((int)camera, 0, 35344, cell_shift);
 
             // Barcode slots are numbered from 0 in field order, counting barcode fields only.
             int barcodeIndex = 0;
