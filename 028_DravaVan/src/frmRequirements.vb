@@ -39,7 +39,7 @@ Friend Class frmRequirements
         InitializeComponent()
     End Sub
 
-    Public Sub New(ByRef oIO As Object, iStudentIDIndex As Integer, iTestIDIndex As Integer)
+    Public Sub New(ByRef oIO As Object, iStudentIDIndex As Integer, iTestVersionIndex As Integer)
         Try
             InitializeComponent()
 
@@ -73,7 +73,7 @@ Friend Class frmRequirements
                     End If
 
                     iIndex = cboTestVersion.Items.Add(New ComboBoxItem(oIO.Columns(i).FieldName, i))
-                    If i = iTestIDIndex Then
+                    If i = iTestVersionIndex Then
                         cboTestVersion.SelectedIndex = iIndex
                     End If
 
