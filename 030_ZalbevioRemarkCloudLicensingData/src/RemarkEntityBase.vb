@@ -73,7 +73,6 @@ Public MustInherit Class RemarkEntityBase
     ''' </summary>
     ''' <returns>A unique cryptographic string for REMARK entity that can be used instead of version stamps</returns>
     ''' <remarks></remarks>
-    ''' <history>REMARKLPSV-1000</history>
     Public Overridable Function VersionStampHashString() As String
 
         ' Get the string of the data we want to hash: it has to be reasonably castable to text...
