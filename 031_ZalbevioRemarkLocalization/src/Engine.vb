@@ -292,7 +292,7 @@ Public Class Engine
 
   Public Function GetTranslatedStrings(productIds() As Integer, localeId As Integer, Optional refresh As Boolean = False) As List(Of String)
     Try
-      Dim untranslatedStrings As New List(Of String)
+      Dim translatedStrings As New List(Of String)
       If (refresh = True OrElse IsInitialized(localeId) = False) Then
         Initialize(localeId, productIds, refresh)
       End If
@@ -300,10 +300,10 @@ Public Class Engine
         Dim isLocalized As Boolean = False
         Me.GetLocalizedString(kvp.Key, localeId, isLocalized)
         If (isLocalized = True) Then
-          untranslatedStrings.Add(kvp.Key)
+          translatedStrings.Add(kvp.Key)
         End If
       Next
-      Return (untranslatedStrings)
+      Return (translatedStrings)
     Catch ex As Exception
       Throw
     End Try

@@ -463,7 +463,7 @@ Module Export
 
 			' A top-level JSON object comes back as a JObject, and iterating it late-bound yields
 			' properties with Name and Value.
-			Dim englishStrings = DirectCast(JsonConvert.DeserializeObject(original), Object)
+			Dim englishStrings = JsonConvert.DeserializeObject(original)
 
 			' 2) For each culture to be exported, create a new target file.
 			Dim exportedStringCount As Integer

@@ -54,7 +54,7 @@ Module Import
 
                 ' The map is keyed by base string and holds each string's integer id. It is used
                 ' both to look up a row's key and to find a base string by id.
-                Dim idToStringMap As Dictionary(Of String, Integer) = localizationEngine.GetBaseDictionary(productIds)
+                Dim stringToIdMap As Dictionary(Of String, Integer) = localizationEngine.GetBaseDictionary(productIds)
 
                 For sheetIndex = 0 To workbook.TabSheets.Count - 1
                     Dim worksheet = workbook.Worksheets(sheetIndex)
@@ -83,7 +83,7 @@ Module Import
                                 ' as a new base string when the id cell is blank and forcing is
                                 ' on, then by its numeric id. A row that matches none of these is
                                 ' dropped without error.
-                                If idToStringMap.ContainsKey(key) Then
+                                If stringToIdMap.ContainsKey(key) Then
                                     ' The base string already exists, save a localized string associated with this base string
                                     localizedStrings.Add(New TranslatedString With {.LocaleID = destinationCulture.LCID,
                                                                                     .Key = key,
@@ -93,11 +93,11 @@ Module Import
                                     localizedStrings.Add(New TranslatedString With {.LocaleID = destinationCulture.LCID,
                                                                                     .Key = key,
                                                                                     .Value = translation})
-                                ElseIf (idToStringMap.ContainsValue(id)) Then
+                                ElseIf (stringToIdMap.ContainsValue(id)) Then
                                     ' For an id match, the key is replaced by the stored base
                                     ' string. The map is scanned linearly, and the first entry
                                     ' with that id wins.
-                                    key = idToStringMap.Where(Function(_KV) _KV.Value = id).First.Key
+                                    key = stringToIdMap.Where(Function(_KV) _KV.Value = id).First.Key
                                     localizedStrings.Add(New TranslatedString With {.LocaleID = destinationCulture.LCID,
                                                                                     .Key = key,
                                                                                     .Value = translation})

@@ -496,11 +496,11 @@ Module Transform
                 If Not String.IsNullOrWhiteSpace(item) Then
 
                     ' is the item within a comment?
-                    Dim commentCode As Integer = Common.GetCommentDirectiveLocation(tempLine, searchPosition, openerPos, closerPos)
+                    Dim commentLocation As Integer = Common.GetCommentDirectiveLocation(tempLine, searchPosition, openerPos, closerPos)
 
                     ' A literal opening after a comment starts is commented out, and so is every
                     ' later one, so scanning stops.
-                    If (commentCode >= 0) AndAlso (commentCode < openerPos) Then
+                    If (commentLocation >= 0) AndAlso (commentLocation < openerPos) Then
 
                         Exit Do
 
@@ -530,7 +530,7 @@ Module Transform
                             ' cut out along with the text.
                             tempLine = tempLine.Substring(0, openerPos) & replacement & tempLine.Substring(closerPos + 1)
 
-                            commentCode = tempLine.IndexOf("'")
+                            commentLocation = tempLine.IndexOf("'")
 
                             ' Shifts the scan past the inserted text. For "Hello" with quotes 6
                             ' apart, the 26-character replacement moves it by 26 - 6 + 1 = 21.
