@@ -58,38 +58,39 @@ namespace MidaTia
         /// </summary>
         public void ConnectDevice()
         {
-            // 4400 goes to both cameras as 4105. The transporter receives it converted from pixels
-            // to millimetres and divided by 10. The cameras themselves are configured with 1400.
-            int documentLengthInMM = 44 * 100;
+            // 4400 goes to both cameras as the maximum height. The transporter receives it converted
+            // from pixels to millimetres and divided by 10. The cameras themselves are configured
+            // with 1400.
+            int documentLengthInPixels = 44 * 100;
             device.InitializeDevice();
             device.ResetIpBoard();
 
-            device.SetIpParameter(0, 8193, 0);
-            device.SetIpParameter(1, 8193, 0);
+            device.SetIpParameter(0, HemeraSS.IE5G_CONFIG_IP_INTEGER_CAMERA_CHANNEL, 0);
+            device.SetIpParameter(1, HemeraSS.IE5G_CONFIG_IP_INTEGER_CAMERA_CHANNEL, 0);
 
             // These pairs scale with DPI. At 200 DPI camera 0 gets 100 and 300, and camera 1 gets
             // 320 and 520.
-            device.SetIpParameter(0, 4103, 50 * device.GetDPI() / 100);
-            device.SetIpParameter(0, 4104, 150 * device.GetDPI() / 100);
-            device.SetIpParameter(1, 4103, 160 * device.GetDPI() / 100);
-            device.SetIpParameter(1, 4104, 260 * device.GetDPI() / 100);
+            device.SetIpParameter(0, HemeraSS.DS_CONFIG_IP_INTEGER_START_LINES, 50 * device.GetDPI() / 100);
+            device.SetIpParameter(0, HemeraSS.DS_CONFIG_IP_INTEGER_STOP_LINES, 150 * device.GetDPI() / 100);
+            device.SetIpParameter(1, HemeraSS.DS_CONFIG_IP_INTEGER_START_LINES, 160 * device.GetDPI() / 100);
+            device.SetIpParameter(1, HemeraSS.DS_CONFIG_IP_INTEGER_STOP_LINES, 260 * device.GetDPI() / 100);
 
-            device.SetIpParameter(0, 4105, documentLengthInMM);
-            device.SetIpParameter(1, 4105, documentLengthInMM);
+            device.SetIpParameter(0, HemeraSS.DS_CONFIG_IP_INTEGER_MAX_HEIGHT, documentLengthInPixels);
+            device.SetIpParameter(1, HemeraSS.DS_CONFIG_IP_INTEGER_MAX_HEIGHT, documentLengthInPixels);
 
-            device.SetIpParameter(0, 4097, 16 * 225);
-            device.SetIpParameter(1, 4097, 16 * 225);
+            device.SetIpParameter(0, HemeraSS.DS_CONFIG_IP_INTEGER_LINE_LENGTH, 16 * 225);
+            device.SetIpParameter(1, HemeraSS.DS_CONFIG_IP_INTEGER_LINE_LENGTH, 16 * 225);
 
-            // 4160 is set to 1 on camera 0 only.
-            device.SetIpParameter(0, 4160, 1);
-            device.SetIpParameter(1, 4160, 0);
+            // Horizontal flip is set on camera 0 only.
+            device.SetIpParameter(0, HemeraSS.DS_CONFIG_IP_INTEGER_HORIZONTAL_FLIP, 1);
+            device.SetIpParameter(1, HemeraSS.DS_CONFIG_IP_INTEGER_HORIZONTAL_FLIP, 0);
 
-            int configurationStatus = 0;
-            int documentLengthInMM_int = 1400;
+            int maxSpeed = 0;
+            int transporterSpeed = 1400;
 
-            device.ConfigureCamera(0, documentLengthInMM_int, false, ref configurationStatus);
-            device.ConfigureCamera(1, documentLengthInMM_int, true, ref configurationStatus);
-            device.ConfigureTransporter(documentLengthInMM_int, (int)(Tools.PixelsToMilimeters(documentLengthInMM, device.GetDPI()) / 10d));
+            device.ConfigureCamera(0, transporterSpeed, false, ref maxSpeed);
+            device.ConfigureCamera(1, transporterSpeed, true, ref maxSpeed);
+            device.ConfigureTransporter(transporterSpeed, (int)(Tools.PixelsToMilimeters(documentLengthInPixels, device.GetDPI()) / 10d));
         }
 
         public void DisconnectDevice()
@@ -111,22 +112,22 @@ namespace MidaTia
         /// </summary>
         public void EnableOmrProcessingOnCamera(Camera camera)
         {
-            device.SetIpParameter((int)camera, 8199, 1);
-            device.SetIpParameter((int)camera, 8193, 2);
-            device.SetIpParameter((int)camera, 16656, 3000);
-            device.SetIpParameter((int)camera, 16657, 3000);
-            device.SetImageParameter((int)camera, 0, 32769, 1);
-            device.SetImageParameter((int)camera, 0, 32771, 100);
+            device.SetIpParameter((int)camera, HemeraSS.IE5G_CONFIG_IP_INTEGER_TRANSPORTER_ENABLE, 1);
+            device.SetIpParameter((int)camera, HemeraSS.IE5G_CONFIG_IP_INTEGER_CAMERA_CHANNEL, 2);
+            device.SetIpParameter((int)camera, HemeraSS.IE5G_CONFIG_IP_INTEGER_OMR_HORIZONTAL_RESOLUTION, 3000);
+            device.SetIpParameter((int)camera, HemeraSS.IE5G_CONFIG_IP_INTEGER_OMR_VERTICAL_RESOLUTION, 3000);
+            device.SetImageParameter((int)camera, 0, HemeraSS.IE5G_CONFIG_IMAGE_INTEGER_PROCESS_ENABLE, 1);
+            device.SetImageParameter((int)camera, 0, HemeraSS.IE5G_CONFIG_IMAGE_INTEGER_IMAGE_TYPE, HemeraSS.DS_IMAGE_TYPE_OMR_RESULT);
         }
 
         public void EnableImageDownloadOnCamera(Camera camera)
         {
-            device.SetIpParameter((int)camera, 8199, 1);
-            device.SetIpParameter((int)camera, 8193, 2);
-            device.SetImageParameter((int)camera, 1, 32785, device.GetDPI());
-            device.SetImageParameter((int)camera, 1, 32784, device.GetDPI());
-            device.SetImageParameter((int)camera, 1, 32769, normalImageProcess);
-            device.SetImageParameter((int)camera, 1, 32771, 1);
+            device.SetIpParameter((int)camera, HemeraSS.IE5G_CONFIG_IP_INTEGER_TRANSPORTER_ENABLE, 1);
+            device.SetIpParameter((int)camera, HemeraSS.IE5G_CONFIG_IP_INTEGER_CAMERA_CHANNEL, 2);
+            device.SetImageParameter((int)camera, 1, HemeraSS.IE5G_CONFIG_IMAGE_INTEGER_VERTICAL_RESOLUTION, device.GetDPI());
+            device.SetImageParameter((int)camera, 1, HemeraSS.IE5G_CONFIG_IMAGE_INTEGER_HORIZONTAL_RESOLUTION, device.GetDPI());
+            device.SetImageParameter((int)camera, 1, HemeraSS.IE5G_CONFIG_IMAGE_INTEGER_PROCESS_ENABLE, normalImageProcess);
+            device.SetImageParameter((int)camera, 1, HemeraSS.IE5G_CONFIG_IMAGE_INTEGER_IMAGE_TYPE, HemeraSS.DS_IMAGE_TYPE_JPEG);
         }
 
         public void StartScan()
@@ -170,7 +171,7 @@ namespace MidaTia
                 throw new ArgumentException("Page.ColumnWidth has wrong value");
             }
 
-            device.SetImageParameter((int)camera, 0, 35328, outputResolution);
+            device.SetImageParameter((int)camera, 0, HemeraSS.IE5G_CONFIG_IMAGE_INTEGER_OMR_RASTER_DENOMINATOR, outputResolution);
 
             // The optional attribute must hold an integer, or Convert.ToInt32 throws. It is
             // rescaled to device pixels.
@@ -178,16 +179,15 @@ namespace MidaTia
             if (index != -1)
             {
                 int xShiftInPixels = Tools.RescaleLengthInPixels(Convert.ToInt32(page.Attributes.Values[index]), device.GetDPI(), 100);
-                device.SetImageParameter((int)camera, 0, 35344, xShiftInPixels);
+                device.SetImageParameter((int)camera, 0, HemeraSS.IE5G_CONFIG_IMAGE_INTEGER_OMR_SAMPLE_SHIFT, xShiftInPixels);
             }
 
-            int omr_threshold = 100;
-            device.SetImageParameter((int)camera, 0, 35330, omr_threshold);
-            device.SetImageParameter((int)camera, 0, 35329, 100);
+            device.SetImageParameter((int)camera, 0, HemeraSS.IE5G_CONFIG_IMAGE_INTEGER_OMR_HEIGHT_PERCENT, 100);
+            device.SetImageParameter((int)camera, 0, HemeraSS.IE5G_CONFIG_IMAGE_INTEGER_OMR_WIDTH_PERCENT, 100);
 
             int cell_shift = 0;
             if (index == -1)
-                device.SetImageParameter((int)camera, 0, 35344, cell_shift);
+                device.SetImageParameter((int)camera, 0, HemeraSS.IE5G_CONFIG_IMAGE_INTEGER_OMR_SAMPLE_SHIFT, cell_shift);
 
             // Barcode slots are numbered from 0 in field order, counting barcode fields only.
             int barcodeIndex = 0;

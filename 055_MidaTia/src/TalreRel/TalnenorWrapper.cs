@@ -83,12 +83,12 @@ namespace TalreRel
         public void SendToIP(ref HemeraSS device, int cameraId, int imageId, int barcodeId)
         {
             Dictionary<int, int> parameters = new Dictionary<int, int>();
-            parameters.Add(35585, orientationInDegrees);
-            parameters.Add(35586, left);
-            parameters.Add(35588, top);
-            parameters.Add(35587, right);
-            parameters.Add(35589, bottom);
-            parameters.Add(35584, type);
+            parameters.Add(HemeraSS.IE5G_CONFIG_IMAGE_INTEGER_OMR_BARCODE_ORIENTATION, orientationInDegrees);
+            parameters.Add(HemeraSS.IE5G_CONFIG_IMAGE_INTEGER_OMR_BARCODE_LEFT, left);
+            parameters.Add(HemeraSS.IE5G_CONFIG_IMAGE_INTEGER_OMR_BARCODE_TOP, top);
+            parameters.Add(HemeraSS.IE5G_CONFIG_IMAGE_INTEGER_OMR_BARCODE_RIGHT, right);
+            parameters.Add(HemeraSS.IE5G_CONFIG_IMAGE_INTEGER_OMR_BARCODE_BOTTOM, bottom);
+            parameters.Add(HemeraSS.IE5G_CONFIG_IMAGE_INTEGER_OMR_BARCODE_TYPE, type);
 
             foreach (var parameter in parameters)
             {
@@ -156,13 +156,13 @@ namespace TalreRel
         public void SendToIP(ref HemeraSS device, int cameraId, int imageId, int freeFieldId)
         {
             Dictionary<int, int> parameters = new Dictionary<int, int>();
-            parameters.Add(35840, enable);
-            parameters.Add(35841, left);
-            parameters.Add(35842, right);
-            parameters.Add(35843, top);
-            parameters.Add(35844, bottom);
-            parameters.Add(35845, refVal0);
-            parameters.Add(35846, refVal1);
+            parameters.Add(HemeraSS.IE5G_CONFIG_IMAGE_INTEGER_OMR_FREE_FIELD_ENABLE, enable);
+            parameters.Add(HemeraSS.IE5G_CONFIG_IMAGE_INTEGER_OMR_FREE_FIELD_LEFT, left);
+            parameters.Add(HemeraSS.IE5G_CONFIG_IMAGE_INTEGER_OMR_FREE_FIELD_RIGHT, right);
+            parameters.Add(HemeraSS.IE5G_CONFIG_IMAGE_INTEGER_OMR_FREE_FIELD_TOP, top);
+            parameters.Add(HemeraSS.IE5G_CONFIG_IMAGE_INTEGER_OMR_FREE_FIELD_BOTTOM, bottom);
+            parameters.Add(HemeraSS.IE5G_CONFIG_IMAGE_INTEGER_OMR_FREE_FIELD_REF_VAL_0, refVal0);
+            parameters.Add(HemeraSS.IE5G_CONFIG_IMAGE_INTEGER_OMR_FREE_FIELD_REF_VAL_1, refVal1);
 
             foreach (var parameter in parameters)
             {

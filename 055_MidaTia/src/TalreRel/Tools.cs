@@ -35,7 +35,7 @@ namespace TalreRel
         /// <returns>Length in mm</returns>
         public static double InchesToMilimeters(double lengthInInches)
         {
-            return (double)lengthInInches * 25.4;
+            return lengthInInches * 25.4;
         }
 
         /// <summary>
