@@ -122,15 +122,15 @@ Friend Class SrSeries
 
     Public Function EjectSheet(Optional immediately As Boolean = False) As Boolean
         If _Reader.Tracing Then Reader.WriteTraceLog(New StackTrace(True), "")
-        ' Mode 1 is used when the scan is cancelled or an immediate eject is asked for, and mode 3
-        ' otherwise. RejectSheet uses 2 and 4 in the same way.
-        Return SkDvSrBaseApi.SkDv_ReqEjectForm(deviceId, If((_Reader.CancelScan OrElse immediately), 1, 3)) = 0
+        ' SKDV_EJECT_MAIN is used when the scan is cancelled or an immediate eject is asked for, and
+        ' SKDV_EJECT_MAIN_NEXT otherwise. RejectSheet uses the SELECT pair in the same way.
+        Return SkDvSrBaseApi.SkDv_ReqEjectForm(deviceId, If((_Reader.CancelScan OrElse immediately), SKDV_EJECT_MAIN, SKDV_EJECT_MAIN_NEXT)) = 0
     End Function
 
     Public Function RejectSheet(Optional immediately As Boolean = False) As Boolean
         If _Reader.Tracing Then Reader.WriteTraceLog(New StackTrace(True), "")
         If _Reader.Config.Rejecter Then
-            Return SkDvSrBaseApi.SkDv_ReqEjectForm(deviceId, If((_Reader.CancelScan OrElse immediately), 2, 4)) = 0
+            Return SkDvSrBaseApi.SkDv_ReqEjectForm(deviceId, If((_Reader.CancelScan OrElse immediately), SKDV_EJECT_SELECT, SKDV_EJECT_SELECT_NEXT)) = 0
         Else
             ' Without a rejecter fitted, a rejected sheet takes the normal eject path.
             Return EjectSheet()
@@ -162,14 +162,14 @@ Friend Class SrSeries
         ' (7440 \ 2) * 2 is 7440. New Byte(7440) allocates 7441 bytes, because a VB array bound is
         ' the upper index, so the buffer is one byte larger than the size passed in.
         Dim bufferSize As Integer = (7440 \ 2) * 2 'Avoids buffer overflow
-        Dim springMarkDataBuffer As Byte() = New Byte(bufferSize) {}
-        Dim reedSwitchMarkDataBuffer As Byte() = New Byte(bufferSize) {}
-        Dim hasSpringMarks As Boolean = (SkDvSrBaseApi.SkDv_ReqGetMarks(deviceId, 0, markInfo(0), springMarkDataBuffer(0), bufferSize) = 0 AndAlso bufferSize > 0)
+        Dim frontMarkDataBuffer As Byte() = New Byte(bufferSize) {}
+        Dim backMarkDataBuffer As Byte() = New Byte(bufferSize) {}
+        Dim hasFrontMarks As Boolean = (SkDvSrBaseApi.SkDv_ReqGetMarks(deviceId, SKDV_FRONT, markInfo(0), frontMarkDataBuffer(0), bufferSize) = 0 AndAlso bufferSize > 0)
         ' This flag is an Integer rather than a Boolean, and CInt(True) is -1 in VB. Every later
         ' test therefore uses <> 0, never = 1.
-        Dim hasReedSwitchMarks As Integer = 0
+        Dim hasBackMarks As Integer = 0
         If (duplex) Then
-            hasReedSwitchMarks = CInt(SkDvSrBaseApi.SkDv_ReqGetMarks(deviceId, 1, markInfo(1), reedSwitchMarkDataBuffer(0), bufferSize) = 0 AndAlso bufferSize > 0)
+            hasBackMarks = CInt(SkDvSrBaseApi.SkDv_ReqGetMarks(deviceId, SKDV_BACK, markInfo(1), backMarkDataBuffer(0), bufferSize) = 0 AndAlso bufferSize > 0)
         End If
 
         'Barcode data
@@ -184,20 +184,20 @@ Friend Class SrSeries
 
         ' A sheet with no marks and no barcodes raises no PreprocessSheet or ReadSheet and goes
         ' straight to eject.
-        If (hasSpringMarks OrElse hasReedSwitchMarks <> 0 OrElse barcodeCount > 0) Then
+        If (hasFrontMarks OrElse hasBackMarks <> 0 OrElse barcodeCount > 0) Then
             ' Placeholder 1x1 arrays mean event handlers never receive Nothing, even for a side
             ' that was not read.
-            Dim springMarks As Short(,) = New Short(0, 0) {}
-            Dim reedSwitchMarks As Short(,) = New Short(0, 0) {}
+            Dim frontMarks As Short(,) = New Short(0, 0) {}
+            Dim backMarks As Short(,) = New Short(0, 0) {}
             Dim barcodes As String() = New String(0) {}
 
             'Convert to Form space
-            If hasSpringMarks Then
-                springMarks = Reader.ConvertDataToMultiDimensionalMarkArray(markInfo(0).iRows, markInfo(0).iColumns, _Template.Columns, springMarkDataBuffer)
+            If hasFrontMarks Then
+                frontMarks = Reader.ConvertDataToMultiDimensionalMarkArray(markInfo(0).iRows, markInfo(0).iColumns, _Template.Columns, frontMarkDataBuffer)
             End If
 
-            If hasReedSwitchMarks <> 0 Then
-                reedSwitchMarks = Reader.ConvertDataToMultiDimensionalMarkArray(markInfo(1).iRows, markInfo(1).iColumns, _Template.Columns, reedSwitchMarkDataBuffer)
+            If hasBackMarks <> 0 Then
+                backMarks = Reader.ConvertDataToMultiDimensionalMarkArray(markInfo(1).iRows, markInfo(1).iColumns, _Template.Columns, backMarkDataBuffer)
             End If
 
             If (barcodeCount > 0) Then
@@ -207,7 +207,7 @@ Friend Class SrSeries
             Dim reject As Boolean
 
             'Fire preprocess event
-            RaiseEvent PreprocessSheet(sheetNumber, If(hasSpringMarks, markInfo(0).iRows, 0), If(hasReedSwitchMarks <> 0, markInfo(1).iRows, 0), springMarks, reedSwitchMarks, barcodes, reject, stopScan)
+            RaiseEvent PreprocessSheet(sheetNumber, If(hasFrontMarks, markInfo(0).iRows, 0), If(hasBackMarks <> 0, markInfo(1).iRows, 0), frontMarks, backMarks, barcodes, reject, stopScan)
 
             ' Returning here skips EjectSheet, AfterSheet and the CancelScan update below. A
             ' stopScan set in the same PreprocessSheet call is not applied for this sheet.
@@ -232,8 +232,8 @@ Friend Class SrSeries
                     frontImageFileName = Path.Combine(Path.GetTempPath, Guid.NewGuid().ToString & ".tif")
                     Dim saveImageData As SK_DV_IMAGE_DATA_CONF = New SK_DV_IMAGE_DATA_CONF
                     saveImageData.iColorType = _Reader.Config.ColorDepth
-                    saveImageData.iFace = 0   'Front
-                    saveImageData.iRotate = 0
+                    saveImageData.iFace = SKDV_FRONT
+                    saveImageData.iRotate = SKIM_IMAGE_ROTATE_0
                     saveImageData.iResolution = _Reader.Config.Resolution
                     saveImageData.rectCutout = New SkDvSrSeriesPrm.RECT()
                     ' If the form size query fails, a fixed cutout is used. The bottom is 1.2 *
@@ -244,8 +244,8 @@ Friend Class SrSeries
                     saveImageData.rectCutout.right = CInt(If(returnCode = 0, imageSize.cx, 135.128000137831 + (_Template.Columns * 42.1640000430073)))
 
                     Dim saveImage As SK_DV_IMAGE_FILE_CONF = New SK_DV_IMAGE_FILE_CONF
-                    saveImage.iEncoder = 4
-                    saveImage.iParam = 2
+                    saveImage.iEncoder = SKIM_ENCODE_TIFF
+                    saveImage.iParam = SKIM_ENCODE_TIFF_PRM_LZW
 
                     returnCode = SkDvSr3500ImgApi.SkDv_SaveImageData(deviceId, saveImageData, saveImage, frontImageFileName)
                     ' SkDv_SaveImageData reports success as 1, while most other Sk calls here
@@ -258,7 +258,7 @@ Friend Class SrSeries
                     If duplex Then
                         ' The back image reuses every setting from the front and changes only the
                         ' face.
-                        saveImageData.iFace = 1   'Back
+                        saveImageData.iFace = SKDV_BACK
 
                         backImageFileName = Path.Combine(Path.GetTempPath, Guid.NewGuid().ToString & ".tif")
 
@@ -269,7 +269,7 @@ Friend Class SrSeries
                     End If
                 End If
 
-                RaiseEvent ReadSheet(sheetNumber, springMarks, reedSwitchMarks, barcodes, frontImageFileName, backImageFileName)
+                RaiseEvent ReadSheet(sheetNumber, frontMarks, backMarks, barcodes, frontImageFileName, backImageFileName)
 
                 If _Reader.Config.PrinterActive Then
                     Dim printStr As String = String.Empty
@@ -315,8 +315,8 @@ Friend Class SrSeries
 
             Dim returnCode As Integer
             Dim startTime As Date = Now()
-            Dim springMarks As Short(,) = New Short(0, 0) {}
-            Dim reedSwitchMarks As Short(,) = New Short(0, 0) {}
+            Dim frontMarks As Short(,) = New Short(0, 0) {}
+            Dim backMarks As Short(,) = New Short(0, 0) {}
             Dim barcodes As String() = New String(0) {}
             Dim retryBarcodes As Boolean
             Dim reject As Boolean
@@ -327,14 +327,14 @@ Friend Class SrSeries
             'Mark data
             Dim markInfo As SK_DV_MARK_INFO() = New SK_DV_MARK_INFO(1) {}
             Dim bufferSize As Integer = (7440 \ 2) * 2 'Avoids buffer overflow
-            Dim springMarkDataBuffer As Byte() = New Byte(bufferSize) {}
-            Dim reedSwitchMarkDataBuffer As Byte() = New Byte(bufferSize) {}
+            Dim frontMarkDataBuffer As Byte() = New Byte(bufferSize) {}
+            Dim backMarkDataBuffer As Byte() = New Byte(bufferSize) {}
             Dim duplex As Boolean = (_Reader.Config.Duplex AndAlso _Reader.Config.DuplexForm)
             ' The _Now mark calls count a nonzero return as success, the opposite of
             ' SkDv_ReqGetMarks in single-sheet mode. A sheet counts as having marks only if
             ' bufferSize is also still positive.
-            Dim hasSpringMarks As Boolean = (0 <> SkDvSr11000Api.SkDv_GetContDataMarks_Now(deviceId, 0, markInfo(0), springMarkDataBuffer(0), bufferSize)) AndAlso (bufferSize > 0)
-            Dim hasReedSwitchMarks As Boolean = (duplex) AndAlso (0 <> SkDvSr11000Api.SkDv_GetContDataMarks_Now(deviceId, 1, markInfo(1), reedSwitchMarkDataBuffer(0), bufferSize)) AndAlso (bufferSize > 0)
+            Dim hasFrontMarks As Boolean = (0 <> SkDvSr11000Api.SkDv_GetContDataMarks_Now(deviceId, SKDV_FRONT, markInfo(0), frontMarkDataBuffer(0), bufferSize)) AndAlso (bufferSize > 0)
+            Dim hasBackMarks As Boolean = (duplex) AndAlso (0 <> SkDvSr11000Api.SkDv_GetContDataMarks_Now(deviceId, SKDV_BACK, markInfo(1), backMarkDataBuffer(0), bufferSize)) AndAlso (bufferSize > 0)
 
             'Barcode data
             Dim barcodeCount As Integer = 0
@@ -346,7 +346,7 @@ Friend Class SrSeries
                 End If
             End If
 
-            If (hasSpringMarks OrElse hasReedSwitchMarks OrElse (barcodeCount > 0)) Then
+            If (hasFrontMarks OrElse hasBackMarks OrElse (barcodeCount > 0)) Then
 
                 'Fill barcodes for event
                 If barcodeCount > 0 Then
@@ -356,26 +356,26 @@ Friend Class SrSeries
                 End If
 
                 'Convert to Form space
-                If hasSpringMarks Then
-                    springMarks = Reader.ConvertDataToMultiDimensionalMarkArray(markInfo(0).iRows, markInfo(0).iColumns, _Template.Columns, springMarkDataBuffer)
+                If hasFrontMarks Then
+                    frontMarks = Reader.ConvertDataToMultiDimensionalMarkArray(markInfo(0).iRows, markInfo(0).iColumns, _Template.Columns, frontMarkDataBuffer)
                 End If
 
-                If hasReedSwitchMarks Then
-                    reedSwitchMarks = Reader.ConvertDataToMultiDimensionalMarkArray(markInfo(1).iRows, markInfo(1).iColumns, _Template.Columns, reedSwitchMarkDataBuffer)
+                If hasBackMarks Then
+                    backMarks = Reader.ConvertDataToMultiDimensionalMarkArray(markInfo(1).iRows, markInfo(1).iColumns, _Template.Columns, backMarkDataBuffer)
                 End If
 
                 'Fire preprocess event
-                RaiseEvent PreprocessSheet(sheetNumber, If(hasSpringMarks, markInfo(0).iRows, 0), If(hasReedSwitchMarks, markInfo(1).iRows, 0), springMarks, reedSwitchMarks, barcodes, reject, stopScan)
-                printEject.iStop = CInt(If(stopScan, 1, 0))
-                printEject.iReject = CInt(If(reject, 1, 0))
+                RaiseEvent PreprocessSheet(sheetNumber, If(hasFrontMarks, markInfo(0).iRows, 0), If(hasBackMarks, markInfo(1).iRows, 0), frontMarks, backMarks, barcodes, reject, stopScan)
+                printEject.iStop = If(stopScan, 1, 0)
+                printEject.iReject = If(reject, 1, 0)
                 printEject.iPrint = 0
 
                 If (_Reader.Config.Printer AndAlso _Reader.Config.PrinterActive) Then
                     'Fire BeforePrint event
-                    RaiseEvent BeforePrintContinuous(sheetNumber, If(hasSpringMarks, markInfo(0).iRows, 0), If(hasReedSwitchMarks, markInfo(1).iRows, 0), springMarks, reedSwitchMarks, barcodes, print, printString)
+                    RaiseEvent BeforePrintContinuous(sheetNumber, If(hasFrontMarks, markInfo(0).iRows, 0), If(hasBackMarks, markInfo(1).iRows, 0), frontMarks, backMarks, barcodes, print, printString)
                     ' Printing is requested only when the handler asks for it and the string is
                     ' not blank.
-                    printEject.iPrint = CInt(If(print AndAlso Not String.IsNullOrWhiteSpace(printString), 1, 0))
+                    printEject.iPrint = If(print AndAlso Not String.IsNullOrWhiteSpace(printString), 1, 0)
                     If print Then
                         ' The text is padded with 42 spaces and then cut to exactly 42 characters,
                         ' which also keeps ToCharArray(0, 42) in range. For example, "ABC" becomes
@@ -393,7 +393,7 @@ Friend Class SrSeries
 
             ' An entry is stored even when nothing was read. A repeated sheet number overwrites
             ' the earlier entry.
-            preprocessCache(sheetNumber) = New SrPreprocessStatus(sheetNumber, springMarks, reedSwitchMarks, barcodes, retryBarcodes, hasSpringMarks, hasReedSwitchMarks, barcodeCount, reject, stopScan, print, printString, If(hasSpringMarks, markInfo(0).iRows, 0), If(hasReedSwitchMarks, markInfo(1).iRows, 0), ellapsedTime)
+            preprocessCache(sheetNumber) = New SrPreprocessStatus(sheetNumber, frontMarks, backMarks, barcodes, retryBarcodes, hasFrontMarks, hasBackMarks, barcodeCount, reject, stopScan, print, printString, If(hasFrontMarks, markInfo(0).iRows, 0), If(hasBackMarks, markInfo(1).iRows, 0), ellapsedTime)
         Catch ex As Exception
             ' Exceptions are handled here so that none leaves the callback and returns into the
             ' driver.
@@ -449,7 +449,7 @@ Friend Class SrSeries
                             Dim backImageFileName As String = String.Empty
                             If _Reader.Config.Image AndAlso _Reader.Config.ImagingEnabled Then
                                 frontImageFileName = Path.Combine(Path.GetTempPath(), Guid.NewGuid.ToString & ".jpg")
-                                returnCode = SkDvSr11000Api.SkDv_SaveContJpegImage(deviceId, 0, frontImageFileName)
+                                returnCode = SkDvSr11000Api.SkDv_SaveContJpegImage(deviceId, SKDV_FRONT, frontImageFileName)
                                 If returnCode <> 1 Then
                                     System.Diagnostics.EventLog.WriteEntry(My.Application.Info.AssemblyName, String.Format(CultureInfo.InvariantCulture, My.Resources.ExceptionFunctionCallFailed, "SkDv_SaveContJpegImage:Front", returnCode), EventLogEntryType.Warning)
                                 End If
@@ -457,7 +457,7 @@ Friend Class SrSeries
                                 'If image is duplex, get both front/back
                                 If duplex Then
                                     backImageFileName = Path.Combine(Path.GetTempPath(), Guid.NewGuid.ToString & ".jpg")
-                                    returnCode = SkDvSr11000Api.SkDv_SaveContJpegImage(deviceId, 1, backImageFileName)
+                                    returnCode = SkDvSr11000Api.SkDv_SaveContJpegImage(deviceId, SKDV_BACK, backImageFileName)
                                     If returnCode <> 1 Then
                                         System.Diagnostics.EventLog.WriteEntry(My.Application.Info.AssemblyName, String.Format(CultureInfo.InvariantCulture, My.Resources.ExceptionFunctionCallFailed, "SkDv_SaveContJpegImage:Back", returnCode), EventLogEntryType.Warning)
                                     End If
@@ -486,14 +486,14 @@ Friend Class SrSeries
                 Dim contFeedResult As SK_CONT_FEED_RESULT = New SK_CONT_FEED_RESULT()
                 If SkDvSr11000Api.SkDv_GetContFeedResult(deviceId, contFeedResult) = 1 Then
                     'The empty flag is wrong (bad documentation), and always seems to be set on SR-8000 models.
-                    If ((contFeedResult.DvStatus And &HFFFFFF80) = &H20028880) Then
+                    If ((contFeedResult.DvStatus And SKDV_STS_DEVICE_STA_MASK) = SKDV_STS_DEVICE_ST_Q1) Then
                         Status = DeviceStatus.Empty
                     Else
                         Select Case contFeedResult.iResult
-                            Case 0 : Status = DeviceStatus.Normal
-                            Case 1 : Status = DeviceStatus.Error
-                            Case 2 : Status = DeviceStatus.Prompt
-                            Case 3 : Status = DeviceStatus.Cancel
+                            Case SKDV_CFR_NORMAL : Status = DeviceStatus.Normal
+                            Case SKDV_CFR_ERROR : Status = DeviceStatus.Error
+                            Case SKDV_CFR_WINDOW_NG : Status = DeviceStatus.Prompt
+                            Case SKDV_CFR_CANCEL : Status = DeviceStatus.Cancel
                             Case Else : Status = DeviceStatus.Other
                         End Select
                     End If
@@ -628,20 +628,20 @@ Friend Class SrSeries
                 For faceIndex As Integer = 0 To 1
                     imageConfig.Face(faceIndex).iEnable = If(deviceInfo.Image1.dwOption > 0 _
                         AndAlso _Reader.Config.ImagingEnabled _
-                        AndAlso _Reader.Config.Image, 1, 0)
+                        AndAlso _Reader.Config.Image, SKDV_ENABLE, SKDV_DISABLE)
 
                     'Ensure that the back of the form is disabled if we are only doing a single-sided form.
-                    If imageConfig.Face(faceIndex).iEnable = 1 AndAlso faceIndex = 1 Then
+                    If imageConfig.Face(faceIndex).iEnable = SKDV_ENABLE AndAlso faceIndex = SKDV_BACK Then
                         If Not (_Reader.Config.Duplex AndAlso _Reader.Config.DuplexForm) Then
-                            imageConfig.Face(faceIndex).iEnable = 0
+                            imageConfig.Face(faceIndex).iEnable = SKDV_DISABLE
                         End If
                     End If
 
                     imageConfig.Face(faceIndex).iColorType = If(_Reader.Config.ColorDepth = Config.ReaderColorDepth.Color, 0, 1)
-                    imageConfig.Face(faceIndex).iEncoder = 2
+                    imageConfig.Face(faceIndex).iEncoder = SKIM_ENCODE_JPEG
                     imageConfig.Face(faceIndex).iParam = 85
-                    imageConfig.Face(faceIndex).iRotate = 0
-                    imageConfig.Face(faceIndex).iResoMode = 1
+                    imageConfig.Face(faceIndex).iRotate = SKIM_IMAGE_ROTATE_0
+                    imageConfig.Face(faceIndex).iResoMode = SKDV_RESO_MODE_300DPI
                     imageConfig.Face(faceIndex).iResolution = _Reader.Config.Resolution
                 Next
 
@@ -667,20 +667,20 @@ Friend Class SrSeries
                 If _Reader.Config.ImagingEnabled AndAlso _Reader.Config.Image Then
                     ' The side is 1 for duplex and 2 for front only. It is set to 0 when imaging
                     ' is off.
-                    imageConfig.iScanningSide = CShort(If(_Reader.Config.DuplexForm AndAlso _Reader.Config.Duplex, 1, 2))
-                    imageConfig.iLightColor(0) = CShort(If(_Reader.Config.ColorDepth = Config.ReaderColorDepth.Color, 0, 1))
-                    imageConfig.iLightColor(1) = CShort(If(_Reader.Config.ColorDepth = Config.ReaderColorDepth.Color, 0, 1))
+                    imageConfig.iScanningSide = If(_Reader.Config.DuplexForm AndAlso _Reader.Config.Duplex, 1, 2)
+                    imageConfig.iLightColor(0) = If(_Reader.Config.ColorDepth = Config.ReaderColorDepth.Color, SKDV_LIGHT_COLOR, SKDV_LIGHT_GRAYSCALE)
+                    imageConfig.iLightColor(1) = If(_Reader.Config.ColorDepth = Config.ReaderColorDepth.Color, SKDV_LIGHT_COLOR, SKDV_LIGHT_GRAYSCALE)
                     ' The resolution is mapped downward. For example, 240 gives type 2 and 100
                     ' gives type 4.
                     Select Case _Reader.Config.Resolution
                         Case Is >= 300
-                            imageConfig.iResoType = 1
+                            imageConfig.iResoType = SKDV_RESO_TYPE_300DPI
                         Case Is >= 200
-                            imageConfig.iResoType = 2
+                            imageConfig.iResoType = SKDV_RESO_TYPE_200DPI
                         Case Is >= 150
-                            imageConfig.iResoType = 3
+                            imageConfig.iResoType = SKDV_RESO_TYPE_150DPI
                         Case Else
-                            imageConfig.iResoType = 4
+                            imageConfig.iResoType = SKDV_RESO_TYPE_100DPI
                     End Select
                 Else
                     imageConfig.iScanningSide = 0
@@ -696,14 +696,14 @@ Friend Class SrSeries
     Private Sub InitializeBarcode(deviceInfo As SK_DV_DEVICE_INFO)
         If _Reader.Tracing Then Reader.WriteTraceLog(New StackTrace(True), "")
 
-        ' Bit &H20000000 in Main.dwOption must be set. If it is not, NumberOfConfiguredBarcodes
-        ' keeps its previous value.
-        If ((deviceInfo.Main.dwOption And &H20000000) <> &H20000000) Then
+        ' Bit SKDV_OPT_UNIT_BCR in Main.dwOption must be set. If it is not,
+        ' NumberOfConfiguredBarcodes keeps its previous value.
+        If ((deviceInfo.Main.dwOption And SKDV_OPT_UNIT_BCR) <> SKDV_OPT_UNIT_BCR) Then
             'This scanner doesn't support barcode reading, exit out
             Return
         End If
 
-        Dim barcodeLimit As Integer = 10
+        Dim barcodeLimit As Integer = SKDV_BCR_AREA_MAX
         _NumberOfConfiguredBarcodes = 0
         Select Case _Reader.Config.ReaderType
             Case Config.Model.SekonicSR8000Hybrid
@@ -776,13 +776,13 @@ Friend Class SrSeries
                 ' first.
                 Select Case True
                     Case frontEnabled AndAlso backEnabled
-                        barcodeConfig.iScanningSide = 1            'Both
+                        barcodeConfig.iScanningSide = SKDV_SIDE_BOTH
                     Case frontEnabled
-                        barcodeConfig.iScanningSide = 2            'Front only
+                        barcodeConfig.iScanningSide = SKDV_SIDE_FRONT
                     Case backEnabled
-                        barcodeConfig.iScanningSide = 3            'Back only
+                        barcodeConfig.iScanningSide = SKDV_SIDE_BACK
                     Case Else
-                        barcodeConfig.iScanningSide = 0            'Disabled
+                        barcodeConfig.iScanningSide = SKDV_SIDE_NONE
                 End Select
 
                 returnCode = SkDvSrOptionApi.SkDv_SetBcrConfEx(deviceId, barcodeConfig)
@@ -861,11 +861,11 @@ Friend Class SrSeries
             End If
 
             Dim printerIsActive As Boolean = _Reader.Config.Printer AndAlso _Reader.Config.PrinterActive
-            printerConfig.iEnable = CInt(If(printerIsActive, 1, 0))
+            printerConfig.iEnable = If(printerIsActive, SKDV_ENABLE, SKDV_DISABLE)
             If printerIsActive Then
                 printerConfig.iStartPos = _Reader.Config.PrinterDistance
                 ' The print mode is 2 for continuous feed and 1 for single sheets.
-                printerConfig.iPrintMode = CInt(If(_Reader.Config.Continuous, 2, 1))
+                printerConfig.iPrintMode = If(_Reader.Config.Continuous, SKDV_PRINT_MODE_FEED_AND_PRINT, SKDV_PRINT_MODE_AFTER_FEED)
             End If
             returnCode = SkDvSrOptionApi.SkDv_SetPrinterConf(deviceId, printerConfig)
             If returnCode <> 0 Then
@@ -973,7 +973,7 @@ Friend Class SrSeries
                 ' empty.
                 While (Not _Reader.CancelScan AndAlso (sheetCount < maxSheets OrElse maxSheets < 0))
                     returnCode = SkDvSr3500ImgApi.SkDv_ReqScanForm(deviceId)
-                    If (returnCode And &HFFFFFF80) = &H20028880 Then   'Reader is empty.
+                    If (returnCode And SKDV_STS_DEVICE_STA_MASK) = SKDV_STS_DEVICE_ST_Q1 Then   'Reader is empty.
                         Exit While
                     End If
                     If returnCode <> 0 Then
