@@ -412,7 +412,7 @@ Friend Module SkDvSrSeriesPrm
 
 #End Region
 
-    ' クラシックはほぼ未対応 #215
+    ' クラシックはほぼ未対応
 
 #Region "eject command parameter data"
 

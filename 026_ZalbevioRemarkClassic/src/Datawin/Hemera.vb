@@ -100,7 +100,7 @@ Friend Class Hemera
             End If
             Try
                 Try
-                    ' BUG 8784: verify we have a proper number of pages
+                    ' Verify we have a proper number of pages
                     If _Template.Pages.Count > 2 OrElse (Not _Template.Duplex AndAlso _Template.Pages.Count > 1) Then
                         Throw New Exception(My.Resources.ExceptionDatawinTooManyPagesError)
                     End If
@@ -200,7 +200,7 @@ Friend Class Hemera
         Try
             '---  definitions for objects in this call
             Dim _sd As SheetData = Nothing
-            Dim abortProcessing As Boolean = False ' for BUG 14861
+            Dim abortProcessing As Boolean = False
             Dim sheetNumber As Integer
 
             Dim resultData As MidaTia.ResultData = Nothing
