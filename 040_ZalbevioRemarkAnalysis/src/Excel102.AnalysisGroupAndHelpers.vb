@@ -20,13 +20,13 @@ Partial Public Class Excel102
         Try
 
             Dim iCurrentRow As Integer = 1
-            Dim sCurrentRow As String
+            Dim sTitle As String
 
             'Add Title, "Analysis Group"
-            sCurrentRow = My.Resources.ReportTitleAnalysisGroup
+            sTitle = My.Resources.ReportTitleAnalysisGroup
             ' PrintTitle moves iCurrentRow forward by 5. From row 1 the title takes rows 2-3, the
             ' tagline row 4, and the first table starts at row 6.
-            PrintTitle(sCurrentRow, iCurrentRow, oSheet, 5)
+            PrintTitle(sTitle, iCurrentRow, oSheet, 5)
 
             'Name first tab
             oSheet.Name = My.Resources.ReportTitleAnalysisGroup

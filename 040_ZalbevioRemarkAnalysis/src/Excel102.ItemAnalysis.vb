@@ -78,7 +78,7 @@ Partial Public Class Excel102
             End If
 
             'Add the chart
-            Dim oChart As IChartShape = CType(oSheet, ITabSheet).Charts.Add()
+            Dim oChart As IChartShape = oSheet.Charts.Add()
 
             ' The value axis is fixed at 0 to 100, the scale of a percentage.
             oChart.PrimaryValueAxis.MinimumValue = 0

@@ -51,7 +51,7 @@ Partial Public Class Excel102
             PrintTitle(My.Resources.ReportTitleBasicItemAnalysisStatistics, nCurrentRow, oSheet, nLastCol)
 
             'Rename sheet
-            CType(oSheet, ITabSheet).Name = My.Resources.ReportTitleBasicItemAnalysisStatistics
+            oSheet.Name = My.Resources.ReportTitleBasicItemAnalysisStatistics
 
             'Title Header
             Dim nHeaderRow1 As Integer = nCurrentRow
@@ -182,7 +182,7 @@ Partial Public Class Excel102
             PrintTitle(My.Resources.ReportTitleItemStatistics, nRow, oSheet, 15)
 
             'Rename sheet
-            CType(oSheet, ITabSheet).Name = My.Resources.ReportTitleItemStatistics
+            oSheet.Name = My.Resources.ReportTitleItemStatistics
 
             'Additional headers
             Dim nHeaderRow1 As Integer = nRow
@@ -326,7 +326,7 @@ Partial Public Class Excel102
             PrintTitle(My.Resources.ReportTitleTestItemStats, nRow, oSheet, 9)
 
             'Rename sheet
-            CType(oSheet, ITabSheet).Name = My.Resources.ReportTitleTestItemStats
+            oSheet.Name = My.Resources.ReportTitleTestItemStats
 
             'Additional headers
             Dim nHeaderRow1 As Integer = nRow
@@ -442,7 +442,7 @@ Partial Public Class Excel102
             PrintTitle(My.Resources.ReportTitleQuestionMean, nRow, oSheet, 7)
 
             'Rename sheet
-            CType(oSheet, ITabSheet).Name = My.Resources.ReportTitleQuestionMean
+            oSheet.Name = My.Resources.ReportTitleQuestionMean
 
             'Title Header
             Dim nHeaderRow As Integer = nRow

@@ -46,7 +46,7 @@ Partial Public Class Excel102
                 End If
 
                 Dim dBenchmark As Double
-                Dim bIsStudentTestName As Boolean
+                Dim bHasBenchmark As Boolean
 
 
                 ' oBenchmarks is indexed by subtest number minus 1. Subtests beyond its length
@@ -54,10 +54,10 @@ Partial Public Class Excel102
                 ' them.
                 If i <= oBenchmarks.Count Then
                     dBenchmark = oBenchmarks(i - 1).Item2
-                    bIsStudentTestName = oBenchmarks(i - 1).Item1
+                    bHasBenchmark = oBenchmarks(i - 1).Item1
                 Else
                     dBenchmark = getSanitaryData(oConnection, "select mean/[total possible points]*100 from teststats where [data set] = """ & EscapeSqlText(DataSet) & """  and  subtest = " & i)
-                    bIsStudentTestName = False
+                    bHasBenchmark = False
                 End If
 
                 Dim oRespondentData As New DataTable
@@ -72,7 +72,7 @@ Partial Public Class Excel102
                 iTestStartRowIndex = iCurrentRowIndex
                 oSheet.Range(iCurrentRowIndex, iFirstColumnLetterIndex + 2).Text = GetObjectFromQuery(oConnection, "select [subtest name] from subtests where subtest = " & i)
 
-                If bIsStudentTestName Then
+                If bHasBenchmark Then
                     oSheet.Range(iCurrentRowIndex, iFirstColumnLetterIndex + 3).Text = My.Resources.Benchmark
                     oSheet.Range(iCurrentRowIndex, iFirstColumnLetterIndex + 3).HorizontalAlignment = ExcelHAlign.HAlignRight
                     oSheet.Range(iCurrentRowIndex, iFirstColumnLetterIndex + 4).Number = dBenchmark

@@ -24,7 +24,7 @@ Partial Public Class Excel102
 
             '------------------------------------------------------------------------------------------------------------------------------------
             Dim RowIndex As Integer = 1 'we will use this to insert rows into the worksheet.  Because we add rows dynamically, we don't know exactly where we are inserting
-            Dim ColIndex As Integer
+            Dim HeaderRowIndex As Integer
             Dim ColumnMaxIndex As Integer = 1 'used to figure out how many columns to span for the title
             ' Column layout: 1 holds labels, 2 the whole-test score, 3 to 5 extra credit,
             ' objective and subjective, and 6 onward the remaining subtests.
@@ -35,7 +35,7 @@ Partial Public Class Excel102
             Dim SubjectiveColIndex As Integer = 5
             Dim SubtestColIndex As Integer = 6  'this lets us print all of the subtests
 
-            Dim sLeftColTitle As String
+            Dim sStandardDevQuery As String
 
 
             ' The last column belongs to the highest subtest. Subtests 2 to _NumSubtests take
@@ -50,13 +50,13 @@ Partial Public Class Excel102
             oSheet.Name = My.Resources.Resources.ReportTitleTestStats
 
 
-            ' Despite its name, ColIndex holds a row: the first table row, where the headings go.
+            ' HeaderRowIndex is the first table row, where the headings go.
             ' It stays fixed while RowIndex advances, and later gives the top row for the subtest
             ' columns, the shading and the outer border.
-            ColIndex = RowIndex
+            HeaderRowIndex = RowIndex
             'print column headings
             '------------------------------------------------------------------------------
-            PrintTestStatReportCol(oSheet, oConnection, ColIndex, ScoreColIndex, 1)
+            PrintTestStatReportCol(oSheet, oConnection, HeaderRowIndex, ScoreColIndex, 1)
 
             'print subheaders
             oSheet.Range(RowIndex, ExtraCreditColIndex).Text = My.Resources.Resources.ExtraCredit
@@ -171,14 +171,14 @@ Partial Public Class Excel102
             oSheet.Range(RowIndex, ScoreDataColIndex).Text = My.Resources.Resources.StandardDev
             'need to build free-style query for Standard Dev
 
-            sLeftColTitle = "SELECT " & If(Me._ContainsExtraCredit = True, "[Standard Deviation Extra Credit],", "0,") & "[Standard DeviationObjective]"
+            sStandardDevQuery = "SELECT " & If(Me._ContainsExtraCredit = True, "[Standard Deviation Extra Credit],", "0,") & "[Standard DeviationObjective]"
             ' The fields must come out in the order extra credit, objective, subjective, because
             ' they fill consecutive columns starting at the extra credit column. A part the test
             ' lacks selects 0 rather than being dropped, so objective still lands in column 4.
-            sLeftColTitle &= If(Me._ContainsSubjective = True, ",[Standard DeviationSubjective]", ",0")
-            sLeftColTitle &= " FROM TestStats where [data set] = """ & Replace(DataSet, """", """""") & """ "
+            sStandardDevQuery &= If(Me._ContainsSubjective = True, ",[Standard DeviationSubjective]", ",0")
+            sStandardDevQuery &= " FROM TestStats where [data set] = """ & Replace(DataSet, """", """""") & """ "
 
-            FillRowWithRow(RowIndex, ExtraCreditColIndex, oSheet, getRowFromQuery(oConnection, sLeftColTitle))
+            FillRowWithRow(RowIndex, ExtraCreditColIndex, oSheet, getRowFromQuery(oConnection, sStandardDevQuery))
 
 
             '------------------------------------------------------------------------------
@@ -299,7 +299,7 @@ Partial Public Class Excel102
                 ' Subtest 1 already filled the score column. Subtests 2 to _NumSubtests go in
                 ' column 6 onward, one column each. With fewer than two subtests this loop does
                 ' not run.
-                PrintTestStatReportCol(oSheet, oConnection, ColIndex, SubtestColIndex + index - 2, index)
+                PrintTestStatReportCol(oSheet, oConnection, HeaderRowIndex, SubtestColIndex + index - 2, index)
             Next index
 
             'shade the other columns the same color as the answer list
@@ -307,18 +307,18 @@ Partial Public Class Excel102
                 ' Every even column (score, objective, then every other subtest) is shaded from
                 ' the heading row to the last row, giving alternating bands.
                 If index Mod 2 = 0 Then
-                    oSheet.Range(ColIndex, index, RowIndex, index).CellStyle.Color = AnswerListColor
+                    oSheet.Range(HeaderRowIndex, index, RowIndex, index).CellStyle.Color = AnswerListColor
                 End If
             Next index
 
 
             ' The border is drawn after every column is filled so it encloses the subtest columns
             ' too.
-            oSheet.Range(ColIndex, ScoreDataColIndex, RowIndex, ColumnMaxIndex).BorderAround(ExcelLineStyle.Medium)
+            oSheet.Range(HeaderRowIndex, ScoreDataColIndex, RowIndex, ColumnMaxIndex).BorderAround(ExcelLineStyle.Medium)
 
             ' The format covers the whole block; cells holding text, such as labels and
             ' unavailable markers, keep their text.
-            oSheet.Range(ColIndex, ScoreDataColIndex, RowIndex, ColumnMaxIndex).NumberFormat = My.Resources.Resources.NumberFormatDecimal
+            oSheet.Range(HeaderRowIndex, ScoreDataColIndex, RowIndex, ColumnMaxIndex).NumberFormat = My.Resources.Resources.NumberFormatDecimal
 
             ' This runs last so column widths fit the final contents.
             oSheet.UsedRange.AutofitColumns()
