@@ -23,7 +23,7 @@ Partial Public Class Excel11
             Dim m As Integer
             Dim FirstRow As Integer
             Dim headercol As Integer
-            Dim sMean As String
+            Dim sAnswerCount As String
             Dim oAnswer As Answer
             Dim oQuestion As Question
 
@@ -68,16 +68,16 @@ Partial Public Class Excel11
             FirstRow = r
             For Each oQuestion In oAnswerKey.Questions
 
-                ' Despite its name, sMean is a count: the non-empty cells of the question less
+                ' sAnswerCount is a count: the non-empty cells of the question less
                 ' those holding the N/A choice text. It is the denominator of every percentage in
                 ' the row.
-                sMean = "COUNTA(Data!" & oQuestion.Reference & ")"
+                sAnswerCount = "COUNTA(Data!" & oQuestion.Reference & ")"
 
                 ' The N/A answer is found by numeric value. When none matches, N/A entries stay in
                 ' the count.
                 Dim NAAnswer As Answer = oQuestion.Answers.Find(Function(item) item.NumericValue = Val(oQuestion.NotApplicableResponseValue.ToString))
                 If Not NAAnswer Is Nothing Then
-                    sMean = "(" & sMean & "-COUNTIF(Data!" & oQuestion.Reference & ",""" & NAAnswer.Choice & """))"
+                    sAnswerCount = "(" & sAnswerCount & "-COUNTIF(Data!" & oQuestion.Reference & ",""" & NAAnswer.Choice & """))"
                 End If
 
                 ' Questions with no answers get no row at all.
@@ -127,7 +127,7 @@ Partial Public Class Excel11
                             ' 12/40*100 = 30.
                             oSheet.Range(r, col).Formula = "COUNTIF(Data!" & Res.StudentSurveyResponseValuesExcelName & oQuestion.Reference & _
                                                             ",INDEX(Data!" & Res.ResponseValuesExcelName & oQuestion.Reference & "," & oQuestion.Answers.IndexOf(oAnswer) + 1 & "))" & _
-                                                            "/" & sMean & "*100"
+                                                            "/" & sAnswerCount & "*100"
                             oSheet.Range(r, col).NumberFormat = Res.DecimalFormat
                         End If
                         col = col + 1
@@ -170,7 +170,7 @@ Partial Public Class Excel11
             Dim r As Integer = 1
             Dim c As Integer = 1
             Dim FirstRow As Integer
-            Dim sMean As String
+            Dim sAnswerCount As String
             Dim oQuestion As Question
 
             '**********************************************************
@@ -255,11 +255,11 @@ Partial Public Class Excel11
             For Each oQuestion In oAnswerKey.Questions
                 ' Same count as in the basic analysis: non-empty responses less those equal to the
                 ' N/A choice.
-                sMean = "COUNTA(Data!" & oQuestion.Reference & ")"
+                sAnswerCount = "COUNTA(Data!" & oQuestion.Reference & ")"
 
                 Dim NAAnswer As Answer = oQuestion.Answers.Find(Function(item) item.NumericValue = Val(oQuestion.NotApplicableResponseValue.ToString))
                 If Not NAAnswer Is Nothing Then
-                    sMean = "(" & sMean & "-COUNTIF(Data!" & oQuestion.Reference & ",""" & NAAnswer.Choice & """))"
+                    sAnswerCount = "(" & sAnswerCount & "-COUNTIF(Data!" & oQuestion.Reference & ",""" & NAAnswer.Choice & """))"
                 End If
 
                 If oQuestion.Answers.Count > 0 Then
@@ -277,11 +277,11 @@ Partial Public Class Excel11
                     ' Example: 50 respondents, 48 counted, 3 blank gives sample 45 and missing 5.
                     oSheet.Range(r, 1).Text = oQuestion.Name
                     ' Number of Cases
-                    oSheet.Range(r, 2).Formula = sMean & "-(COUNTIF(Data!" & oQuestion.Reference & ",Data!" & Res.ResponseBlankExcelName & oQuestion.Reference & _
+                    oSheet.Range(r, 2).Formula = sAnswerCount & "-(COUNTIF(Data!" & oQuestion.Reference & ",Data!" & Res.ResponseBlankExcelName & oQuestion.Reference & _
                                                                        ")+COUNTIF(Data!" & oQuestion.Reference & ",Data!" & Res.ResponseMissingExcelName & oQuestion.Reference & _
                                                                        ")+COUNTIF(Data!" & oQuestion.Reference & ",""(*""))"    'skip blank and NA responses returned as Missing (*) 
                     ' Number of missing
-                    oSheet.Range(r, 3).Formula = "(" & _NumRespondents & "-" & sMean & ")+(COUNTIF(Data!" & oQuestion.Reference & ",Data!" & Res.ResponseBlankExcelName & oQuestion.Reference & _
+                    oSheet.Range(r, 3).Formula = "(" & _NumRespondents & "-" & sAnswerCount & ")+(COUNTIF(Data!" & oQuestion.Reference & ",Data!" & Res.ResponseBlankExcelName & oQuestion.Reference & _
                                                                        ")+COUNTIF(Data!" & oQuestion.Reference & ",Data!" & Res.ResponseMissingExcelName & oQuestion.Reference & _
                                                                        ")+COUNTIF(Data!" & oQuestion.Reference & ",""(*""))"
                     'Mean
@@ -291,7 +291,7 @@ Partial Public Class Excel11
                     'Standard Deviation
                     oSheet.Range(r, 6).Formula = "STDEV(Data!" & Res.StudentSurveyResponseValuesExcelName & oQuestion.Reference & ")"
                     'Standard Error
-                    oSheet.Range(r, 7).Formula = "STDEV(Data!" & Res.StudentSurveyResponseValuesExcelName & oQuestion.Reference & ")/SQRT(" & sMean & "-(COUNTIF(Data!" & oQuestion.Reference & ",Data!" & Res.ResponseBlankExcelName & oQuestion.Reference & _
+                    oSheet.Range(r, 7).Formula = "STDEV(Data!" & Res.StudentSurveyResponseValuesExcelName & oQuestion.Reference & ")/SQRT(" & sAnswerCount & "-(COUNTIF(Data!" & oQuestion.Reference & ",Data!" & Res.ResponseBlankExcelName & oQuestion.Reference & _
                                                                        ")+COUNTIF(Data!" & oQuestion.Reference & ",Data!" & Res.ResponseMissingExcelName & oQuestion.Reference & _
                                                                        ")+COUNTIF(Data!" & oQuestion.Reference & ",""(*"")))"    'skip blank and NA responses returned as Missing (*) 
                     'Skewness 

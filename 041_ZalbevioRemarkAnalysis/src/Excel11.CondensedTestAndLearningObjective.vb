@@ -40,7 +40,7 @@ Partial Public Class Excel11
 
             'print title for the condensed test report
             PrintTitle(My.Resources.CondensedTestReport, iRow, oSheet, 8 + coltotal, 10)
-            DirectCast(oSheet, Syncfusion.XlsIO.ITabSheet).Name = My.Resources.CondensedTestReport
+            oSheet.Name = My.Resources.CondensedTestReport
 
             'print summary data
             oSheet(iRow, 1, iRow, 2).Merge()
@@ -321,7 +321,7 @@ Partial Public Class Excel11
             'print title for the class leaning objective report
             iRow = 1
             PrintTitle(My.Resources.ClassLearningObjReport, iRow, oSheet, 13, 10)
-            DirectCast(oSheet, Syncfusion.XlsIO.ITabSheet).Name = My.Resources.ClassLearningObjReport
+            oSheet.Name = My.Resources.ClassLearningObjReport
 
             'print the column headers
             j = iRow

@@ -180,13 +180,13 @@ Partial Public Class Excel11
 
     Private Function ExportItemAnalysisGraph(ByRef oSheet As IWorksheet, ByRef oAnswerKey As Key) As Boolean
         Try
-            Dim iCurrentColumnIndexLeft As Integer = 1
+            Dim iCurrentRowIndex As Integer = 1
             Dim iCurrentColumnIndexRight As Integer = 6
             oSheet.Name = My.Resources.Resources.ItemAnalysisGraph
             ' The row index after this call is taken as the first row of the graphs.
-            PrintTitle(My.Resources.Resources.ItemAnalysisGraph, iCurrentColumnIndexLeft, oSheet, 9, 10)
+            PrintTitle(My.Resources.Resources.ItemAnalysisGraph, iCurrentRowIndex, oSheet, 9, 10)
 
-            Dim iStartRowIndex As Integer = iCurrentColumnIndexLeft
+            Dim iStartRowIndex As Integer = iCurrentRowIndex
             Dim iLastRowIndexLeft As Integer
             Dim iQuestionCounter As Integer
 
@@ -194,17 +194,17 @@ Partial Public Class Excel11
                 ' Questions without answers are skipped and take no slot in the two-column layout.
                 If oAnswerKey.Questions(iQuestion).Answers.Count > 0 Then
                     ' Both graphs of a pair start on the same row.
-                    iCurrentColumnIndexLeft = iStartRowIndex
+                    iCurrentRowIndex = iStartRowIndex
                     ' Even positions go in column 1 and odd positions in column 6.
                     If iQuestionCounter Mod 2 = 0 Then
-                        PrintItemAnalysisGraph(iCurrentColumnIndexLeft, 1, oSheet, oAnswerKey.Questions(iQuestion))
+                        PrintItemAnalysisGraph(iCurrentRowIndex, 1, oSheet, oAnswerKey.Questions(iQuestion))
                         ' Remembers where the left graph ended so the next pair can clear it.
-                        iLastRowIndexLeft = iCurrentColumnIndexLeft
+                        iLastRowIndexLeft = iCurrentRowIndex
                     Else
-                        PrintItemAnalysisGraph(iCurrentColumnIndexLeft, iCurrentColumnIndexRight, oSheet, oAnswerKey.Questions(iQuestion))
+                        PrintItemAnalysisGraph(iCurrentRowIndex, iCurrentColumnIndexRight, oSheet, oAnswerKey.Questions(iQuestion))
                         ' The next pair starts two rows below whichever graph of this pair ends
                         ' lower.
-                        iStartRowIndex = Math.Max(iCurrentColumnIndexLeft, iLastRowIndexLeft) + 2
+                        iStartRowIndex = Math.Max(iCurrentRowIndex, iLastRowIndexLeft) + 2
                     End If
                     iQuestionCounter += 1
                 End If

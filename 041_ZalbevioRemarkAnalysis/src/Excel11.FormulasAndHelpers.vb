@@ -61,9 +61,9 @@ Partial Public Class Excel11
             "SUM((Data!" & sQuestionID & "<>" & sAnswerReference & ")*Data!" &
             My.Resources.ObjectiveExcelName & sSubtestName & ")/COUNTIF(Data!" & sQuestionID & ",""<>""&" & sAnswerReference & ")"
 
-        Dim sIgnore As String =
+        Dim sMarkerStudentsCount As String =
             "COUNTIF(Data!" & sQuestionID & "," & sAnswerReference & ")"
-        Dim sIgnore2 As String =
+        Dim sNonMarkerStudentsCount As String =
             "COUNTIF(Data!" & sQuestionID & ",""<>""&" & sAnswerReference & ")"
 
         Dim sStandardDeviation As String =
@@ -72,7 +72,7 @@ Partial Public Class Excel11
             "COUNT(Data!" & My.Resources.ObjectiveExcelName & sSubtestName & ")"
 
         Dim sFormula As String =
-            "((" & sAverageOfMarkerStudents & "-" & sAverageOfNonMarkerStudents & ")/(" & sStandardDeviation & "))*SQRT((" & sIgnore & "*" & sIgnore2 & ")/POWER(" & sStudentsInSubtestCount & ",2))"
+            "((" & sAverageOfMarkerStudents & "-" & sAverageOfNonMarkerStudents & ")/(" & sStandardDeviation & "))*SQRT((" & sMarkerStudentsCount & "*" & sNonMarkerStudentsCount & ")/POWER(" & sStudentsInSubtestCount & ",2))"
 
         Return "IF(ISERROR(" & sFormula & "),""-""," & sFormula & ")"
 

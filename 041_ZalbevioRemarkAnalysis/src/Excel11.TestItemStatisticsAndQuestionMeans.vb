@@ -20,7 +20,7 @@ Partial Public Class Excel11
 
             Dim iCurrentRow As Integer = 1
             Me.PrintTitle(My.Resources.Resources.TestItemStatsReport, iCurrentRow, oSheet, 9, 10)
-            DirectCast(oSheet, ITabSheet).Name = My.Resources.Resources.TestItemStatsReport
+            oSheet.Name = My.Resources.Resources.TestItemStatsReport
 
             'Print Headers
             Dim iHeaderBegin As Integer = iCurrentRow
@@ -152,7 +152,7 @@ Partial Public Class Excel11
         Try
             Dim iCurrentRow As Integer = 1
             Me.PrintTitle(My.Resources.Resources.QuestionMeanReport, iCurrentRow, oSheet, 7, 10)
-            DirectCast(oSheet, ITabSheet).Name = My.Resources.Resources.QuestionMeanReport
+            oSheet.Name = My.Resources.Resources.QuestionMeanReport
 
             'Print Headers
             Dim iHeaderBegin As Integer = iCurrentRow
@@ -239,7 +239,7 @@ Partial Public Class Excel11
         Try
             Dim iCurrentRow As Integer = 1
             Me.PrintTitle(My.Resources.Resources.AnalysisGroupReport, iCurrentRow, oSheet, 5, 10)
-            DirectCast(oSheet, ITabSheet).Name = My.Resources.Resources.AnalysisGroupReport
+            oSheet.Name = My.Resources.Resources.AnalysisGroupReport
 
             For Each oObjective As Objective In oAnswerKey.Objectives
                 'Print Headers for each objective/analysis group

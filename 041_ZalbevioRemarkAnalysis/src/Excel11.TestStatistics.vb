@@ -46,10 +46,10 @@ Partial Public Class Excel11
             sAKName = oAnswerKey.Objectives.First.Name
             PrintTitle(My.Resources.TestStatsReport, iRow, oSheet, iLastTestCol, 10)
             oSheet.Name = My.Resources.TestStatsReport
-            ' iReportCol holds a row number, the top row of the report block. Column shading, the
+            ' iReportTopRow is the top row of the report block. Column shading, the
             ' outer border and the number format all start from it.
-            Dim iReportCol As Integer = iRow
-            PrintTestStatReportCol(oSheet, oConnection, iReportCol, iDataCol, sObjective, sAKName)
+            Dim iReportTopRow As Integer = iRow
+            PrintTestStatReportCol(oSheet, oConnection, iReportTopRow, iDataCol, sObjective, sAKName)
             oSheet(iRow, iEFCScoreCol).Text = My.Resources.ExtraCredit
             oSheet(iRow, iOMRScoreCol).Text = My.Resources.Objective
             oSheet(iRow, iOEScoreCol).Text = My.Resources.Subjective
@@ -201,18 +201,18 @@ Partial Public Class Excel11
                 ' The loop starts at 2 because objective index 0 already filled column 2 and
                 ' columns 3 to 5 above. Objective index i-1 goes to column 6 + i - 2, so with 3
                 ' objectives, index 1 goes to column 6 and index 2 to column 7.
-                PrintTestStatReportCol(oSheet, oConnection, iReportCol, iTestScoreCol + i - 2, oAnswerKey.Objectives(i - 1).Description, oAnswerKey.Objectives(i - 1).Name)
+                PrintTestStatReportCol(oSheet, oConnection, iReportTopRow, iTestScoreCol + i - 2, oAnswerKey.Objectives(i - 1).Description, oAnswerKey.Objectives(i - 1).Name)
             Next i
             'score column color every other
             For i As Integer = 1 To iLastTestCol
                 ' Even columns (2, 4, 6, and so on) are shaded from the top of the block down to
                 ' the last row. This runs after all objective columns exist so they are included.
-                If i Mod 2 = 0 Then oSheet(iReportCol, i, iRow, i).CellStyle.Color = AnswerListColor
+                If i Mod 2 = 0 Then oSheet(iReportTopRow, i, iRow, i).CellStyle.Color = AnswerListColor
             Next
-            oSheet(iReportCol, iHeaderRow, iRow, iLastTestCol).BorderAround(ExcelLineStyle.Medium)
+            oSheet(iReportTopRow, iHeaderRow, iRow, iLastTestCol).BorderAround(ExcelLineStyle.Medium)
             ' The decimal format covers the whole block, including the text cells, after all
             ' values are in place.
-            oSheet(iReportCol, iHeaderRow, iRow, iLastTestCol).NumberFormat = My.Resources.DecimalFormat
+            oSheet(iReportTopRow, iHeaderRow, iRow, iLastTestCol).NumberFormat = My.Resources.DecimalFormat
             'we need to autofit columns starting with the second column and ending with last column
             oSheet.UsedRange.AutofitColumns()
             ' Column 1 keeps its autofit width. Every column from 2 onward is raised to a minimum

@@ -162,9 +162,8 @@ Partial Public Class Excel11
             iCurrentRow += 1
 
             ' Compute the SEM: =STDEVP(ALLGRADEDOBJANDSUBJ_CI)*SQRT(1-<cronbach's alpha cell>)
-            ' Updated for bug 20461682: Give the user the raw score STD for his average student on the test => raw STD without including ungraded questions
-            '                           so calculate the This SEM on the data which is all of the questions graded so far
-            '                           See RE bug 20461682 for details
+            ' Give the user the raw score STD for his average student on the test => raw STD without including ungraded questions
+            ' so calculate the This SEM on the data which is all of the questions graded so far
             ' STDDevP(Objective1+objective2+...sJobTask+sJobTask+...)
             Dim sterm As String = "STDEVP(Data!" + My.Resources.ObjectiveExcelName + sSubtestNamedRange & "+Data!" & My.Resources.SubjectiveExcelName + sSubtestNamedRange & ")" & "*SQRT(1-" + GetExcelColumnChar(iCurrentCol) & (iCurrentRow - 1) & ")"
             ' Handle the divide by zero which occurs at the very beginning of the test
