@@ -535,8 +535,8 @@ Public Class Sender
             fSendWizard.chkEnableSSL.Checked = Me.SMTPSettings.EnableSSL
             fSendWizard.chkDefaultCredentials.Checked = Me.SMTPSettings.UseDefaultCredentials
             fSendWizard.chkEmail.Checked = True
-            fSendWizard.tabWizard.SelectTab(3)
-            fSendWizard.tabEmail.SelectedTabIndex = 1
+            fSendWizard.tabWizard.SelectTab(frmSendWizard.WizardStep.Email)
+            fSendWizard.tabEmail.SelectedTabIndex = frmSendWizard.EmailStep.Settings
             fSendWizard.tabEmail.Tabs(0).Visible = False
 
             fSendWizard.cmdNext.Visible = False
@@ -711,7 +711,7 @@ Public Class Sender
             fSendWizard.optSingle.Checked = False
             fSendWizard.DynamicFileList = Me.DynamicFileList
 
-            fSendWizard.tabWizard.SelectTab(3)
+            fSendWizard.tabWizard.SelectTab(frmSendWizard.WizardStep.Email)
 
             fSendWizard.cmdNext.Visible = False
             fSendWizard.cmdBack.Visible = False
@@ -841,9 +841,9 @@ Public Class Sender
             SetSpellCheckerProperties(fSendWizard.rteBody.SpellChecker)
 
             If ShowFileList Then
-                fSendWizard.tabWizard.SelectTab(0)
+                fSendWizard.tabWizard.SelectTab(frmSendWizard.WizardStep.Files)
             Else
-                fSendWizard.tabWizard.SelectTab(1)
+                fSendWizard.tabWizard.SelectTab(frmSendWizard.WizardStep.Types)
             End If
 
             If File.Exists(sConfigFile) Then

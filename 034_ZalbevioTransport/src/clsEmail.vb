@@ -155,7 +155,7 @@ Public Class EmailMessage
 
             Next
 
-            .tabWizard.SelectTab(3)
+            .tabWizard.SelectTab(frmSendWizard.WizardStep.Email)
             ' Navigation and finish buttons are hidden, so the dialog only displays the message.
             .cmdNext.Visible = False
             .cmdBack.Visible = False

@@ -114,7 +114,6 @@ Partial Friend Class frmSendWizard
             ' recipients, and empty parts are skipped.
             slist = slist.Replace(",", ";")
             Dim parts() As String = slist.Split(";"c)
-            Dim list As New ArrayList
             ' A field holding only separators adds no recipients, so ToList stays empty.
             If Not String.IsNullOrEmpty(slist.Replace(";", String.Empty)) Then
                 For Each s As String In parts
@@ -264,8 +263,6 @@ Partial Friend Class frmSendWizard
             If chkFTP.Checked Then
 
                 'Target directory cannot have invalid characters
-                '(PFE entry 545)
-                '(PFE entru 563)
                 If txtTargetDirectory.TextLength > 0 Then
                     ' GetInvalidPathChars returns Char values. Each one is converted to a
                     ' String here so it can be passed to Contains. The check is skipped when
@@ -281,7 +278,7 @@ Partial Friend Class frmSendWizard
                                 MessageBox.Show(Me, My.Resources.resUIMessages.INVALID_TARGET_DIR, My.Resources.resUIMessages.INVALID_TARGET_DIR_TITLE, MessageBoxButtons.OK, MessageBoxIcon.Error)
                                 ' Tab index 2 is selected before Focus is called, so the field
                                 ' can take focus and is visible when the message closes.
-                                tabWizard.SelectTab(2)
+                                tabWizard.SelectTab(WizardStep.FTP)
                                 txtTargetDirectory.Focus()
                             End If
                             Return False
@@ -301,7 +298,7 @@ Partial Friend Class frmSendWizard
                         End If
                         If bVerbose Then
                             MessageBox.Show(Me, My.Resources.resUIMessages.INVALID_IPADDRESS, My.Resources.resUIMessages.INVALID_IPADDRESS_TITLE, MessageBoxButtons.OK, MessageBoxIcon.Error)
-                            tabWizard.SelectTab(2)
+                            tabWizard.SelectTab(WizardStep.FTP)
                             txtServerAddress.Focus()
                         End If
                         Return False
@@ -317,12 +314,11 @@ Partial Friend Class frmSendWizard
                             End If
                             If bVerbose Then
                                 MessageBox.Show(Me, My.Resources.resUIMessages.INVALID_IPADDRESS, My.Resources.resUIMessages.INVALID_IPADDRESS_TITLE, MessageBoxButtons.OK, MessageBoxIcon.Error)
-                                tabWizard.SelectTab(2)
+                                tabWizard.SelectTab(WizardStep.FTP)
                                 txtServerAddress.Focus()
                             End If
                             Return False
                         End If
-                        Dim sSeparator As String = IO.Path.DirectorySeparatorChar
                         ' Combining the server and target directory into one Uri checks that
                         ' the full path parses. A parse failure goes to the Catch below and is
                         ' logged as event 9108.
@@ -339,7 +335,7 @@ Partial Friend Class frmSendWizard
                         End If
                         If bVerbose Then
                             MessageBox.Show(Me, My.Resources.resUIMessages.INVALID_IPADDRESS, My.Resources.resUIMessages.INVALID_IPADDRESS_TITLE, MessageBoxButtons.OK, MessageBoxIcon.Error)
-                            tabWizard.SelectTab(2)
+                            tabWizard.SelectTab(WizardStep.FTP)
                             txtServerAddress.Focus()
                         End If
                         Return False
@@ -351,7 +347,7 @@ Partial Friend Class frmSendWizard
                     End If
                     If bVerbose Then
                         MessageBox.Show(Me, My.Resources.resUIMessages.INVALID_IPADDRESS, My.Resources.resUIMessages.INVALID_IPADDRESS_TITLE, MessageBoxButtons.OK, MessageBoxIcon.Error)
-                        tabWizard.SelectTab(2)
+                        tabWizard.SelectTab(WizardStep.FTP)
                         txtServerAddress.Focus()
                     End If
                     Return False
@@ -364,7 +360,7 @@ Partial Friend Class frmSendWizard
                     End If
                     If bVerbose Then
                         MessageBox.Show(Me, My.Resources.resUIMessages.PASSWORD_WITHOUT_USERNAME, My.Resources.resUIMessages.USERNAME_IS_REQUIRED_TITLE, MessageBoxButtons.OK, MessageBoxIcon.Error)
-                        tabWizard.SelectTab(2)
+                        tabWizard.SelectTab(WizardStep.FTP)
                         txtUsername.Focus()
                     End If
                     Return False
@@ -377,7 +373,7 @@ Partial Friend Class frmSendWizard
                     End If
                     If bVerbose Then
                         MessageBox.Show(Me, My.Resources.resUIMessages.USERNAME_IS_REQUIRED, My.Resources.resUIMessages.USERNAME_IS_REQUIRED_TITLE, MessageBoxButtons.OK, MessageBoxIcon.Error)
-                        tabWizard.SelectTab(2)
+                        tabWizard.SelectTab(WizardStep.FTP)
                         txtUsername.Focus()
                     End If
                     Return False

@@ -30,10 +30,10 @@ Partial Friend Class frmSendWizard
     Private Sub tbpFTP_Enter(ByVal sender As Object, ByVal e As System.EventArgs) Handles tbpFTP.Enter
         Try
             Select Case tabFTP.SelectedTabIndex
-                Case 0
+                Case FTPStep.Basic
                     lblTitle.Text = gma.FTP_BASIC_TITLE
                     lblSubtitle.Text = gma.FTP_BASIC_SUBTITLE
-                Case 1
+                Case FTPStep.Advanced
                     lblTitle.Text = gma.FTP_ADVANCED_TITLE
                     lblSubtitle.Text = gma.FTP_ADVANCED_SUBTITLE
             End Select
@@ -81,10 +81,10 @@ Partial Friend Class frmSendWizard
     Private Sub cmdBrowse_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdLoad.Click
         Try
             Dim strConfigPath As String = Nothing
-            Dim bOverwrite As Boolean = False
+            Dim bUserCancelled As Boolean = False
 
-            If LoadConfig(strConfigPath, bOverwrite) Then
-                DirectCast(txtLoad, System.Windows.Forms.TextBox).Text = strConfigPath
+            If LoadConfig(strConfigPath, bUserCancelled) Then
+                txtLoad.Text = strConfigPath
                 MessageBox.Show(Me, gma.LOAD_CONFIG_SUCCESS, gma.LOAD_CONFIG_SUCCESS_TITLE, MessageBoxButtons.OK, MessageBoxIcon.Information)
             End If
         Catch ex As Exception
@@ -102,13 +102,13 @@ Partial Friend Class frmSendWizard
                 Dim HelpID_Topic As String = "0"
 
                 Select Case tabWizard.SelectedIndex
-                    Case 0
+                    Case WizardStep.Files
                         If My.Settings.HelpID.Contains(Sender.HelpTopics.Files.ToString) Then HelpID_Topic = CStr(My.Settings.HelpID(Sender.HelpTopics.Files.ToString))
-                    Case 1
+                    Case WizardStep.Types
                         If My.Settings.HelpID.Contains(Sender.HelpTopics.Types.ToString) Then HelpID_Topic = CStr(My.Settings.HelpID(Sender.HelpTopics.Types.ToString))
-                    Case 2
+                    Case WizardStep.FTP
                         If My.Settings.HelpID.Contains(Sender.HelpTopics.FTP.ToString) Then HelpID_Topic = CStr(My.Settings.HelpID(Sender.HelpTopics.FTP.ToString))
-                    Case 3
+                    Case WizardStep.Email
                         If My.Settings.HelpID.Contains(Sender.HelpTopics.Email.ToString) Then HelpID_Topic = CStr(My.Settings.HelpID(Sender.HelpTopics.Email.ToString))
                 End Select
 
@@ -123,11 +123,11 @@ Partial Friend Class frmSendWizard
         End Try
     End Sub
 
-    Private m_sRepositioned As Boolean
+    Private m_bRepositioned As Boolean
 
     Private Sub RepositionControls(ByVal e As System.Windows.Forms.PaintEventArgs)
         Try
-            If m_sRepositioned Then Return
+            If m_bRepositioned Then Return
             Dim meltedorPosControl As New MELTEDORRepositionControls
 
             With meltedorPosControl
@@ -171,7 +171,7 @@ Partial Friend Class frmSendWizard
                 lblMilliseconds.Left = updThrottle.Left + updThrottle.Width + 3
             End With
 
-            m_sRepositioned = True
+            m_bRepositioned = True
         Catch ex As Exception
             If DisplayErrors Then
                 ExceptionHandler.HandleException(ex, Me)
@@ -200,7 +200,7 @@ Partial Friend Class frmSendWizard
             fbdWizard.Description = gma.PATTERN_FOLDER_BROWSE_TITLE
             Dim dlgResults As DialogResult = fbdWizard.ShowDialog
             If dlgResults = DialogResult.OK Then
-                DirectCast(txtPatternFolder, System.Windows.Forms.TextBox).Text = fbdWizard.SelectedPath
+                txtPatternFolder.Text = fbdWizard.SelectedPath
             End If
         Catch ex As Exception
             If DisplayErrors Then
@@ -213,10 +213,10 @@ Partial Friend Class frmSendWizard
 
     Private Sub cmdAddPattern_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdAddPattern.Click
         Try
-            If Not FileIO.FileSystem.DirectoryExists(DirectCast(txtPatternFolder, System.Windows.Forms.TextBox).Text) Then
+            If Not FileIO.FileSystem.DirectoryExists(txtPatternFolder.Text) Then
                 Beep()
             Else
-                Dim strItem As String = Path.Combine(DirectCast(txtPatternFolder, System.Windows.Forms.TextBox).Text, DirectCast(txtPatternFilter, System.Windows.Forms.TextBox).Text)
+                Dim strItem As String = Path.Combine(txtPatternFolder.Text, txtPatternFilter.Text)
                 If Not lstSendFiles.Items.ContainsKey(strItem) Then
                     lstSendFiles.Items.Add(strItem, strItem, 0)
                     lstSendFiles.Items(lstSendFiles.Items.Count - 1).ToolTipText = lstSendFiles.Items(lstSendFiles.Items.Count - 1).Text
@@ -235,7 +235,7 @@ Partial Friend Class frmSendWizard
         End Try
     End Sub
     Private Sub txtPatternFilter_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtPatternFilter.TextChanged
-        DirectCast(txtPatternFilter, System.Windows.Forms.TextBox).Text = RemoveIllegalFileNameChars(DirectCast(txtPatternFilter, System.Windows.Forms.TextBox).Text, Nothing, True, True)
+        txtPatternFilter.Text = RemoveIllegalFileNameChars(txtPatternFilter.Text, Nothing, True, True)
     End Sub
 
     Private Sub cmdSaveSite_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdSaveSite.Click
@@ -271,8 +271,8 @@ Partial Friend Class frmSendWizard
 
     Private Function GetSiteName() As String
         Try
-            Return DirectCast(txtServerAddress, System.Windows.Forms.TextBox).Text & CStr(IIf(DirectCast(txtTargetDirectory, System.Windows.Forms.TextBox).Text.StartsWith("/") OrElse
-                                                                DirectCast(txtTargetDirectory, System.Windows.Forms.TextBox).Text.Length = 0, DirectCast(txtTargetDirectory, System.Windows.Forms.TextBox).Text, "/" & DirectCast(txtTargetDirectory, System.Windows.Forms.TextBox).Text))
+            Return txtServerAddress.Text & CStr(IIf(txtTargetDirectory.Text.StartsWith("/") OrElse
+                                                                txtTargetDirectory.Text.Length = 0, txtTargetDirectory.Text, "/" & txtTargetDirectory.Text))
         Catch ex As Exception
             If DisplayErrors Then
                 ExceptionHandler.HandleException(ex, Me)
@@ -285,8 +285,8 @@ Partial Friend Class frmSendWizard
     Private Function GetSiteTag() As String
         Try
             'Sequence must be maintained in Setftpinfo
-            Return CStr(DirectCast(txtServerAddress, System.Windows.Forms.TextBox).Text.ToLower.Replace("ftp://", String.Empty) & "<-@->" & DirectCast(txtTargetDirectory, System.Windows.Forms.TextBox).Text & "<-@->" & DirectCast(txtUsername, System.Windows.Forms.TextBox).Text & "<-@->" &
-                   DirectCast(txtPassword, System.Windows.Forms.TextBox).Text & "<-@->" & DirectCast(cboTransferType, System.Windows.Forms.ComboBox).SelectedIndex.ToString & "<-@->" & DirectCast(cboFileExistsAction, System.Windows.Forms.ComboBox).SelectedIndex.ToString)
+            Return txtServerAddress.Text.ToLower.Replace("ftp://", String.Empty) & "<-@->" & txtTargetDirectory.Text & "<-@->" & txtUsername.Text & "<-@->" &
+                   txtPassword.Text & "<-@->" & cboTransferType.SelectedIndex.ToString & "<-@->" & cboFileExistsAction.SelectedIndex.ToString
         Catch ex As Exception
             If DisplayErrors Then
                 ExceptionHandler.HandleException(ex, Me)
@@ -298,10 +298,10 @@ Partial Friend Class frmSendWizard
     End Function 'GetSiteTag
     Private Sub cmdDeleteSite_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdDeleteSite.Click
         Try
-            If DirectCast(cboFTPSites, System.Windows.Forms.ComboBox).SelectedIndex > -1 Then
+            If cboFTPSites.SelectedIndex > -1 Then
                 Dim res As DialogResult = MessageBox.Show(Me, gma.DELETE_FTP_SITE, gma.DELETE_FTP_SITE_TITLE, MessageBoxButtons.OKCancel, MessageBoxIcon.Question)
                 If res = DialogResult.OK Then
-                    cboFTPSites.Items.RemoveAt(DirectCast(cboFTPSites, System.Windows.Forms.ComboBox).SelectedIndex)
+                    cboFTPSites.Items.RemoveAt(cboFTPSites.SelectedIndex)
                 End If
             Else
                 Beep()
@@ -317,16 +317,16 @@ Partial Friend Class frmSendWizard
 
     Private Sub cboFTPSites_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cboFTPSites.SelectedIndexChanged
         Try
-            If DirectCast(cboFTPSites, System.Windows.Forms.ComboBox).SelectedIndex > -1 Then
-                Dim ftpinfo() As String = Split(DirectCast(cboFTPSites.Items(DirectCast(cboFTPSites, System.Windows.Forms.ComboBox).SelectedIndex), ComboItem).Tag.ToString, "<-@->")
+            If cboFTPSites.SelectedIndex > -1 Then
+                Dim ftpinfo() As String = Split(DirectCast(cboFTPSites.Items(cboFTPSites.SelectedIndex), ComboItem).Tag.ToString, "<-@->")
                 If ftpinfo.GetLength(0) = 6 Then
                     'Sequence must be maintained in Getftpinfo
-                    DirectCast(txtServerAddress, System.Windows.Forms.TextBox).Text = "ftp://" & ftpinfo(0)
-                    DirectCast(txtTargetDirectory, System.Windows.Forms.TextBox).Text = ftpinfo(1)
-                    DirectCast(txtUsername, System.Windows.Forms.TextBox).Text = ftpinfo(2)
-                    DirectCast(txtPassword, System.Windows.Forms.TextBox).Text = ftpinfo(3)
-                    DirectCast(cboTransferType, System.Windows.Forms.ComboBox).SelectedIndex = CInt(Val(ftpinfo(4)))
-                    DirectCast(cboFileExistsAction, System.Windows.Forms.ComboBox).SelectedIndex = CInt(Val(ftpinfo(5)))
+                    txtServerAddress.Text = "ftp://" & ftpinfo(0)
+                    txtTargetDirectory.Text = ftpinfo(1)
+                    txtUsername.Text = ftpinfo(2)
+                    txtPassword.Text = ftpinfo(3)
+                    cboTransferType.SelectedIndex = CInt(Val(ftpinfo(4)))
+                    cboFileExistsAction.SelectedIndex = CInt(Val(ftpinfo(5)))
                 End If '0K
             End If '-1
         Catch ex As Exception

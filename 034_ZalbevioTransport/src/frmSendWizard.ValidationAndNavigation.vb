@@ -29,7 +29,7 @@ Partial Friend Class frmSendWizard
                         If bLogErrors Then WriteEvent(My.Resources.resUIMessages.NO_SEND_FILES, EventLogEntryType.Error, 9112)
                         If bVerbose Then
                             MessageBox.Show(Me, My.Resources.resUIMessages.NO_SEND_FILES, My.Resources.resUIMessages.NO_SEND_FILES_TITLE, MessageBoxButtons.OK, MessageBoxIcon.Error)
-                            tabWizard.SelectTab(0)
+                            tabWizard.SelectTab(WizardStep.Files)
                             cmdAddFile.Focus()
                         End If
                         Return False
@@ -46,7 +46,7 @@ Partial Friend Class frmSendWizard
                                 If bLogErrors Then WriteEvent(String.Format(My.Resources.resUIMessages.INVALID_SEND_FILE, CType(obj, ListViewItem).Text), EventLogEntryType.Error, 9113)
                                 If bVerbose Then
                                     MessageBox.Show(Me, String.Format(My.Resources.resUIMessages.INVALID_SEND_FILE, CType(obj, ListViewItem).Text), My.Resources.resUIMessages.INVALID_SEND_FILE_TITLE, MessageBoxButtons.OK, MessageBoxIcon.Error)
-                                    tabWizard.SelectTab(0)
+                                    tabWizard.SelectTab(WizardStep.Files)
                                     lstSendFiles.Focus()
                                 End If
                                 Return False
@@ -58,7 +58,7 @@ Partial Friend Class frmSendWizard
                                 If bLogErrors Then WriteEvent(String.Format(My.Resources.resUIMessages.INVALID_SEND_FILE, CType(obj, ListViewItem).Text), EventLogEntryType.Error, 9114)
                                 If bVerbose Then
                                     MessageBox.Show(Me, String.Format(My.Resources.resUIMessages.INVALID_SEND_FILE, CType(obj, ListViewItem).Text), My.Resources.resUIMessages.INVALID_SEND_FILE_TITLE, MessageBoxButtons.OK, MessageBoxIcon.Error)
-                                    tabWizard.SelectTab(0)
+                                    tabWizard.SelectTab(WizardStep.Files)
                                     lstSendFiles.Focus()
                                 End If
                                 Return False
@@ -72,7 +72,7 @@ Partial Friend Class frmSendWizard
                     If bLogErrors Then WriteEvent(My.Resources.resUIMessages.NO_SEND_TYPES, EventLogEntryType.Error, 9115)
                     If bVerbose Then
                         MessageBox.Show(Me, My.Resources.resUIMessages.NO_SEND_TYPES, My.Resources.resUIMessages.NO_SEND_TYPES_TITLE, MessageBoxButtons.OK, MessageBoxIcon.Error)
-                        tabWizard.SelectTab(1)
+                        tabWizard.SelectTab(WizardStep.Types)
                         chkFTP.Focus()
                     End If
                     Return False
@@ -83,7 +83,7 @@ Partial Friend Class frmSendWizard
                             If bLogErrors Then WriteEvent(My.Resources.resUIMessages.INVALID_ZIP_FILE, EventLogEntryType.Error, 9116)
                             If bVerbose Then
                                 MessageBox.Show(Me, My.Resources.resUIMessages.INVALID_ZIP_FILE, My.Resources.resUIMessages.INVALID_ZIP_FILE_TITLE, MessageBoxButtons.OK, MessageBoxIcon.Error)
-                                tabWizard.SelectTab(1)
+                                tabWizard.SelectTab(WizardStep.Types)
                                 txtZipName.Focus()
                             End If
                             Return False
@@ -100,7 +100,7 @@ Partial Friend Class frmSendWizard
                         If bLogErrors Then WriteEvent(My.Resources.resUIMessages.INVALID_ZIP_PASSWORD, EventLogEntryType.Error, 9117)
                         If bVerbose Then
                             MessageBox.Show(Me, My.Resources.resUIMessages.INVALID_ZIP_PASSWORD, My.Resources.resUIMessages.INVALID_ZIP_PASSWORD_TITLE, MessageBoxButtons.OK, MessageBoxIcon.Error)
-                            tabWizard.SelectTab(1)
+                            tabWizard.SelectTab(WizardStep.Types)
                             txtZipPassword.Focus()
                         End If
                         Return False
@@ -119,8 +119,8 @@ Partial Friend Class frmSendWizard
                         If bLogErrors Then WriteEvent(My.Resources.resUIMessages.INVALID_SMTP_SERVER, EventLogEntryType.Error, 9118)
                         If bVerbose Then
                             MessageBox.Show(Me, My.Resources.resUIMessages.INVALID_SMTP_SERVER, My.Resources.resUIMessages.INVALID_SMTP_SERVER_TITLE, MessageBoxButtons.OK, MessageBoxIcon.Error)
-                            tabWizard.SelectTab(3)
-                            tabEmail.SelectedTabIndex = 1
+                            tabWizard.SelectTab(WizardStep.Email)
+                            tabEmail.SelectedTabIndex = EmailStep.Settings
                             txtSMTPServer.Focus()
                         End If
                         Return False
@@ -129,8 +129,8 @@ Partial Friend Class frmSendWizard
                         If bLogErrors Then WriteEvent(My.Resources.resUIMessages.INVALID_SMTP_PORT, EventLogEntryType.Error, 9119)
                         If bVerbose Then
                             MessageBox.Show(Me, My.Resources.resUIMessages.INVALID_SMTP_PORT, My.Resources.resUIMessages.INVALID_SMTP_PORT_TITLE, MessageBoxButtons.OK, MessageBoxIcon.Error)
-                            tabWizard.SelectTab(3)
-                            tabEmail.SelectedTabIndex = 1
+                            tabWizard.SelectTab(WizardStep.Email)
+                            tabEmail.SelectedTabIndex = EmailStep.Settings
                             updSMTPPort.Focus()
                         End If
                         Return False
@@ -141,8 +141,8 @@ Partial Friend Class frmSendWizard
                         If bLogErrors Then WriteEvent(My.Resources.resUIMessages.INVALID_RECIPIENT_EMAIL, EventLogEntryType.Error, 9120)
                         If bVerbose Then
                             MessageBox.Show(Me, My.Resources.resUIMessages.INVALID_RECIPIENT_EMAIL, My.Resources.resUIMessages.INVALID_EMAIL_TITLE, MessageBoxButtons.OK, MessageBoxIcon.Error)
-                            tabWizard.SelectTab(3)
-                            tabEmail.SelectedTabIndex = 0
+                            tabWizard.SelectTab(WizardStep.Email)
+                            tabEmail.SelectedTabIndex = EmailStep.Message
                             txtTo.Focus()
                         End If
                         Return False
@@ -151,8 +151,8 @@ Partial Friend Class frmSendWizard
                         If bLogErrors Then WriteEvent(My.Resources.resUIMessages.INVALID_FROM_EMAIL, EventLogEntryType.Error, 9121)
                         If bVerbose Then
                             MessageBox.Show(Me, My.Resources.resUIMessages.INVALID_FROM_EMAIL, My.Resources.resUIMessages.INVALID_EMAIL_TITLE, MessageBoxButtons.OK, MessageBoxIcon.Error)
-                            tabWizard.SelectTab(3)
-                            tabEmail.SelectedTabIndex = 0
+                            tabWizard.SelectTab(WizardStep.Email)
+                            tabEmail.SelectedTabIndex = EmailStep.Message
                             txtFrom.Focus()
                         End If
                         Return False
@@ -161,8 +161,8 @@ Partial Friend Class frmSendWizard
                         If bLogErrors Then WriteEvent(My.Resources.resUIMessages.INVALID_EMAIL_SUBJECT, EventLogEntryType.Error, 9122)
                         If bVerbose Then
                             MessageBox.Show(Me, My.Resources.resUIMessages.INVALID_EMAIL_SUBJECT, My.Resources.resUIMessages.INVALID_EMAIL_SUBJECT_TITLE, MessageBoxButtons.OK, MessageBoxIcon.Error)
-                            tabWizard.SelectTab(3)
-                            tabEmail.SelectedTabIndex = 0
+                            tabWizard.SelectTab(WizardStep.Email)
+                            tabEmail.SelectedTabIndex = EmailStep.Message
                             txtSubject.Focus()
                         End If
                         Return False
@@ -175,8 +175,6 @@ Partial Friend Class frmSendWizard
                         Dim strEmails As String = Replace(txtTo.Text.Trim(), ",", ";")
                         Dim arrEmails As String() = strEmails.Split(New [Char]() {";"c})
 
-                        Dim alAddresses As New ArrayList
-
                         'Added check to see if ; is the only thing that is left in the string.
                         If Not String.IsNullOrEmpty(strEmails.Replace(";", String.Empty)) Then
                             For Each strEmail As String In arrEmails
@@ -185,8 +183,8 @@ Partial Friend Class frmSendWizard
                                     If bLogErrors Then WriteEvent(String.Format(My.Resources.resUIMessages.INVALID_TO_EMAIL, strEmail), EventLogEntryType.Error, 9123)
                                     If bVerbose Then
                                         MessageBox.Show(Me, String.Format(My.Resources.resUIMessages.INVALID_TO_EMAIL, strEmail), My.Resources.resUIMessages.INVALID_EMAIL_TITLE, MessageBoxButtons.OK, MessageBoxIcon.Error)
-                                        tabWizard.SelectTab(3)
-                                        tabEmail.SelectedTabIndex = 0
+                                        tabWizard.SelectTab(WizardStep.Email)
+                                        tabEmail.SelectedTabIndex = EmailStep.Message
                                         txtTo.Focus()
                                     End If
                                     Return False
@@ -214,7 +212,7 @@ Partial Friend Class frmSendWizard
         Try
             ' Back is off on the first reachable page: page 0 when the file list is shown, page 1
             ' otherwise.
-            cmdBack.Enabled = CBool(IIf(bShowFileList, tabWizard.SelectedIndex > 0, tabWizard.SelectedIndex > 1))
+            cmdBack.Enabled = CBool(IIf(bShowFileList, tabWizard.SelectedIndex > WizardStep.Files, tabWizard.SelectedIndex > WizardStep.Types))
             ' Finish is on from any page once a delivery method is chosen. CheckOK then validates
             ' every page before the form closes.
             cmdFinish.Enabled = (chkFTP.Checked Or chkEmail.Checked)
@@ -222,9 +220,9 @@ Partial Friend Class frmSendWizard
                 ' Pages run 0 files, 1 types, 2 FTP, 3 e-mail. Next needs at least one file on
                 ' page 0 and a delivery method on page 1. On page 2 it only leads on when e-mail
                 ' is also chosen. Page 3 is the last, so Next is off there.
-                Case tabWizard.SelectedIndex = 0 AndAlso lstSendFiles.Items.Count > 0, _
-                tabWizard.SelectedIndex = 1 AndAlso (chkFTP.Checked OrElse chkEmail.Checked), _
-                tabWizard.SelectedIndex = 2 AndAlso chkFTP.Checked AndAlso chkEmail.Checked
+                Case tabWizard.SelectedIndex = WizardStep.Files AndAlso lstSendFiles.Items.Count > 0, _
+                tabWizard.SelectedIndex = WizardStep.Types AndAlso (chkFTP.Checked OrElse chkEmail.Checked), _
+                tabWizard.SelectedIndex = WizardStep.FTP AndAlso chkFTP.Checked AndAlso chkEmail.Checked
                     cmdNext.Enabled = True
                 Case Else
                     cmdNext.Enabled = False
@@ -232,8 +230,8 @@ Partial Friend Class frmSendWizard
 
             ' The FTP test button needs the FTP page, its first sub-tab, and FTP settings that
             ' pass a silent check.
-            cmdFTPTest.Enabled = (tabWizard.SelectedIndex = 2 AndAlso _
-                                  tabFTP.SelectedTabIndex = 0 AndAlso CheckOKFTP(False, False))
+            cmdFTPTest.Enabled = (tabWizard.SelectedIndex = WizardStep.FTP AndAlso _
+                                  tabFTP.SelectedTabIndex = FTPStep.Basic AndAlso CheckOKFTP(False, False))
         Catch ex As System.Exception
             If DisplayErrors Then
                 ExceptionHandler.HandleException(ex, Me)
@@ -248,18 +246,18 @@ Partial Friend Class frmSendWizard
 
 
             Select Case tabWizard.SelectedIndex
-                Case 0
-                    tabWizard.SelectTab(1)
-                Case 1
+                Case WizardStep.Files
+                    tabWizard.SelectTab(WizardStep.Types)
+                Case WizardStep.Types
                     ' FTP comes before e-mail. With only e-mail chosen, the FTP page is skipped.
                     If chkFTP.Checked Then 'Go to FTP upload tab
-                        tabWizard.SelectTab(2)
+                        tabWizard.SelectTab(WizardStep.FTP)
                     ElseIf chkEmail.Checked Then 'Go to Email tab
-                        tabWizard.SelectTab(3)
+                        tabWizard.SelectTab(WizardStep.Email)
                     End If
-                Case 2
+                Case WizardStep.FTP
                     If chkEmail.Checked Then
-                        tabWizard.SelectTab(3)
+                        tabWizard.SelectTab(WizardStep.Email)
                     End If
             End Select
 
@@ -279,16 +277,16 @@ Partial Friend Class frmSendWizard
 
 
             Select Case tabWizard.SelectedIndex
-                Case 1
-                    tabWizard.SelectTab(0)
-                Case 2
-                    tabWizard.SelectTab(1)
-                Case 3
+                Case WizardStep.Types
+                    tabWizard.SelectTab(WizardStep.Files)
+                Case WizardStep.FTP
+                    tabWizard.SelectTab(WizardStep.Types)
+                Case WizardStep.Email
                     ' This mirrors cmdNext: back from e-mail goes to FTP only when FTP is chosen.
                     If chkFTP.Checked Then
-                        tabWizard.SelectTab(2)
+                        tabWizard.SelectTab(WizardStep.FTP)
                     Else
-                        tabWizard.SelectTab(1)
+                        tabWizard.SelectTab(WizardStep.Types)
                     End If
             End Select
 
@@ -507,10 +505,10 @@ Partial Friend Class frmSendWizard
             ' LoadAttachments runs on every entry to the e-mail page, not once per form.
             LoadAttachments()
             Select Case tabEmail.SelectedTabIndex
-                Case 0
+                Case EmailStep.Message
                     lblTitle.Text = My.Resources.resUIMessages.EMAIL_MESSAGE_TITLE
                     lblSubtitle.Text = My.Resources.resUIMessages.EMAIL_MESSAGE_SUBTITLE
-                Case 1
+                Case EmailStep.Settings
                     lblTitle.Text = My.Resources.resUIMessages.EMAIL_SETTINGS_TITLE
                     lblSubtitle.Text = My.Resources.resUIMessages.EMAIL_SETTINGS_SUBTITLE
             End Select
