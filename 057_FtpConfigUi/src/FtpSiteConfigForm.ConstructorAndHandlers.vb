@@ -37,7 +37,7 @@ Partial Friend NotInheritable Class FtpSiteConfigForm
         AddHandler ServiceStatusLabel.Click, AddressOf HandleRefreshRequested
         AddHandler CustomAccountRadio.CheckedChanged, AddressOf HandleRefreshRequested
         AddHandler SiteListBox.DrawItem, AddressOf HandleDrawSiteItem
-        AddHandler SiteListBox.MouseDoubleClick, AddressOf HandleSiteListMouseHover
+        AddHandler SiteListBox.MouseDoubleClick, AddressOf HandleSiteListDoubleClick
         AddHandler SiteListBox.MouseDown, AddressOf HandleSiteListMouseDown
         AddHandler SiteListBox.SelectedIndexChanged, AddressOf HandleSiteSelectionChanged
         AddHandler SiteListBox.KeyDown, AddressOf SiteListKeyDown
@@ -52,8 +52,8 @@ Partial Friend NotInheritable Class FtpSiteConfigForm
         AddHandler mniDelete.Click, AddressOf DeleteSelectedSite
         AddHandler mniActivate.Click, AddressOf ToggleSelectedSite
         AddHandler mniTestConnectivity.Click, AddressOf TestSelectedSite
-        AddHandler ServiceToggleButton.Click, AddressOf OnLogServiceStatusChanged
-        AddHandler StartupComboBox.SelectionChangeCommitted, AddressOf HandleAddSiteClick
+        AddHandler ServiceToggleButton.Click, AddressOf OnServiceToggleClicked
+        AddHandler StartupComboBox.SelectionChangeCommitted, AddressOf HandleStartupSelectionCommitted
         AddHandler ApplyButton.Click, AddressOf ApplySelectedOption
         AddHandler AccountNameBox.TextChanged, AddressOf ClearDescription
         AddHandler AutoRestartCheck.CheckedChanged, AddressOf LogFlagChanged
@@ -116,7 +116,7 @@ Partial Friend NotInheritable Class FtpSiteConfigForm
     End Sub
 
     ''' <summary>The context menu closes once one of its items is clicked.</summary>
-    Private Sub CloseWindow()
+    Private Sub CloseContextMenu()
         ListContextMenu.Close()
     End Sub
 

@@ -21,22 +21,22 @@ Partial Friend NotInheritable Class FtpSiteConfigForm
         Dim serviceHandle As IntPtr
         Try
             scmHandle = OpenSCManager(Nothing, Nothing, ServiceControlManagerType.AllAccess)
-            If Not scmHandle.Equals(CType(0, IntPtr)) Then
+            If Not scmHandle.Equals(IntPtr.Zero) Then
                 ' The service database stays locked from here until the Finally block, across the
                 ' right grant and the config change.
                 lockHandle = LockServiceDatabase(scmHandle.ToInt32)
-                If Not lockHandle.Equals(CType(0, IntPtr)) Then
+                If Not lockHandle.Equals(IntPtr.Zero) Then
                     serviceHandle = OpenService(scmHandle.ToInt32, _
                                                 "Remark FTP Utility", _
                                                 AccessType.AllAccess)
-                    If Not serviceHandle.Equals(CType(0, IntPtr)) Then
+                    If Not serviceHandle.Equals(IntPtr.Zero) Then
                         ' This comparison is case-sensitive, so only the exact spelling
                         ' "LocalSystem" skips the right grant and the domain prefix.
                         If String.Compare(accountName, "LocalSystem") <> 0 Then
                             ' GrantLogonRight must run before the domain check below, because its
                             ' successful lookup is what sets _domainName; a failed lookup leaves
                             ' whatever value an earlier call stored.
-                            Dim _grantResult As Integer = GrantLogonRight(accountName, "SeServiceLogonRight")
+                            GrantLogonRight(accountName, "SeServiceLogonRight")
                             If Not String.IsNullOrEmpty(_domainName) Then
                                 ' Accounts the lookup reports under BUILTIN are passed to the
                                 ' service without a domain prefix.
@@ -105,21 +105,17 @@ Partial Friend NotInheritable Class FtpSiteConfigForm
             ' Handles start at zero, so a step that was never reached is skipped. Release runs in
             ' reverse order: the service handle first, then the database lock, then the manager
             ' handle.
-            If Not serviceHandle.Equals(CType(0, IntPtr)) Then
-                Dim _success As Boolean = _
-                    CloseServiceHandle(serviceHandle.ToInt32)
+            If Not serviceHandle.Equals(IntPtr.Zero) Then
+                CloseServiceHandle(serviceHandle.ToInt32)
             End If
-            If Not lockHandle.Equals(CType(0, IntPtr)) Then
-                Dim _success As Boolean = _
-                    UnlockServiceDatabase(lockHandle.ToInt32)
+            If Not lockHandle.Equals(IntPtr.Zero) Then
+                UnlockServiceDatabase(lockHandle.ToInt32)
             End If
-            If Not scmHandle.Equals(CType(0, IntPtr)) Then
-                Dim _success As Boolean = _
-                    CloseServiceHandle(scmHandle.ToInt32)
+            If Not scmHandle.Equals(IntPtr.Zero) Then
+                CloseServiceHandle(scmHandle.ToInt32)
             End If
-            If Not scmHandle.Equals(CType(0, IntPtr)) Then
-                Dim _success As Boolean = _
-                    UnlockServiceDatabase(scmHandle.ToInt32)
+            If Not scmHandle.Equals(IntPtr.Zero) Then
+                UnlockServiceDatabase(scmHandle.ToInt32)
             End If
         End Try
     End Sub
@@ -165,7 +161,7 @@ Partial Friend NotInheritable Class FtpSiteConfigForm
                 objectAttributes.SecurityDescriptor = IntPtr.Zero
                 objectAttributes.SecurityQualityOfService = IntPtr.Zero
                 _openStatus = _
-                    LSAFunctions.LsaOpenPolicy(systemName, objectAttributes, 2064, PolicyHandle)
+                    LSAFunctions.LsaOpenPolicy(systemName, objectAttributes, LSAFunctions.LSAAccessPolicy.POLICY_CREATE_ACCOUNT Or LSAFunctions.LSAAccessPolicy.POLICY_LOOKUP_NAMES, PolicyHandle)
 
                 If _openStatus = 0 Then
                     'Create an array of lsaStringObjects
@@ -237,21 +233,21 @@ Partial Friend NotInheritable Class FtpSiteConfigForm
             If Not (service Is Nothing) Then
                 '1. Open the Service Control Manager and Use it to get a handle of the service
                 scmHandle = OpenSCManager(Nothing, Nothing, ServiceControlManagerType.Connect)
-                If Not scmHandle.Equals(CType(0, IntPtr)) Then
+                If Not scmHandle.Equals(IntPtr.Zero) Then
                     'Query the service configuration to get the account it runs as
 
                     serviceHandle = OpenService(scmHandle.ToInt32, _
                                                 "Remark FTP Utility", _
                                                 AccessType.QueryConfig)
 
-                    If Not serviceHandle.Equals(CType(0, IntPtr)) Then
+                    If Not serviceHandle.Equals(IntPtr.Zero) Then
                         'Fast way to get need bytes
                         Dim _success = _
                             QueryServiceConfig(serviceHandle, _
                                                 configBuffer, _
                                                 _bytesReq, _bytesReq)
                         If _success OrElse _
-                           Marshal.GetLastWin32Error = 122 Then
+                           Marshal.GetLastWin32Error = ERROR_INSUFFICIENT_BUFFER Then
                             configBuffer = Marshal.AllocHGlobal(_bytesReq)
                             _success = _
                                 QueryServiceConfig(serviceHandle, _
@@ -296,14 +292,13 @@ Partial Friend NotInheritable Class FtpSiteConfigForm
             _excbx.DisplayException(ex, True)
             _currUsername = String.Empty
         Finally
-            If Not serviceHandle.Equals(CType(0, IntPtr)) Then
+            If Not serviceHandle.Equals(IntPtr.Zero) Then
                 CloseServiceHandle(serviceHandle.ToInt32)
             End If
-            If Not scmHandle.Equals(CType(0, IntPtr)) Then
-                Dim _success As Boolean = _
-                    CloseServiceHandle(scmHandle.ToInt32)
+            If Not scmHandle.Equals(IntPtr.Zero) Then
+                CloseServiceHandle(scmHandle.ToInt32)
             End If
-            If Not configBuffer.Equals(CType(0, IntPtr)) Then
+            If Not configBuffer.Equals(IntPtr.Zero) Then
                 Marshal.FreeHGlobal(configBuffer)
             End If
         End Try
@@ -321,25 +316,25 @@ Partial Friend NotInheritable Class FtpSiteConfigForm
         Try
             ' Only 2 and 3 are acted on. Any other value returns without a change or a message.
             Select Case startupType
-                Case 2, 3
+                Case ServiceStartType.AutoStart, ServiceStartType.ManualStart
                     '1. Open the SC Manager
                     scmHandle = _
                         OpenSCManager(Nothing, Nothing, _
                                       ServiceControlManagerType.AllAccess)
                     '2. If Success then lock the database
-                    If Not scmHandle.Equals(CType(0, IntPtr)) Then
+                    If Not scmHandle.Equals(IntPtr.Zero) Then
                         ' The lock is held only while the startup type is changed and is released
                         ' in Finally.
                         lockHandle = _
                             LockServiceDatabase(scmHandle.ToInt32)
                         '3. If Successful the Open the service
-                        If Not lockHandle.Equals(CType(0, IntPtr)) Then
+                        If Not lockHandle.Equals(IntPtr.Zero) Then
                             serviceHandle = OpenService(scmHandle.ToInt32, _
                                                         "Remark FTP Utility", _
                                                         AccessType.AllAccess)
 
                             '4. If success then change the service config using serviceHandle
-                            If Not serviceHandle.Equals(CType(0, IntPtr)) Then
+                            If Not serviceHandle.Equals(IntPtr.Zero) Then
                                 ' Account and password are passed as Nothing, so the startup type
                                 ' is the only setting changed.
                                 Dim _ChangeConfigResults As Boolean = _
@@ -390,19 +385,17 @@ Partial Friend NotInheritable Class FtpSiteConfigForm
         Finally
             ' Release runs in reverse order: the service handle first, then the database lock,
             ' then the manager handle.
-            If Not serviceHandle.Equals(CType(0, IntPtr)) Then
-                Dim _success As Boolean = _
-                    CloseServiceHandle(serviceHandle.ToInt32)
+            If Not serviceHandle.Equals(IntPtr.Zero) Then
+                CloseServiceHandle(serviceHandle.ToInt32)
             End If
-            If Not lockHandle.Equals(CType(0, IntPtr)) Then
-                Dim _success As Boolean = _
-                    UnlockServiceDatabase(lockHandle.ToInt32)
+            If Not lockHandle.Equals(IntPtr.Zero) Then
+                UnlockServiceDatabase(lockHandle.ToInt32)
             End If
-            If Not scmHandle.Equals(CType(0, IntPtr)) Then
+            If Not scmHandle.Equals(IntPtr.Zero) Then
                 CloseServiceHandle(scmHandle.ToInt32)
             End If
 
-            If Not scmHandle.Equals(CType(0, IntPtr)) Then
+            If Not scmHandle.Equals(IntPtr.Zero) Then
                 UnlockServiceDatabase(scmHandle.ToInt32)
             End If
         End Try

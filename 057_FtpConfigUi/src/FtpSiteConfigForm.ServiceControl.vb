@@ -328,10 +328,10 @@ Partial Friend NotInheritable Class FtpSiteConfigForm
                         If Me.SiteListBox.SelectedIndex >= 0 Then
                             ' A new presenter is built on each Enter press, carrying the current
                             ' site colours and button theme, before the settings are loaded.
-                            Me._buttonStyle = New ConnectionPropertiesForm
-                            Me._buttonStyle.ThemeBackcolor = Me._siteBackColor
-                            Me._buttonStyle.ThemeHeaderBackcolor = Me._siteForeColor
-                            Me._buttonStyle.ButtonThemeColor = Me._buttonTheme
+                            Me._siteEditor = New ConnectionPropertiesForm
+                            Me._siteEditor.ThemeBackcolor = Me._siteBackColor
+                            Me._siteEditor.ThemeHeaderBackcolor = Me._siteForeColor
+                            Me._siteEditor.ButtonThemeColor = Me._buttonTheme
                             Me.LoadSiteSettings(True, False)
                         Else
                             Dim result As MsgBoxResult = MsgBox(UiStrings.NO_SITE_SELECTED_MSG, _

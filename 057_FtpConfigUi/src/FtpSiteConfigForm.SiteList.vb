@@ -32,45 +32,45 @@ Partial Friend NotInheritable Class FtpSiteConfigForm
     Friend Sub LoadSiteSettings(ByVal showEditor As Boolean, ByVal isNewSite As Boolean)
         Try
             'Turn on the form
-            _buttonStyle = New ConnectionPropertiesForm
+            _siteEditor = New ConnectionPropertiesForm
 
-            If _buttonStyle IsNot Nothing Then
+            If _siteEditor IsNot Nothing Then
 
                 'Apply the look and feel that the main form was set up with
-                _buttonStyle.ThemeBackcolor = _siteBackColor
-                _buttonStyle.ThemeHeaderBackcolor = _siteForeColor
-                _buttonStyle.ButtonThemeColor = _buttonTheme
-                _buttonStyle.Font = Me.Font
+                _siteEditor.ThemeBackcolor = _siteBackColor
+                _siteEditor.ThemeHeaderBackcolor = _siteForeColor
+                _siteEditor.ButtonThemeColor = _buttonTheme
+                _siteEditor.Font = Me.Font
 
                 'Copy the current properties into the editing form
-                _buttonStyle.SiteID = CStr(SiteListBox.SelectedValue)
-                _buttonStyle.CancelEditVisible = showEditor
+                _siteEditor.SiteID = CStr(SiteListBox.SelectedValue)
+                _siteEditor.CancelEditVisible = showEditor
                 ' This is True only when an existing site is edited. The next flag is True only
                 ' when a new site is added.
-                _buttonStyle.SavePropertiesVisible = (showEditor = True And isNewSite = False)
-                _buttonStyle.SaveNewSiteVisible = (showEditor = True And isNewSite = True)
+                _siteEditor.SavePropertiesVisible = (showEditor = True And isNewSite = False)
+                _siteEditor.SaveNewSiteVisible = (showEditor = True And isNewSite = True)
 
                 If showEditor Then
                     If isNewSite Then
                         'Add new connection
-                        _buttonStyle.Description = String.Empty
-                        _buttonStyle.ServerAddress = String.Empty
-                        _buttonStyle.Username = String.Empty
-                        _buttonStyle.Password = String.Empty
-                        _buttonStyle.TransferType = GVCFTPUtility13.FTPConfigManager.TransType.ASCII
-                        _buttonStyle.TargetDirectory = String.Empty
-                        _buttonStyle.FileExistsAction = GVCFTPUtility13.FTPConfigManager.FileExistsAct.Overwrite
-                        _buttonStyle.FileFilter = "*.*"
-                        _buttonStyle.SourceDirectory = String.Empty
-                        _buttonStyle.MaxFileSize = 0D
-                        _buttonStyle.Active = True
-                        _buttonStyle.FileLockTimeout = 10
-                        _buttonStyle.UseRetries = False
-                        _buttonStyle.MaxRetries = 1
-                        _buttonStyle.RetryPeriod = GVCFTPUtility13.FTPConfigManager.RetryTimeSpans.Minutes
-                        _buttonStyle.RetryIntervalValue = 1
-                        _buttonStyle.UploadDelay = 0
-                        _buttonStyle.Text = UiStrings.NEW_HEADER & Space(1) & UiStrings.PROPERTIES_HEADER
+                        _siteEditor.Description = String.Empty
+                        _siteEditor.ServerAddress = String.Empty
+                        _siteEditor.Username = String.Empty
+                        _siteEditor.Password = String.Empty
+                        _siteEditor.TransferType = GVCFTPUtility13.FTPConfigManager.TransType.ASCII
+                        _siteEditor.TargetDirectory = String.Empty
+                        _siteEditor.FileExistsAction = GVCFTPUtility13.FTPConfigManager.FileExistsAct.Overwrite
+                        _siteEditor.FileFilter = "*.*"
+                        _siteEditor.SourceDirectory = String.Empty
+                        _siteEditor.MaxFileSize = 0D
+                        _siteEditor.Active = True
+                        _siteEditor.FileLockTimeout = 10
+                        _siteEditor.UseRetries = False
+                        _siteEditor.MaxRetries = 1
+                        _siteEditor.RetryPeriod = GVCFTPUtility13.FTPConfigManager.RetryTimeSpans.Minutes
+                        _siteEditor.RetryIntervalValue = 1
+                        _siteEditor.UploadDelay = 0
+                        _siteEditor.Text = UiStrings.NEW_HEADER & Space(1) & UiStrings.PROPERTIES_HEADER
                     Else
                         'Edit connection
                         'Load the existing settings from the XML file for the site..
@@ -78,25 +78,25 @@ Partial Friend NotInheritable Class FtpSiteConfigForm
 
                         If pFTPConfigManager.ConfigOK = True Then
                             'Take the existing site settings and load them into the Config Manager settings object
-                            _buttonStyle.Description = pFTPConfigManager.Description
-                            _buttonStyle.ServerAddress = pFTPConfigManager.ServerAddress
-                            _buttonStyle.Username = pFTPConfigManager.Username
-                            _buttonStyle.Password = pFTPConfigManager.Password
-                            _buttonStyle.TransferType = pFTPConfigManager.TransferType
-                            _buttonStyle.TargetDirectory = pFTPConfigManager.TargetDirectory
-                            _buttonStyle.FileExistsAction = pFTPConfigManager.FileExistsAction
-                            _buttonStyle.FileFilter = pFTPConfigManager.FileFilter
-                            _buttonStyle.SourceDirectory = pFTPConfigManager.SourceDirectory
+                            _siteEditor.Description = pFTPConfigManager.Description
+                            _siteEditor.ServerAddress = pFTPConfigManager.ServerAddress
+                            _siteEditor.Username = pFTPConfigManager.Username
+                            _siteEditor.Password = pFTPConfigManager.Password
+                            _siteEditor.TransferType = pFTPConfigManager.TransferType
+                            _siteEditor.TargetDirectory = pFTPConfigManager.TargetDirectory
+                            _siteEditor.FileExistsAction = pFTPConfigManager.FileExistsAction
+                            _siteEditor.FileFilter = pFTPConfigManager.FileFilter
+                            _siteEditor.SourceDirectory = pFTPConfigManager.SourceDirectory
                             ' MaxFileSize is converted to Decimal to match SizeLimit.
-                            _buttonStyle.MaxFileSize = CDec(pFTPConfigManager.MaxFileSize)
-                            _buttonStyle.Active = pFTPConfigManager.Active
-                            _buttonStyle.FileLockTimeout = pFTPConfigManager.FileLockTimeOut
-                            _buttonStyle.UseRetries = pFTPConfigManager.UseRetries
-                            _buttonStyle.MaxRetries = pFTPConfigManager.MaxRetries
-                            _buttonStyle.RetryPeriod = pFTPConfigManager.RetryPeriod
-                            _buttonStyle.RetryIntervalValue = pFTPConfigManager.RetryIntervalValue
-                            _buttonStyle.UploadDelay = pFTPConfigManager.UploadDelay
-                            _buttonStyle.Text = UiStrings.PROPERTIES_HEADER
+                            _siteEditor.MaxFileSize = CDec(pFTPConfigManager.MaxFileSize)
+                            _siteEditor.Active = pFTPConfigManager.Active
+                            _siteEditor.FileLockTimeout = pFTPConfigManager.FileLockTimeOut
+                            _siteEditor.UseRetries = pFTPConfigManager.UseRetries
+                            _siteEditor.MaxRetries = pFTPConfigManager.MaxRetries
+                            _siteEditor.RetryPeriod = pFTPConfigManager.RetryPeriod
+                            _siteEditor.RetryIntervalValue = pFTPConfigManager.RetryIntervalValue
+                            _siteEditor.UploadDelay = pFTPConfigManager.UploadDelay
+                            _siteEditor.Text = UiStrings.PROPERTIES_HEADER
                         Else
                             'If the existing FTP site config can't be loaded then don't process edit
                             Dim answer As MsgBoxResult = MsgBox( _
@@ -111,12 +111,12 @@ Partial Friend NotInheritable Class FtpSiteConfigForm
 
                     'Display the form and get the user's input
                     If showEditor Then
-                        _buttonStyle.ShowDialog()
-                        _buttonStyle.Hide()
+                        _siteEditor.ShowDialog()
+                        _siteEditor.Hide()
 
                         ' This flag stays set after the dialog closes. LoadSiteList reads it to
                         ' decide whether RefreshSiteDetails runs.
-                        _dirtyConfigShown = _buttonStyle.DirtyConfig
+                        _dirtyConfigShown = _siteEditor.DirtyConfig
 
                         If _dirtyConfigShown Then
                             'Reload the list
@@ -137,7 +137,7 @@ Partial Friend NotInheritable Class FtpSiteConfigForm
 
                         End If
                     Else
-                        _buttonStyle.Hide()
+                        _siteEditor.Hide()
                     End If
                 End If
             End If
@@ -160,7 +160,7 @@ Partial Friend NotInheritable Class FtpSiteConfigForm
             If File.Exists(_configFilePath) Then
                 Dim dsXML As New DataSet
                 Try 'Populate the dropdown
-                    Dim readMode = dsXML.ReadXml(_configFilePath)
+                    dsXML.ReadXml(_configFilePath)
                 Catch ex As XmlException
                     'Look for invalid XML content
                     Dim sBackupFile As String = _
@@ -192,7 +192,7 @@ Partial Friend NotInheritable Class FtpSiteConfigForm
 
                         ' The rebuilt file may have no tables. In that case the Tables.Count check
                         ' below clears the list instead of binding it.
-                        Dim reloadMode = dsXML.ReadXml(_configFilePath)
+                        dsXML.ReadXml(_configFilePath)
                     Else
                         Dim strErrArgs(3) As String
                         strErrArgs(0) = _configFilePath
@@ -242,7 +242,7 @@ Partial Friend NotInheritable Class FtpSiteConfigForm
                                     ' would merge the rebuilt file's tables with the rows just
                                     ' rejected.
                                     dsXML = New DataSet
-                                    Dim reloadMode = dsXML.ReadXml(_configFilePath)
+                                    dsXML.ReadXml(_configFilePath)
 
                                     ' The file has been replaced, so the remaining rows of the old
                                     ' table no longer matter. One row with an empty SiteID is
@@ -354,10 +354,10 @@ Partial Friend NotInheritable Class FtpSiteConfigForm
     Private Sub OnNewSiteClicked(ByVal sender As Object, ByVal e As System.EventArgs)
         Try
             'Create a new connection
-            _buttonStyle = New ConnectionPropertiesForm
-            _buttonStyle.ThemeBackcolor = _siteBackColor
-            _buttonStyle.ThemeHeaderBackcolor = _siteForeColor
-            _buttonStyle.ButtonThemeColor = _buttonTheme
+            _siteEditor = New ConnectionPropertiesForm
+            _siteEditor.ThemeBackcolor = _siteBackColor
+            _siteEditor.ThemeHeaderBackcolor = _siteForeColor
+            _siteEditor.ButtonThemeColor = _buttonTheme
             LoadSiteSettings(True, True)
         Catch ex As Exception
             Dim myMELTEDORException As New MELTEDORException.clsException
@@ -434,7 +434,7 @@ Partial Friend NotInheritable Class FtpSiteConfigForm
         End Try
     End Sub
 
-    Private Sub OnLogServiceStatusChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub OnServiceToggleClicked(ByVal sender As Object, ByVal e As System.EventArgs)
         Try
             ' The service is started or stopped depending on whether it is running. The check box
             ' state is passed along in both cases.

@@ -30,7 +30,7 @@ Partial Friend NotInheritable Class FtpSiteConfigForm
     ''' site is pending.
     ''' </summary>
     Private _pendingSiteId As String
-    Private _buttonStyle As ConnectionPropertiesForm
+    Private _siteEditor As ConnectionPropertiesForm
     ''' <summary>
     ''' Set to True when the dirty-config message is shown during form load.
     ''' </summary>
@@ -42,7 +42,7 @@ Partial Friend NotInheritable Class FtpSiteConfigForm
 
     ''' <summary>
     ''' BaseColor is only stored here. It is applied to the presenter's BackColor in
-    ''' HandleSiteListMouseHover.
+    ''' HandleSiteListDoubleClick.
     ''' </summary>
     Public Property BaseColor() As Color
         Get
@@ -54,7 +54,7 @@ Partial Friend NotInheritable Class FtpSiteConfigForm
     End Property
     ''' <summary>
     ''' AccentColor is only stored here. It becomes the presenter's ForeColor in
-    ''' HandleSiteListMouseHover.
+    ''' HandleSiteListDoubleClick.
     ''' </summary>
     Public Property AccentColor() As Color
         Get
@@ -254,7 +254,7 @@ Partial Friend NotInheritable Class FtpSiteConfigForm
                 Me.DescriptionTextBox.Text = String.Empty
             End If
 
-            Dim checkReturn As Boolean = Me.SiteListBox.Focus()
+            Me.SiteListBox.Focus()
 
         Catch ex As Exception
             Dim excep As New MELTEDORException.clsException
@@ -315,14 +315,14 @@ Partial Friend NotInheritable Class FtpSiteConfigForm
         LayoutControls(e)
     End Sub
 
-    Private Sub HandleSiteListMouseHover(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
+    Private Sub HandleSiteListDoubleClick(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
         Try
             ' The presenter is rebuilt on every call, so changes to BaseColor, AccentColor and
             ' ButtonTheme take effect the next time this handler runs.
-            Me._buttonStyle = New ConnectionPropertiesForm
-            Me._buttonStyle.ThemeBackcolor = Me._siteBackColor
-            Me._buttonStyle.ThemeHeaderBackcolor = Me._siteForeColor
-            Me._buttonStyle.ButtonThemeColor = Me._buttonTheme
+            Me._siteEditor = New ConnectionPropertiesForm
+            Me._siteEditor.ThemeBackcolor = Me._siteBackColor
+            Me._siteEditor.ThemeHeaderBackcolor = Me._siteForeColor
+            Me._siteEditor.ButtonThemeColor = Me._buttonTheme
 
             ' If we have any items, we can check if one was clicked.
             ' Just double clicking on point outside of the range of items won't activate editing.
@@ -372,12 +372,12 @@ Partial Friend NotInheritable Class FtpSiteConfigForm
                     'check if the clicked item lies outside the last item.
                     If (index >= 0) Then
 
-                        ' The same bounds check as the hover handler applies here, so the menu
-                        ' opens only over an actual item.
+                        ' The same bounds check as the double-click handler applies here, so the
+                        ' menu opens only over an actual item.
                         If (e.Y <= lastItemRect.Bottom) Then
 
                             'convert screen coordinates to control coordinates so context menu is spawned under the point clicked
-                            Dim screenPnt As Point = CType(Me.SiteListBox.PointToClient(System.Windows.Forms.Cursor.Position), Point)
+                            Dim screenPnt As Point = Me.SiteListBox.PointToClient(System.Windows.Forms.Cursor.Position)
 
                             ' The clicked row is selected first so that SelectedValue, read on the
                             ' next line, names the site under the cursor and not the previously
@@ -495,12 +495,12 @@ Partial Friend NotInheritable Class FtpSiteConfigForm
 
     End Sub
 
-    Private Sub HandleAddSiteClick(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub HandleStartupSelectionCommitted(ByVal sender As Object, ByVal e As System.EventArgs)
         ChangeStartupOption()
     End Sub
 
     Private Sub HandleMenuItemClick(ByVal sender As Object, ByVal e As System.EventArgs)
-        CloseWindow()
+        CloseContextMenu()
     End Sub
 
 #End Region
