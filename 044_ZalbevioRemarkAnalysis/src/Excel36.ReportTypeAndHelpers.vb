@@ -60,7 +60,7 @@ Partial Public Class Excel36
         If IsNumeric(oValue) Then
             ' Either value is written as the DataInvalidChar text, aligned by eInvalidHAlign,
             ' never as a number.
-            If CDbl(oValue) = -999 OrElse CDbl(oValue) = -998 Then
+            If CDbl(oValue) = RQSInvalidValue OrElse CDbl(oValue) = RQSClassAverage Then
                 oSheet(iRow, iCol).Text = My.Resources.DataInvalidChar
                 oSheet(iRow, iCol).HorizontalAlignment = eInvalidHAlign
             Else

@@ -49,14 +49,14 @@ Partial Public Class Excel36
                 If oTestStats.TotalPossiblePoints <= 0 Then Continue For
 
                 ' Setup the Benchmark percent that will be used to calculate the gap
-                Dim bBenchmarkExists As Boolean = (oGroupDef.Benchmark <> -999)
+                Dim bBenchmarkExists As Boolean = (oGroupDef.Benchmark <> RQSInvalidValue)
                 ' Group-level gaps need a real benchmark. With -998 the benchmark is the group's
                 ' own percent, so the group gap would always be 0 and is suppressed. Students are
                 ' still compared because bBenchmarkExists stays True.
-                Dim bCanGap = bBenchmarkExists AndAlso oGroupDef.Benchmark <> -998
+                Dim bCanGap = bBenchmarkExists AndAlso oGroupDef.Benchmark <> RQSClassAverage
 
                 ' A benchmark of -998 means the group's own percent is used
-                If (oGroupDef.Benchmark = -998) Then
+                If (oGroupDef.Benchmark = RQSClassAverage) Then
                     ' Students are then measured against their group mean. Example: group mean 72,
                     ' student 80 gives a gap of +8, shown in green.
                     percent = oTestStats.Percent
@@ -150,7 +150,7 @@ Partial Public Class Excel36
 
 
                     'Print the Score Percent for each Student (last time for the gap)
-                    FillCellWithValue(oSheet, iCurrentRow, ibasecolStudentData + columnMerge + 3, If(bBenchmarkExists, oRespondent.PercentScore - percent, -999), Syncfusion.XlsIO.ExcelHAlign.HAlignGeneral, ,
+                    FillCellWithValue(oSheet, iCurrentRow, ibasecolStudentData + columnMerge + 3, If(bBenchmarkExists, oRespondent.PercentScore - percent, RQSInvalidValue), Syncfusion.XlsIO.ExcelHAlign.HAlignGeneral, ,
                                     Syncfusion.XlsIO.ExcelHAlign.HAlignRight)
 
                     ' Without a benchmark the gap cell holds the -999 marker, so it is given no
@@ -197,7 +197,7 @@ Partial Public Class Excel36
 
 
                 'Print the group's Score Percent (last time for the gap)
-                FillCellWithValue(oSheet, iCurrentRow, ibasecolStudentData + columnMerge + 3, If(bCanGap, oTestStats.Percent - percent, -999), Syncfusion.XlsIO.ExcelHAlign.HAlignGeneral, ,
+                FillCellWithValue(oSheet, iCurrentRow, ibasecolStudentData + columnMerge + 3, If(bCanGap, oTestStats.Percent - percent, RQSInvalidValue), Syncfusion.XlsIO.ExcelHAlign.HAlignGeneral, ,
                                 Syncfusion.XlsIO.ExcelHAlign.HAlignRight)
 
                 If bCanGap Then

@@ -61,8 +61,8 @@ Partial Public Class Excel36
 				Dim bDisplayHighlight As Boolean = True
 				' A benchmark of -999 turns bar colouring off. A benchmark of -998 uses the
 				' group's own mean percent as the benchmark.
-				Dim bHighlight As Boolean = oGroup.Benchmark <> -999
-				Dim dBenchmark As Double = If(oGroup.Benchmark = -998, oStatsTest.Percent, oGroup.Benchmark)
+				Dim bHighlight As Boolean = oGroup.Benchmark <> RQSInvalidValue
+				Dim dBenchmark As Double = If(oGroup.Benchmark = RQSClassAverage, oStatsTest.Percent, oGroup.Benchmark)
 
 				' With no possible points, the Percent and Grade columns are left out of this
 				' block.
@@ -256,7 +256,7 @@ Partial Public Class Excel36
 					Dim iDataBar As IDataBar = PrintDataBar(oSheet, j, i)
 					' Under -998 the benchmark equals this mean, so the comparison would always be
 					' green. The title colour is used there instead.
-					If bHighlight AndAlso Not oGroup.Benchmark = -998 Then
+					If bHighlight AndAlso Not oGroup.Benchmark = RQSClassAverage Then
 						iDataBar.BarColor = If(oStatsTest.Percent >= dBenchmark, BarGreenColor, BarRedColor)
 					Else
 						iDataBar.BarColor = TitleBackgroundColor

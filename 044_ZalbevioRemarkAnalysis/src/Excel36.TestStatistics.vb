@@ -45,17 +45,17 @@ Partial Public Class Excel36
             ' Overall test stats.
             '
             Dim oTestStats As RQSStats107.clsRQSTestStats
-            Dim nThisCol As Integer
+            Dim nFirstStatRow As Integer
             ' These stats belong to the first group and are shown with oRDD.Groups.First in the
             ' score column, so both sides must refer to the same group.
             oTestStats = oStats.First.Test
 
-            ' nThisCol holds the first row of the statistics block, not a column. The subgroup
+            ' nFirstStatRow holds the first row of the statistics block. The subgroup
             ' columns, the banding and the outer border all start from this row, so it must be
             ' captured before nCurRow advances.
-            nThisCol = nCurRow
-            ' Writes the first group's column starting at row nThisCol. The subgroup loop uses the
-            ' same start row, so all group columns line up with the row labels.
+            nFirstStatRow = nCurRow
+            ' Writes the first group's column starting at row nFirstStatRow. The subgroup loop uses
+            ' the same start row, so all group columns line up with the row labels.
             PrintTestStatReportCol(oSheet, oRDD.Groups.First, oTestStats, nCurRow, nScoreCol)
             nCurRow += 1
 
@@ -261,12 +261,12 @@ Partial Public Class Excel36
             '
             ' Sub-group stats.
             '
-            Dim nRow As Integer
+            Dim nGroup As Integer
             ' Groups is indexed from 0 but oStats is keyed by the 1-based position as a string, so
             ' the group at index 1 pairs with oStats("2"). Group 2 lands in column nFirstGrpCol
             ' (6), group 3 in column 7, and so on up to nLastCol.
-            For nRow = 2 To oRDD.Groups.Count  'the first group was printed in the score column
-                PrintTestStatReportCol(oSheet, oRDD.Groups(nRow - 1), oStats(CStr(nRow)).Test, nThisCol, nFirstGrpCol + nRow - 2)
+            For nGroup = 2 To oRDD.Groups.Count  'the first group was printed in the score column
+                PrintTestStatReportCol(oSheet, oRDD.Groups(nGroup - 1), oStats(CStr(nGroup)).Test, nFirstStatRow, nFirstGrpCol + nGroup - 2)
             Next
 
             ' Banding stats for easier reading.
@@ -274,12 +274,12 @@ Partial Public Class Excel36
                 ' Even columns are shaded. These are the score column, the objective column, and
                 ' every second group column starting at 6.
                 If nCol Mod 2 = 0 Then
-                    oSheet(nThisCol, nCol, nCurRow, nCol).CellStyle.Color = AnswerListColor
+                    oSheet(nFirstStatRow, nCol, nCurRow, nCol).CellStyle.Color = AnswerListColor
                 End If
             Next
 
             ' Draw square around the main corner
-            oSheet(nThisCol, nTitleCol, nCurRow, nLastCol).BorderAround(ExcelLineStyle.Medium)
+            oSheet(nFirstStatRow, nTitleCol, nCurRow, nLastCol).BorderAround(ExcelLineStyle.Medium)
 
             '
             'Shrink fit columns and freeze the panes.

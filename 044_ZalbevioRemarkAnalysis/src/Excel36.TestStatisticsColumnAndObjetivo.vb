@@ -61,7 +61,7 @@ Partial Public Class Excel36
             ' points, -999 is written instead of dividing.
             dPercent = If(oTestStats.TotalPossiblePoints > 0.0,
                         (oTestStats.Mean / oTestStats.TotalPossiblePoints * 100),
-                        -999)
+                        RQSInvalidValue)
 
             FillCellWithValue(oSheet, iCurrentRow, iCurrentCol, dPercent,
                               ExcelHAlign.HAlignGeneral, ExcelVAlign.VAlignTop, ExcelHAlign.HAlignRight, Nothing)
@@ -224,20 +224,20 @@ Partial Public Class Excel36
                 PrintVersion(oSheet, oRespondentsVersionInd, iCurrentRow, iCurrentCol)
 
                 If iNumSubjective > 0 Then
-                    ' Despite its name this is a column: the first subjective column. CInt(True)
+                    ' This is the first subjective column. CInt(True)
                     ' is -1 in VB, so Math.Abs makes the test-code term 1. For example, column 2
                     ' plus 1 plus 3 ID fields plus 1 for the test code plus 1 for responses gives
                     ' column 8, which matches where the header loops place the first subjective
                     ' name.
-                    Dim iNewRow As Integer = iCurrentCol + 1 + iNumIDField + Math.Abs(CInt(oRDD.Questions.Exists(sObjetivoTestCode))) + 1
-                    iLastCol = iNewRow + iNumSubjective - 1
+                    Dim iFirstSubjCol As Integer = iCurrentCol + 1 + iNumIDField + Math.Abs(CInt(oRDD.Questions.Exists(sObjetivoTestCode))) + 1
+                    iLastCol = iFirstSubjCol + iNumSubjective - 1
 
                     ' A single subjective column needs no merge.
                     If iNumSubjective > 1 Then
-                        oSheet(iCurrentRow, iNewRow, iCurrentRow, CInt(iLastCol)).Merge()
+                        oSheet(iCurrentRow, iFirstSubjCol, iCurrentRow, CInt(iLastCol)).Merge()
                     End If
 
-                    FillCellWithText(oSheet, iCurrentRow, iNewRow, My.Resources.SubjectiveFeedback,
+                    FillCellWithText(oSheet, iCurrentRow, iFirstSubjCol, My.Resources.SubjectiveFeedback,
                                      ExcelHAlign.HAlignCenter, ExcelVAlign.VAlignBottom)
                 End If
 

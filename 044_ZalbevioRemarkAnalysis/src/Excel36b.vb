@@ -317,7 +317,7 @@ Partial Public Class Excel36
                     Dim oStatsRow As RQSStats107.clsRQSTestStats = oStats(CType(sGroup, String))(CType(oStatsVers, String)).Test
                     ' A benchmark of -999 or -998 leaves groupBarExists False. The bar then gets
                     ' TitleBackgroundColor instead of green or red.
-                    Dim groupBarExists As Boolean = (oRDD.Groups(sGroup).Benchmark <> -999 AndAlso oRDD.Groups(sGroup).Benchmark <> -998)
+                    Dim groupBarExists As Boolean = (oRDD.Groups(sGroup).Benchmark <> RQSInvalidValue AndAlso oRDD.Groups(sGroup).Benchmark <> RQSClassAverage)
 
                     currentRow += 1
                     FillCellWithText(oSheet, currentRow, 1, (oRDD.Groups(sGroup)).Name, ExcelHAlign.HAlignGeneral, ExcelVAlign.VAlignTop) 'group name
