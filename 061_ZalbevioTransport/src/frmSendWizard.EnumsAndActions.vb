@@ -5,7 +5,7 @@ Partial Friend NotInheritable Class frmSendWizard
     ''' Each action button sets this before validation runs, so it keeps the last button pressed
     ''' even when validation fails and the form stays open.
     ''' </summary>
-    Friend c3e81130598e4978ddb5bd00cd6d5664a As frmSendWizard.ActionType
+    Friend eActionType As frmSendWizard.ActionType
 
     Friend Enum WizardStep
         ScheduleTasks = 0
@@ -43,9 +43,9 @@ Partial Friend NotInheritable Class frmSendWizard
     ''' Records Save and closes with OK only if CheckOK passes. Execute and SaveAndExecute follow
     ''' the same pattern with their own ActionType.
     ''' </summary>
-    Private Sub biSave_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles c0ad348b2e160b90a9f5806ba715c31b0.Click
+    Private Sub biSave_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles biSave.Click
         Try
-            c3e81130598e4978ddb5bd00cd6d5664a = ActionType.Save
+            eActionType = ActionType.Save
 
             Dim oValid As Boolean = Me.CheckOK(True, False)
 
@@ -55,14 +55,14 @@ Partial Friend NotInheritable Class frmSendWizard
                 Me.DialogResult = Windows.Forms.DialogResult.OK
             End If
         Catch ex As Exception
-            ' Errors never leave the handler. ce8bbc5beba9bb8dee2a4407224bdb397 chooses between
+            ' Errors never leave the handler. ShowErrors chooses between
             ' showing a dialog and writing to the Windows event log.
             Dim oException As New GVCException.clsException
             ' An empty setting leaves the exception object's own application name in place.
             If Not String.IsNullOrEmpty(My.Settings.ApplicationName) Then
                 oException.ApplicationName = My.Settings.ApplicationName
             End If
-            If ce8bbc5beba9bb8dee2a4407224bdb397 Then
+            If ShowErrors Then
                 oException.DisplayException(ex, True, GVCException.ExceptionTypes.Error, False, Nothing, False, Nothing)
             Else
                 oException.WriteToEventLog(ex, System.Diagnostics.EventLogEntryType.Error)
@@ -73,9 +73,9 @@ Partial Friend NotInheritable Class frmSendWizard
     ''' <summary>
     ''' Same flow as Save, but records Execute.
     ''' </summary>
-    Private Sub biExecute_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles c9803703c61c8cb9f8c54d9cd98c2b75f.Click
+    Private Sub biExecute_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles biExecute.Click
         Try
-            c3e81130598e4978ddb5bd00cd6d5664a = ActionType.Execute
+            eActionType = ActionType.Execute
 
             Dim oValid As Boolean = Me.CheckOK(True, False)
 
@@ -87,7 +87,7 @@ Partial Friend NotInheritable Class frmSendWizard
             If Not String.IsNullOrEmpty(My.Settings.ApplicationName) Then
                 oException.ApplicationName = My.Settings.ApplicationName
             End If
-            If ce8bbc5beba9bb8dee2a4407224bdb397 Then
+            If ShowErrors Then
                 oException.DisplayException(ex, True, GVCException.ExceptionTypes.Error, False, Nothing, False, Nothing)
             Else
                 oException.WriteToEventLog(ex, System.Diagnostics.EventLogEntryType.Error)
@@ -98,9 +98,9 @@ Partial Friend NotInheritable Class frmSendWizard
     ''' <summary>
     ''' Same flow as Save, but records SaveAndExecute.
     ''' </summary>
-    Private Sub biSaveAndExecute_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles c322f671dda303ce6b116b26f774c39b9.Click
+    Private Sub biSaveAndExecute_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles biSaveAndExecute.Click
         Try
-            c3e81130598e4978ddb5bd00cd6d5664a = ActionType.SaveAndExecute
+            eActionType = ActionType.SaveAndExecute
 
             Dim oValid As Boolean = Me.CheckOK(True, False)
 
@@ -112,7 +112,7 @@ Partial Friend NotInheritable Class frmSendWizard
             If Not String.IsNullOrEmpty(My.Settings.ApplicationName) Then
                 oException.ApplicationName = My.Settings.ApplicationName
             End If
-            If ce8bbc5beba9bb8dee2a4407224bdb397 Then
+            If ShowErrors Then
                 oException.DisplayException(ex, True, GVCException.ExceptionTypes.Error, False, Nothing, False, Nothing)
             Else
                 oException.WriteToEventLog(ex, System.Diagnostics.EventLogEntryType.Error)
