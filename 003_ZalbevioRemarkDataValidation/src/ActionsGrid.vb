@@ -19,7 +19,7 @@ Friend Module ActionsGrid
     Private Sub ApplyGridStyle(grid As DataGridView)
         ' Column 3 must be a DataGridViewCheckBoxColumn, or DirectCast throws
         ' InvalidCastException.
-        Dim checkboxColumn As DataGridViewCheckBoxColumn = DirectCast(grid.Columns(3), DataGridViewCheckBoxColumn)
+        Dim checkboxColumn As DataGridViewCheckBoxColumn = DirectCast(grid.Columns(ActionColumn.And), DataGridViewCheckBoxColumn)
         checkboxColumn.HeaderCell.Style.Alignment = DataGridViewContentAlignment.MiddleCenter
 
         ' Override the selection colors so the selected header always looks unclicked
@@ -46,7 +46,7 @@ Friend Module ActionsGrid
 
     Private Sub PopulateActionList(grid As DataGridView)
         ' Items appear in the drop-down in the order added: SetFlags, ClearFlags, SetData.
-        Dim actionColumn As DataGridViewComboBoxColumn = DirectCast(grid.Columns(0), DataGridViewComboBoxColumn)
+        Dim actionColumn As DataGridViewComboBoxColumn = DirectCast(grid.Columns(Zalbevio.Remark.Data.Validation.ActionColumn.Action), DataGridViewComboBoxColumn)
         actionColumn.Items.Clear()
         actionColumn.Items.Add(New RuleComboListItem(ActionType.SetFlags, ActionTypeAsText(ActionType.SetFlags)))
         actionColumn.Items.Add(New RuleComboListItem(ActionType.ClearFlags, ActionTypeAsText(ActionType.ClearFlags)))
@@ -87,7 +87,7 @@ Friend Module ActionsGrid
             ' Preselects the questions already saved in this row. InitializeActionValueCell
             ' looks these ids up as dictionary keys, so the answer list only appears when a
             ' dictionary key equals its question.Key.
-            Dim selectedQuestions As List(Of String) = Zalbevio.Remark.Data.Validation.ActionsGrid.SelectedListItems(Of String)(grid.CurrentRow.Cells(1))
+            Dim selectedQuestions As List(Of String) = Zalbevio.Remark.Data.Validation.ActionsGrid.SelectedListItems(Of String)(grid.CurrentRow.Cells(ActionColumn.Question))
             For Each kvp As KeyValuePair(Of String, Question) In questions
                 Dim key As String = kvp.Key
                 Dim question As Question = kvp.Value
@@ -161,8 +161,8 @@ Friend Module ActionsGrid
     ''' actions get read-only text.
     ''' </summary>
     Friend Sub InitializeActionValueCell(grid As DataGridView, editControl As Control, questions As Dictionary(Of String, Question))
-        Dim actionKind As ActionType = GetActionTypeFromCell(grid.CurrentRow.Cells(0))
-        Dim selectedItems As List(Of String) = SelectedListItems(Of String)(grid.CurrentRow.Cells(1))
+        Dim actionKind As ActionType = GetActionTypeFromCell(grid.CurrentRow.Cells(ActionColumn.Action))
+        Dim selectedItems As List(Of String) = SelectedListItems(Of String)(grid.CurrentRow.Cells(ActionColumn.Question))
 
         Select Case actionKind
             Case ActionType.None
@@ -221,7 +221,7 @@ Friend Module ActionsGrid
 
         Dim valueControl As EditableMultiSelectComboBoxEditingControl = DirectCast(editControl, EditableMultiSelectComboBoxEditingControl)
         ' Preselects answers matching the ids already saved in the value cell.
-        Dim selectedItems As List(Of String) = SelectedListItems(Of String)(grid.CurrentRow.Cells(2))
+        Dim selectedItems As List(Of String) = SelectedListItems(Of String)(grid.CurrentRow.Cells(ActionColumn.Value))
         Try
             valueControl.SuspendLayout()
             valueControl.Items.Clear()
@@ -269,7 +269,7 @@ Friend Module ActionsGrid
 
             comboBoxControl.SelectionMode = SelectionMode.MultiExtended
 
-            Dim selectedFlags As List(Of FlagType) = SelectedListItems(Of FlagType)(grid.CurrentRow.Cells(2))
+            Dim selectedFlags As List(Of FlagType) = SelectedListItems(Of FlagType)(grid.CurrentRow.Cells(ActionColumn.Value))
             For Each flag As FlagType In Common.TemplateDataFlags()
                 If actionKind = ActionType.SetFlags AndAlso flag = FlagType.None Then
                     Continue For
@@ -339,7 +339,7 @@ Friend Module ActionsGrid
         End If
 
         ' CBool(Nothing) is False, so a checkbox that has never been set counts as unlinked.
-        Return CBool(DirectCast(row.Cells(3), DataGridViewCheckBoxCell).Value)
+        Return CBool(DirectCast(row.Cells(ActionColumn.And), DataGridViewCheckBoxCell).Value)
     End Function
 
 #End Region
@@ -398,12 +398,12 @@ Friend Module ActionsGrid
         End If
 
         Dim action As New Persistence.Action()
-        action.Questions = GetProfileQuestionsFromCell(row.Cells(1))
-        action.Action = GetActionTypeFromCell(row.Cells(0))
-        action.Flags = GetFlagsFromCell(row.Cells(2))
+        action.Questions = GetProfileQuestionsFromCell(row.Cells(ActionColumn.Question))
+        action.Action = GetActionTypeFromCell(row.Cells(ActionColumn.Action))
+        action.Flags = GetFlagsFromCell(row.Cells(ActionColumn.Value))
         ' Column 2 feeds both Flags and Value. Flags stay empty for non-flag actions, while
         ' Value keeps the cell text for every action.
-        action.Value = CStr(row.Cells(2).Value)
+        action.Value = CStr(row.Cells(ActionColumn.Value).Value)
         action.Link = ActionLink(row)
 
         Return action
@@ -441,7 +441,7 @@ Friend Module ActionsGrid
         End If
 
         ' Reads the action from column 0 of the same row, so the cell must belong to a grid.
-        Dim actionKind As ActionType = GetActionTypeFromCell(cell.DataGridView.Rows(cell.RowIndex).Cells(0))
+        Dim actionKind As ActionType = GetActionTypeFromCell(cell.DataGridView.Rows(cell.RowIndex).Cells(ActionColumn.Action))
         If actionKind <> ActionType.ClearFlags AndAlso actionKind <> ActionType.SetFlags Then
             Return flags
         End If
@@ -463,7 +463,7 @@ Friend Module ActionsGrid
             Return Persistence.Action.ActionLink.None
         End If
 
-        Dim cell As DataGridViewCheckBoxCell = DirectCast(row.Cells(3), DataGridViewCheckBoxCell)
+        Dim cell As DataGridViewCheckBoxCell = DirectCast(row.Cells(ActionColumn.And), DataGridViewCheckBoxCell)
         If CBool(cell.Value) Then
             Return Persistence.Action.ActionLink.And
         Else

@@ -134,7 +134,7 @@ Friend Module ConditionsGrid
 
         ' Column 0 must be a combo box column or DirectCast throws. Column 1 has the same
         ' requirement in PopulateOperatorList.
-        PopulateTemplateQuestionsList(DirectCast(grid.Columns(0), DataGridViewComboBoxColumn), templateReferences)
+        PopulateTemplateQuestionsList(DirectCast(grid.Columns(ConditionsColumn.Question), DataGridViewComboBoxColumn), templateReferences)
         PopulateOperatorList(grid)
         ApplyGridStyle(grid)
 
@@ -207,7 +207,7 @@ Friend Module ConditionsGrid
 
     Private Sub PopulateOperatorList(ByVal grid As DataGridView)
 
-        Dim operatorColumn As DataGridViewComboBoxColumn = DirectCast(grid.Columns(1), DataGridViewComboBoxColumn)
+        Dim operatorColumn As DataGridViewComboBoxColumn = DirectCast(grid.Columns(ConditionsColumn.Operator), DataGridViewComboBoxColumn)
 
         operatorColumn.Items.Clear()
 

@@ -175,15 +175,15 @@ Friend Class EditorDialog
         GridActions.Rows.Clear()
         For Each a As Action In rule.Actions
             Dim row As DataGridViewRow = GridActions.Rows(GridActions.Rows.Add())
-            row.Cells(0).Value = CStr(CInt(a.Action))
-            DirectCast(row.Cells(1), EditableMultiSelectComboBoxCell).ReloadCellState(row.Cells(1), questionItems, a.Questions.Select(Function(q) q.Id).ToList())
+            row.Cells(ActionColumn.Action).Value = CStr(CInt(a.Action))
+            DirectCast(row.Cells(ActionColumn.Question), EditableMultiSelectComboBoxCell).ReloadCellState(row.Cells(ActionColumn.Question), questionItems, a.Questions.Select(Function(q) q.Id).ToList())
             If a.Action = ActionType.SetData Then
-                row.Cells(2).Value = a.Value
+                row.Cells(ActionColumn.Value).Value = a.Value
             Else
                 Dim flagItems As List(Of RuleComboListItem) = TemplateDataFlags().Where(Function(f) Not (a.Action = ActionType.SetFlags AndAlso f = FlagType.None)).Select(Function(f) New RuleComboListItem(CInt(f), FlagTypeAsString(f, a.Action))).ToList()
-                DirectCast(row.Cells(2), EditableMultiSelectComboBoxCell).ReloadCellState(row.Cells(2), flagItems, a.Flags.Select(Function(f) CStr(CInt(f))).ToList())
+                DirectCast(row.Cells(ActionColumn.Value), EditableMultiSelectComboBoxCell).ReloadCellState(row.Cells(ActionColumn.Value), flagItems, a.Flags.Select(Function(f) CStr(CInt(f))).ToList())
             End If
-            row.Cells(3).Value = (a.Link = Action.ActionLink.And)
+            row.Cells(ActionColumn.And).Value = (a.Link = Action.ActionLink.And)
         Next
         If GridConditions.RowCount = 0 Then GridConditions.RowCount = 1
         If GridActions.RowCount = 0 Then GridActions.RowCount = 1
@@ -293,8 +293,8 @@ Friend Class EditorDialog
 
     Private Sub GridActions_EditingControlShowing(sender As Object, e As DataGridViewEditingControlShowingEventArgs) Handles GridActions.EditingControlShowing
         Select Case GridActions.CurrentCell.ColumnIndex
-            Case 1 : PopulateActionQuestionsList(GridActions, e.Control, _TemplateRefs.Questions(TemplateReferences.SearchType.ByName))
-            Case 2 : InitializeActionValueCell(GridActions, e.Control, _TemplateRefs.Questions(TemplateReferences.SearchType.ById))
+            Case ActionColumn.Question : PopulateActionQuestionsList(GridActions, e.Control, _TemplateRefs.Questions(TemplateReferences.SearchType.ByName))
+            Case ActionColumn.Value : InitializeActionValueCell(GridActions, e.Control, _TemplateRefs.Questions(TemplateReferences.SearchType.ById))
         End Select
     End Sub
 
@@ -310,7 +310,7 @@ Friend Class EditorDialog
     End Sub
 
     Private Sub GridActions_CellContentClick(sender As Object, e As DataGridViewCellEventArgs) Handles GridActions.CellContentClick
-        If e.RowIndex < 0 OrElse e.ColumnIndex <> 3 Then Return
+        If e.RowIndex < 0 OrElse e.ColumnIndex <> ActionColumn.And Then Return
         Dim row As DataGridViewRow = GridActions.Rows(e.RowIndex)
         Dim wasLinked As Boolean = IsRowLinked(row)
         GridActions.CommitEdit(DataGridViewDataErrorContexts.Commit)
