@@ -238,7 +238,7 @@ Public Class DataTransform
                 ' passes (2 Or 6 = 6), data 0 passes, and data 1 fails (7).
                 If bitwiseComparison.IsLogicalAnd Then
                     ' AND
-                    result = CBool(iData = iValue)
+                    result = (iData = iValue)
                 Else
                     ' OR
                     result = (iData Or iValue) = iValue
@@ -247,7 +247,7 @@ Public Class DataTransform
             Case "<>"
                 If bitwiseComparison.IsLogicalAnd Then
                     ' AND
-                    result = CBool(iData <> iValue)
+                    result = (iData <> iValue)
                 Else
                     ' OR
                     result = Not ((iData Or iValue) = iValue)
@@ -463,7 +463,7 @@ Public Class DataTransform
 
             Dim mapEncodedValues As New Dictionary(Of String, ValueKeywordType)
 
-            ' BUGID 2024-2985 - support multiple dynamic keywords with additive and/or subtractive time offsets
+            ' Supports multiple dynamic keywords with additive and/or subtractive time offsets
             ' For each keyword match check if it is a special runtime date or time instruction
             For Each match As Match In matches
                 ' Match question keyword before transforming the value below 
@@ -614,7 +614,6 @@ Public Class DataTransform
 
 #Region "Flags Keyword Match"
 
-    'BUGID 2021-2499 - Validators should support bitwise flag keyword check
     Private Shared Function ExecuteFlagKeywordMatch(value As String) As KeywordMatchResults
 
         ' AND is the default, so a single flag keyword needs an exact match under "=".

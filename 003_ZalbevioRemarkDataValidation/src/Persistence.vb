@@ -595,8 +595,7 @@ Friend Module Persistence
                 Using dt = New DataTable()
                     ' A malformed expression throws here and ends in the catch block, so the rule
                     ' counts as not satisfied.
-                    Dim satisfied = CBool(dt.Compute(statement, Nothing))
-                    Return satisfied
+                    Return CBool(dt.Compute(statement, Nothing))
                 End Using
 
             Catch ex As Exception
