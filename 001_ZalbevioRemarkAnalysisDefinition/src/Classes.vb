@@ -159,10 +159,9 @@ Public Class CorrectAnswers
     End Function
 
     Public Function Items() As CorrectAnswer()
-        Dim o = Me._Base.Items
         ' ToArray materializes the query so COM receives a real array rather than a lazy
         ' sequence. It builds one new CorrectAnswer wrapper per entry on every call.
-        Return (From _Item In o Select New CorrectAnswer(_Item)).ToArray()
+        Return (From _Item In Me._Base.Items Select New CorrectAnswer(_Item)).ToArray()
     End Function
 
     Public Function IndexOf(ByVal id As String) As Integer

@@ -120,8 +120,7 @@ Public Class GradeScales
     ''' The array is built once, so later adds or removes do not change it.
     ''' </summary>
     Function Items() As GradeScale()
-        Dim o = DirectCast(_Base, CollectionBase(Of String, Analysis.GradeScale)).Items()
-        Return o.Select(Function(_Item) New GradeScale(_Item)).ToArray
+        Return DirectCast(_Base, CollectionBase(Of String, Analysis.GradeScale)).Items().Select(Function(_Item) New GradeScale(_Item)).ToArray
     End Function
     Function IndexOf(id As String) As Integer
         Return DirectCast(_Base, Open.Collections.OrderedDictionary(Of String, Analysis.GradeScale)).IndexOfKey(id)

@@ -277,7 +277,7 @@ Public Class Key
 	''' call.
 	''' </summary>
 	Public Function CalculatePercentScore(totalScore As Double, Optional totalPossibleScore As Double = Key.RQSValue.Undefined) As Double
-		Return CDbl(_Base.CalculatePercentScore(totalScore, totalPossibleScore))
+		Return _Base.CalculatePercentScore(totalScore, totalPossibleScore)
 	End Function
 	Public Function CalculateTotalScore(percentScore As Double, Optional totalPossibleScore As Double = Key.RQSValue.Undefined) As Double
 		Return _Base.CalculateTotalScore(percentScore, totalPossibleScore)

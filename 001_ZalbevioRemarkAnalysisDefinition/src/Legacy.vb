@@ -236,12 +236,10 @@ Friend Module Legacy
                         End If
                     Next
 
-                    Dim correct As Boolean = True
-
                     ' Select Case True picks the first case that holds, so the order matters. AND
                     ' partial credit is tested before plain partial credit, which is tested before
                     ' explicit points.
-                    Select Case correct
+                    Select Case True
 
                         ' Correct answers and points are indexed by the version pass i, so each
                         ' version can carry its own answers.

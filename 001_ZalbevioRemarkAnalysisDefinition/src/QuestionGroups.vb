@@ -112,8 +112,7 @@ Public Class QuestionGroups
     End Function
 
     Public Function Items() As QuestionGroup()
-        Dim o = _Base.Items()
-        Return (From _Item In o Select New QuestionGroup(_Item)).ToArray
+        Return (From _Item In _Base.Items() Select New QuestionGroup(_Item)).ToArray
     End Function
     Public Function IndexOf(ByVal id As String) As Integer
         Return _Base.IndexOfKey(id)

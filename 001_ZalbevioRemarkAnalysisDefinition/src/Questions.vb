@@ -100,8 +100,7 @@ Public Class Questions
     End Function
 
     Public Function Items() As Question()
-        Dim o = _Base.Items()
-        Return (From _Item In o Select New Question(_Item)).ToArray
+        Return (From _Item In _Base.Items() Select New Question(_Item)).ToArray
     End Function
     Public Function IndexOf(ByVal id As String) As Integer
         Return _Base.IndexOfKey(id)

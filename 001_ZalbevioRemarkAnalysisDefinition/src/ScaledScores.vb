@@ -119,8 +119,7 @@ Public Class ScaledScores
     ''' Builds one new wrapper per item, in the order the underlying collection returns them.
     ''' </summary>
     Public Function Items() As ScaledScore()
-        Dim o = _Base.Items
-        Return o.Select(Function(_Item As Analysis.ScaledScore) New ScaledScore(_Item)).ToArray
+        Return _Base.Items.Select(Function(_Item As Analysis.ScaledScore) New ScaledScore(_Item)).ToArray
     End Function
     ''' <summary>
     ''' Returns the position of a key, not of a score object.
