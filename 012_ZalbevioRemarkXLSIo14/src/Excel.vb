@@ -61,7 +61,7 @@ Imports Syncfusion.XlsIO
     ''' <returns>True/False</returns>
     Public Function Save(ByRef oIO As Object, ByVal oGrid As Object) As Boolean
         Dim bSuccess As Boolean = False
-        Dim oCell As Object
+        Dim oIOColumn As Object
         Dim sCell As String
         Dim sFileName As String = String.Empty
         Dim iFrameCount As Integer
@@ -73,7 +73,7 @@ Imports Syncfusion.XlsIO
         Dim iRowIndex As Integer
         Dim oImage As System.Drawing.Bitmap = Nothing
         Dim sValue As Object
-        Dim sFileType As String
+        Dim sTempImageFile As String
 
         Try
             Dim sSheetName As String = oIO.TableName
@@ -229,33 +229,33 @@ Imports Syncfusion.XlsIO
                 ' The row index is incremented before each write, so the first data row lands one
                 ' below this.
                 iRowIndex = oRange.LastRow
-                sFileType = String.Empty
+                sTempImageFile = String.Empty
 
                 For index As Integer = oIO.FirstRow To oIO.LastRow
                     ' Selecting the grid row makes RowHidden refer to it. Hidden rows are skipped
                     ' without using up a sheet row.
-                    CType(oGrid, Object).Row = index
+                    oGrid.Row = index
 
-                    If Not CType(oGrid, Object).RowHidden Then
+                    If Not oGrid.RowHidden Then
                         iRowIndex += 1
 
                         For i As Integer = 1 To oIO.Columns.Count
-                            oCell = oIO.Columns(i)
+                            oIOColumn = oIO.Columns(i)
 
-                            If oCell.FieldInclude AndAlso
-                                oTargetHeaders.ContainsKey(oCell.FieldName.ToString.ToUpper) Then
+                            If oIOColumn.FieldInclude AndAlso
+                                oTargetHeaders.ContainsKey(oIOColumn.FieldName.ToString.ToUpper) Then
 
                                 sValue = Nothing
-                                CType(oGrid, Object).GetText(oCell.GridColumn, index, sValue)
+                                oGrid.GetText(oIOColumn.GridColumn, index, sValue)
                                 sCell = If(sValue Is Nothing, String.Empty, sValue.ToString)
 
-                                iColumnIndex = oTargetHeaders(oCell.FieldName.ToString.ToUpper)
+                                iColumnIndex = oTargetHeaders(oIOColumn.FieldName.ToString.ToUpper)
                                 ' Empty or whitespace-only text becomes a blank cell, whatever the
                                 ' field type.
                                 If Not String.IsNullOrWhiteSpace(sCell) Then
                                     iFrameIndex = 0
 
-                                    If oCell.IsImage Then
+                                    If oIOColumn.IsImage Then
                                         ' Image text is "path<vertical tab>frame" with a 1-based
                                         ' frame. For example, "scan.tif" & vbVerticalTab & "3"
                                         ' gives path "scan.tif" and frame index 2. Without a frame
@@ -266,7 +266,7 @@ Imports Syncfusion.XlsIO
                                         If aCellValues.Count >= 1 Then sCell = aCellValues(0)
                                     End If
 
-                                    Select Case CType(oCell.FieldType, GVCIOFieldType)
+                                    Select Case CType(oIOColumn.FieldType, GVCIOFieldType)
                                         Case GVCIOFieldType.TBoolean 'boolean
                                             oWorksheet.SetBoolean(iRowIndex, iColumnIndex, CBoolean(sCell))
                                         Case GVCIOFieldType.TAuto, GVCIOFieldType.TDate
@@ -279,7 +279,7 @@ Imports Syncfusion.XlsIO
                                         Case GVCIOFieldType.TBinary 'image
                                             If File.Exists(sCell) Then
                                                 Try
-                                                    sFileType = System.IO.Path.GetTempFileName
+                                                    sTempImageFile = System.IO.Path.GetTempFileName
                                                     ' The bitmap is reused while consecutive cells name
                                                     ' the same file (Tag holds its path, compared
                                                     ' case-sensitively), so a multipage file is decoded
@@ -301,7 +301,7 @@ Imports Syncfusion.XlsIO
 
                                                     ' The chosen frame is written as PNG over the temp
                                                     ' file so AddPicture can load it by path.
-                                                    oImage.Save(sFileType, System.Drawing.Imaging.ImageFormat.Png)
+                                                    oImage.Save(sTempImageFile, System.Drawing.Imaging.ImageFormat.Png)
 
                                                     'make sure the row is big enough to show the image
                                                     Dim iHeight As Integer = oWorksheet.GetColumnWidthInPixels(iColumnIndex) * (oImage.Height / oImage.Width)
@@ -312,7 +312,7 @@ Imports Syncfusion.XlsIO
                                                         oWorksheet.SetRowHeightInPixels(iRowIndex, iHeight)
                                                     End If
 
-                                                    Dim oPicture As IPictureShape = oWorksheet.Pictures.AddPicture(iRowIndex, iColumnIndex, sFileType)
+                                                    Dim oPicture As IPictureShape = oWorksheet.Pictures.AddPicture(iRowIndex, iColumnIndex, sTempImageFile)
                                                     ' The picture is stretched to fill the cell, and
                                                     ' IsSizeWithCell keeps it scaled when the cell is
                                                     ' resized.
@@ -323,7 +323,7 @@ Imports Syncfusion.XlsIO
                                                     oWorksheet.SetText(iRowIndex, iColumnIndex, sCell)
                                                 Finally
                                                     Try
-                                                        If File.Exists(sFileType) Then File.Delete(sFileType)
+                                                        If File.Exists(sTempImageFile) Then File.Delete(sTempImageFile)
                                                     Catch ex As Exception
                                                     End Try
                                                 End Try
@@ -443,7 +443,7 @@ Imports Syncfusion.XlsIO
                                             ' in row 1, sheet row 2 goes to grid row 1. With
                                             ' headers in row 3, sheet row 4 goes to grid row 3.
                                             ' Empty sheet cells leave the grid cell as it was.
-                                            CType(oGrid, Object).SetText(iFieldIndex, rowIndex - 1, oWorksheet.GetValueRowCol(rowIndex, iColumnIndex))
+                                            oGrid.SetText(iFieldIndex, rowIndex - 1, oWorksheet.GetValueRowCol(rowIndex, iColumnIndex))
                                         End If
                                     Next
 

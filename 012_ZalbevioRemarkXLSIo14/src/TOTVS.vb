@@ -15,7 +15,6 @@ Public Class TOTVS
 
     Private oError As Object = Nothing
     Public Function Save(ByRef oIO As Object, oGrid As Object) As Boolean
-        Const me_name As String = "Save"
         Dim bReturn As Boolean
         Dim bExisting As Boolean
         Dim sTempFile As String = String.Empty
@@ -62,7 +61,6 @@ Public Class TOTVS
                 End If
                 xlsWorkbook.Version = ExcelVersion.Excel2016
                 Dim xlsIOVariable As Object
-                Dim xlsIOField As Object
                 Dim sFieldValue As String = String.Empty
                 ' New rows go after the last used row, which is how appending adds below existing
                 ' data.
@@ -74,7 +72,7 @@ Public Class TOTVS
                     If Not oGrid.RowHidden Then
                         iCurrentRow += 1
                         Dim sRespondentID As String = String.Empty
-                        Dim sVariableNames As String = String.Empty
+                        Dim sAnswers As String = String.Empty
                         ' This is the default when no column is marked as the test version.
                         Dim sTestID As String = "A"
                         For iColumn As Integer = 1 To CInt(oIO.Columns.Count)
@@ -122,7 +120,7 @@ Public Class TOTVS
                                                 [Shared].HandleError(oError, String.Format(My.Resources.Resources.ExceptionTOTVSTooManyCharacters, iRow, xlsIOVariable.GridColumn))
                                                 Exit Function
                                         End Select
-                                        sVariableNames &= sFieldValue
+                                        sAnswers &= sFieldValue
                                 End Select
                             End If
                         Next iColumn
@@ -134,7 +132,7 @@ Public Class TOTVS
                         End If
                         xlsWorksheet.SetText(iCurrentRow, 1, sRespondentID)
                         xlsWorksheet.SetText(iCurrentRow, 2, sTestID)
-                        xlsWorksheet.SetText(iCurrentRow, 3, sVariableNames)
+                        xlsWorksheet.SetText(iCurrentRow, 3, sAnswers)
                     End If
                 Next iRow
                 '-----------------------------------------------------------------------------------------
