@@ -125,7 +125,7 @@ Friend Module IDE
                ' which should resolve to an EnvDTE.DTE object
                If TypeOf rotEnum.Value Is EnvDTE.DTE Then
                   ' we now have a valid instance of Visual Studio
-                  visualStudioInstances.Item(key) = CType(rotEnum.Value, EnvDTE.DTE)
+                  visualStudioInstances.Item(key) = rotEnum.Value
                End If
             End If
          End While

@@ -96,7 +96,7 @@ Friend Module SoftwareDetection
          ' Val stops at the second dot, so "6.1.7601" gives 6.1, which CInt turns into 6.
          Dim os As Integer = CInt(Val(My.Computer.Info.OSVersion))
          Dim searcher As New Management.ManagementObjectSearcher( _
-             "root\SecurityCenter" & (If(os = 5, String.Empty, "2")).ToString(), _
+             "root\SecurityCenter" & If(os = 5, String.Empty, "2"), _
              "SELECT * FROM AntiVirusProduct")
 
          For Each instance As Management.ManagementObject In searcher.Get()

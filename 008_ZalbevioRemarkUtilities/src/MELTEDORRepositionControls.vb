@@ -114,7 +114,6 @@ Public Class MELTEDORRepositionControls
                    If iLeftMost < arrControlList(i).Left Then iLeftMost = arrControlList(i).Left
                Next i
                For i = 0 To UBound(arrControlList)
-                   Dim iLeft As Integer = iLeftMost - arrControlList(i).Left
                    arrControlList(i).Left = iLeftMost
                Next i
            Catch ex As System.Exception

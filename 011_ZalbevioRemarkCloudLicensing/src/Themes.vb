@@ -345,9 +345,9 @@ Public Module Themes
                 ElseIf TypeOf ctrl Is Button Then
                     ApplyButtonTheme(ctrl, elements)
                 ElseIf TypeOf ctrl Is Label Then
-                    DirectCast(ctrl, Label).ForeColor = elements.PrimaryTextColor
+                    ctrl.ForeColor = elements.PrimaryTextColor
                 ElseIf TypeOf ctrl Is CheckBox Then
-                    DirectCast(ctrl, CheckBox).ForeColor = elements.CheckboxColor
+                    ctrl.ForeColor = elements.CheckboxColor
                 Else
                     ApplyThemToChildControls(ctrl, elements)
                 End If
