@@ -1,6 +1,5 @@
 Imports System.IO
 Imports System.Reflection
-Imports Syncfusion.Calculate
 Imports Syncfusion.XlsIO
 
 <ComClass(Text12.ClassId, Text12.InterfaceId, Text12.EventsId)> _
@@ -92,7 +91,7 @@ Public Class Text12
             ' The first row of the used range is taken as the header row.
             For iColumn As Integer = .Column To .LastColumn
               If oWorksheet.Contains(.Row, iColumn) Then
-                Dim sheaderText As String = CType(oWorksheet, ICalcData).GetValueRowCol(.Row, iColumn).ToUpper
+                Dim sheaderText As String = oWorksheet.GetValueRowCol(.Row, iColumn).ToUpper
                 If Not dFieldColumns.ContainsKey(sheaderText) Then
                   dFieldColumns.Add(sheaderText, iColumn)
                 End If
@@ -149,7 +148,7 @@ Public Class Text12
               End If
             Next
 
-            'fix issue 7590 by adding the column headers from the export to the existing file
+            'add the column headers from the export to the existing file
           ElseIf lExcludedColumns.Count > 0 AndAlso oIO.Resize = 1 Then
             ' In this case we have found some columns that are there that don't match our document control file
             ' We can't appen to this file due ot incompatible column/field IO Control. Display an error message
@@ -179,7 +178,7 @@ Public Class Text12
         ' are we truncating?
         '
         Dim sNewValue As String = String.Empty
-        Dim lExistingHeaders As New List(Of String)
+        Dim lImageParts As New List(Of String)
 
         ' Taken after the optional header insert, this is the first sheet row this save writes to.
         ' It is used below to limit column clearing to the new rows.
@@ -207,12 +206,12 @@ Public Class Text12
                   If oColumn.IsImage Then
                     ' Image values are split on Chr(11) and only the first part is written. For
                     ' example, "a.png" & Chr(11) & "3" is written as "a.png".
-                    lExistingHeaders = CType(sNewValue.Split(Chr(11)).ToList, List(Of String))
-                    If lExistingHeaders.Count >= 2 Then
-                      Dim iIndex As Integer = CType(Val(lExistingHeaders(1)), Integer)
+                    lImageParts = sNewValue.Split(Chr(11)).ToList
+                    If lImageParts.Count >= 2 Then
+                      Dim iIndex As Integer = CType(Val(lImageParts(1)), Integer)
                     End If
-                    If lExistingHeaders.Count >= 1 Then
-                      sNewValue = lExistingHeaders(0)
+                    If lImageParts.Count >= 1 Then
+                      sNewValue = lImageParts(0)
                     End If
                   End If
                   oWorksheet.SetText(iLastSavedRow, iFieldColumnIndex, sNewValue)
@@ -393,10 +392,10 @@ Public Class Text12
       End Using
 
       'get the highest value
-      Dim iIndex As Integer = lDelimiterCounts.Max
+      Dim iMaxCount As Integer = lDelimiterCounts.Max
       ' IndexOf returns the first maximum, so ties go to the earlier candidate in list order.
       ' Counts {4,0,2,0,0} give ","; counts {0,3,3,0,0} give a tab; all zeros give ",".
-      sDelimiter = If(iIndex = 0, ",", lDelimeters.Item(lDelimiterCounts.IndexOf(iIndex)).ToString)
+      sDelimiter = If(iMaxCount = 0, ",", lDelimeters.Item(lDelimiterCounts.IndexOf(iMaxCount)).ToString)
     Catch ex As Exception
       ' assume comma
       sDelimiter = ","
@@ -449,7 +448,7 @@ Public Class Text12
                 Next
                 For iColumn As Integer = .Column To .LastColumn
                   If oWorksheet.Contains(.Row, iColumn) Then
-                    sFieldName = CType(oWorksheet, ICalcData).GetValueRowCol(.Row, iColumn).ToUpper
+                    sFieldName = oWorksheet.GetValueRowCol(.Row, iColumn).ToUpper
                     If dImportFieldColumns.ContainsKey(sFieldName) Then
                       dFieldColumns.Remove(sFieldName)
                     End If
@@ -470,7 +469,7 @@ Public Class Text12
                     End If
                     For iRow As Integer = .Row To .LastRow
                       If oWorksheet.Contains(iRow, iColumn) Then
-                        oGrid.SetText(iColumn, iRow, CType(oWorksheet, ICalcData).GetValueRowCol(iRow, iColumn))
+                        oGrid.SetText(iColumn, iRow, oWorksheet.GetValueRowCol(iRow, iColumn))
                       End If
                     Next
                   Next
@@ -478,7 +477,7 @@ Public Class Text12
                   Dim iFromColumn As Integer
                   For iColumn As Integer = .Column To .LastColumn
                     If oWorksheet.Contains(.Row, iColumn) Then
-                      sFieldName = CType(oWorksheet, ICalcData).GetValueRowCol(.Row, iColumn).ToUpper
+                      sFieldName = oWorksheet.GetValueRowCol(.Row, iColumn).ToUpper
                       If dImportFieldColumns.ContainsKey(sFieldName) Then
                         iFromColumn = dImportFieldColumns(sFieldName)
                         'with the from column, iterate by row
@@ -487,7 +486,7 @@ Public Class Text12
                         For iRow As Integer = .Row + 1 To .LastRow
                           If oWorksheet.Contains(iRow, iColumn) Then
                             ' The header row is skipped, so sheet row r lands in grid row r - 1.
-                            oGrid.SetText(iFromColumn, iRow - 1, CType(oWorksheet, ICalcData).GetValueRowCol(iRow, iColumn))
+                            oGrid.SetText(iFromColumn, iRow - 1, oWorksheet.GetValueRowCol(iRow, iColumn))
                           End If
                         Next
                       End If
@@ -504,7 +503,7 @@ Public Class Text12
                     ' Missing fields are reported as error 7604, but the matched data stays loaded
                     ' and Open still returns True.
                     If lMissingImportFieldColumns.Count > 0 Then
-                      'issue #7604 removed double bars at the end of the error
+                      'no double bars at the end of the error
                       HandleError(New Diagnostics.StackTrace(New Diagnostics.StackFrame(True)).GetFrame(0).GetFileLineNumber, String.Format(My.Resources.Resources.ExceptionFieldsNotFound, Join(lMissingImportFieldColumns.ToArray, ", ")), [Assembly].GetExecutingAssembly.GetName.Name + "." + System.Reflection.MethodInfo.GetCurrentMethod.Name, 7604)
                     End If
                   End If

@@ -152,7 +152,7 @@ Public Class Excel12
         Dim iPage As Integer
         Dim bAppend As Boolean
         Dim iActiveRow As Integer
-        Dim sFilePrefix As String = String.Empty
+        Dim sWorkingFileName As String = String.Empty
         ' One bitmap is cached across all image cells and disposed in the Finally.
         Dim oImage As System.Drawing.Bitmap = Nothing
 
@@ -165,24 +165,24 @@ Public Class Excel12
             Dim sTableName As String = oIO.TableName.ToString
             Dim sFullFileName As String = oIO.FileName.ToString
 
-            ' Build list of Destination Worksheet Column Names Once:
-            Dim l_DestinationExcelColumnNamesList As List(Of String) = Nothing
+            ' Build list of Destination Worksheet Names Once:
+            Dim l_DestinationSheetNamesList As List(Of String) = Nothing
 
             ' For SaveAs to work, we need to save to a temporary file and then copy the file over:
-            sFilePrefix = System.IO.Path.GetTempFileName()
+            sWorkingFileName = System.IO.Path.GetTempFileName()
 
             ' When the target does not exist, the sheet list stays Nothing and bAppend stays
             ' False, so an append request on a missing file creates a new workbook.
             If File.Exists(sFullFileName) Then
                 ' Before we overwrite the file, make a copy to push data to that we won't clashes for active files (TEMPFILES replaces the original file and COM opens the temp file with read/write access so we can't write to the original)
-                File.Copy(sFullFileName, sFilePrefix, True)
+                File.Copy(sFullFileName, sWorkingFileName, True)
 
                 ' The list holds the sheet names of the working copy.
-                l_DestinationExcelColumnNamesList = GetSheets(sFilePrefix).ToList
+                l_DestinationSheetNamesList = GetSheets(sWorkingFileName).ToList
 
                 ' Append needs both the request and an existing sheet of that name, compared
                 ' ignoring case. Otherwise the sheet is written fresh with its own header row.
-                bAppend = oIO.Append AndAlso l_DestinationExcelColumnNamesList.Contains(sTableName, StringComparer.OrdinalIgnoreCase)
+                bAppend = oIO.Append AndAlso l_DestinationSheetNamesList.Contains(sTableName, StringComparer.OrdinalIgnoreCase)
 
             End If
 
@@ -202,11 +202,11 @@ Public Class Excel12
 
                         ' We always create a new sheet, deleting any prior sheet of the same name (we don't care about appending in this case)
 
-                        If l_DestinationExcelColumnNamesList IsNot Nothing AndAlso l_DestinationExcelColumnNamesList.Contains(sTableName, StringComparer.OrdinalIgnoreCase) Then
+                        If l_DestinationSheetNamesList IsNot Nothing AndAlso l_DestinationSheetNamesList.Contains(sTableName, StringComparer.OrdinalIgnoreCase) Then
                             ' Does our destination table / worksheet already exist in this file? If it's not the ONLY sheet in the old file then delete it and add it back to replace it with our new worksheet data
-                            If l_DestinationExcelColumnNamesList.Count > 1 Then
+                            If l_DestinationSheetNamesList.Count > 1 Then
                                 ' Open the file with our changes from the temp (working) file to replace within this file:
-                                workbook = l_ExcelEngine.Excel.Workbooks.Open(sFilePrefix)
+                                workbook = l_ExcelEngine.Excel.Workbooks.Open(sWorkingFileName)
                                 workbook.Worksheets.Remove(sTableName)
                                 worksheet = workbook.Worksheets.Create(sTableName)
                             Else
@@ -216,7 +216,7 @@ Public Class Excel12
                             End If
                         Else
                             ' Open the file with our changes from the temp (working) file to replace within this file:
-                            workbook = l_ExcelEngine.Excel.Workbooks.Open(sFilePrefix)
+                            workbook = l_ExcelEngine.Excel.Workbooks.Open(sWorkingFileName)
                             ' The name is not in the file yet, so a sheet is added and every
                             ' existing sheet is kept.
                             worksheet = workbook.Worksheets.Create(sTableName)
@@ -271,7 +271,7 @@ Public Class Excel12
                 Else
                     ' We are setting the file to be appended to. It is an error if the file doesn't exist at this point
                     Dim l_AppendList As New List(Of String)()
-                    workbook = l_ExcelEngine.Excel.Workbooks.Open(sFilePrefix) ' Open our working file to append to it now!
+                    workbook = l_ExcelEngine.Excel.Workbooks.Open(sWorkingFileName) ' Open our working file to append to it now!
                     worksheet = workbook.Worksheets(sTableName)
                     Dim strColumnName As String
                     Select Case CType(oIO.FileType, GVCIOFileType)
@@ -419,7 +419,7 @@ Public Class Excel12
                                             ' decimal separator whatever the culture, and gives
                                             ' 0 for non-numeric text: "12abc" is 12, "abc" is 0
                                             ' and "1,5" is 1.
-                                            worksheet.SetNumber(iDestinationExcelRow, iTargetColumn, CDbl(Val(sValue))) ' Right Justified
+                                            worksheet.SetNumber(iDestinationExcelRow, iTargetColumn, Val(sValue)) ' Right Justified
                                         Case GVCIOFieldType.TBinary
                                             ' A path that does not exist, or an image that fails
                                             ' to load or place, is written as plain text, so one
@@ -494,8 +494,8 @@ Public Class Excel12
                 ' The workbook is saved to the working copy first and only then copied over
                 ' the target. A failure anywhere before the copy, including a locked target,
                 ' leaves the original file as it was and returns False.
-                workbook.SaveAs(sFilePrefix)
-                File.Copy(sFilePrefix, sFullFileName, True)
+                workbook.SaveAs(sWorkingFileName)
+                File.Copy(sWorkingFileName, sFullFileName, True)
                 ' True only once the copy over the target has succeeded.
                 bRetVal = True
 
@@ -507,8 +507,8 @@ Public Class Excel12
             ' Runs on every exit, including the early Return False paths, so the working copy
             ' is removed unless deleting it fails.
             Try
-                If File.Exists(sFilePrefix) Then
-                    File.Delete(sFilePrefix)
+                If File.Exists(sWorkingFileName) Then
+                    File.Delete(sWorkingFileName)
                 End If
             Catch
             End Try
