@@ -382,7 +382,7 @@ Public Class clsGVCIOSPSS
 
             If oIO.Append Then
                 iRet = OpenAppend(oIO, sAppendArr, iQuestionColumnArr)
-                If iRet = 1 Then
+                If iRet = GVCIOSPSS_ERROR Then
                     bSucceeded = False
                 End If
             End If
@@ -397,7 +397,7 @@ Public Class clsGVCIOSPSS
                     ' and is substituted by WriteData for unusable answers.
                     Dim iMissingValue As Integer = oIO.SPSSMissingValue
                     Dim iDecimalPlaces As Integer = oIO.SPSSDecimalPlaces
-                    Dim iMult As Integer
+                    Dim iVarType As Integer
                     Dim sVarName As String
                     ' Indexed by template column from 1 to Count; index 0 is unused.
                     Dim hshAnswerList(oIO.Columns.Count) As Hashtable
@@ -500,7 +500,7 @@ Public Class clsGVCIOSPSS
 
                                             ' Names are stored by answer position (0-based), not
                                             ' by code. The extra last slot of the row stays
-                                            ' Nothing, which is why the handle loop at 590 stops
+                                            ' Nothing, which is why the handle loop below stops
                                             ' at Length - 2.
                                             sAnswerFieldNames(iCol)(iAns - 1) = sMultName
                                             sMultAnswerArray(iMultPos) = sMultName & vbNullChar
@@ -631,8 +631,8 @@ Public Class clsGVCIOSPSS
                                 ' FieldSize is the string width. OpenAppend runs before this when
                                 ' appending and may already have raised it so that the appended
                                 ' values fit.
-                                iMult = oQuestion.FieldSize
-                                iRet = spssSetVarName(iFilePtr, sVarName, iMult)
+                                iVarType = oQuestion.FieldSize
+                                iRet = spssSetVarName(iFilePtr, sVarName, iVarType)
                                 If iRet > 0 Then
                                     Call DisplayError(New StackTrace(New StackFrame(True)) _
                                                             .GetFrame(0).GetFileLineNumber(), iRet, GVCErrorType.GVCErrorTypeProgram, _
@@ -766,7 +766,7 @@ Public Class clsGVCIOSPSS
                             ' so the combined file keeps the old cases first.
                             If oIO.Append Then
                                 iRet = AppendData(oIO, sAppendArr, iFilePtr, iQuestionColumnArr)
-                                If iRet = 1 Then
+                                If iRet = GVCIOSPSS_ERROR Then
                                     Call DisplayError(New StackTrace(New StackFrame(True)) _
                                     .GetFrame(0).GetFileLineNumber(), iRet, GVCErrorType.GVCErrorTypeProgram, _
                                     String.Format(My.Resources.Localization.ERROR_SAVE_APPEND, vbCr, GetErrorDetail(iRet)), _
@@ -778,7 +778,7 @@ Public Class clsGVCIOSPSS
 
                             If bSucceeded Then
                                 iRet = WriteData(oIO, oGrid, iFilePtr, iQuestionPointerArr, hshAnswerList, iFirst, iLast) ' Write the Case Data To the File.
-                                If iRet = 1 Then
+                                If iRet = GVCIOSPSS_ERROR Then
                                     Call DisplayError(New StackTrace(New StackFrame(True)) _
                                       .GetFrame(0).GetFileLineNumber(), iRet, GVCErrorType.GVCErrorTypeProgram, _
                                       String.Format(My.Resources.Localization.ERROR_SAVE_WRITE, vbCr, GetErrorDetail(iRet)), _
@@ -995,9 +995,9 @@ Public Class clsGVCIOSPSS
             Next
 
             If bSucceeded = True Then
-                WriteData = 0
+                WriteData = GVCIOSPSS_OK
             Else
-                WriteData = 1
+                WriteData = GVCIOSPSS_ERROR
             End If
 
         Catch ex As Exception
@@ -1023,7 +1023,7 @@ Public Class clsGVCIOSPSS
         ' variable; hshAnswerList and sAnswerFieldNames are indexed by column. Returns
         ' GVCIOSPSS_ERROR if a call failed, if a file variable had no column, or, when appending,
         ' if an included column had no variable.
-        Dim iMult As Integer
+        Dim iVarType As Integer
 
         Try
             Dim iRet As Integer
@@ -1093,7 +1093,7 @@ Public Class clsGVCIOSPSS
 
                     match = False
                     sVarName = Space(64)
-                    iRet = spssGetVarInfo(iFilePtr, iQuestion, sVarName, iMult) ' Get the Variable Information
+                    iRet = spssGetVarInfo(iFilePtr, iQuestion, sVarName, iVarType) ' Get the Variable Information
                     If iRet > 0 Then
                         Call DisplayError(New StackTrace(New StackFrame(True)) _
                             .GetFrame(0).GetFileLineNumber(), iRet, GVCErrorType.GVCErrorTypeProgram, String.Format(My.Resources.Localization.ERROR_VALIDATE_VARINFO, vbCr, GetErrorDetail(iRet)), _
@@ -1197,7 +1197,7 @@ Public Class clsGVCIOSPSS
                             allMatch = False
                         End If
                         ' The file's own type is stored for every variable, matched or not.
-                        iQuestionTypeArr(iQuestion) = iMult
+                        iQuestionTypeArr(iQuestion) = iVarType
                     Else
                         Exit For
                     End If
@@ -1340,9 +1340,9 @@ Public Class clsGVCIOSPSS
             Next
 
             If bSucceeded Then
-                AppendData = 0
+                AppendData = GVCIOSPSS_OK
             Else
-                AppendData = 1
+                AppendData = GVCIOSPSS_ERROR
             End If
 
         Catch ex As Exception
@@ -1351,7 +1351,7 @@ Public Class clsGVCIOSPSS
                 ex.Message, _
                 "GVCSIOSPSS - clsGVCIOSPSS.AppendData", My.Resources.Localization.ERROR_SAVE_TITLE, , , , GVCErrorDefaultButton.GVCErrorDefaultButton1, _
                 , , , False, Nothing, GVCErrorStyle.GVCErrorStyleError)
-            AppendData = 1
+            AppendData = GVCIOSPSS_ERROR
         End Try
 
     End Function
@@ -1463,9 +1463,9 @@ Public Class clsGVCIOSPSS
             End If
 ending:
             If bSucceeded Then
-                OpenAppend = 0
+                OpenAppend = GVCIOSPSS_OK
             Else
-                OpenAppend = 1
+                OpenAppend = GVCIOSPSS_ERROR
             End If
 
         Catch ex As Exception
