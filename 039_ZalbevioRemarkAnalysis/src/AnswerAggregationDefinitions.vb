@@ -29,10 +29,10 @@ Public Class CorrectAnswers
 
     Public Function FindByNumber(value As Double) As String
         'NOTE: We cannot decide to return first match or last match on repeated values. If a the same value is present multiple times with different IDs, which do we want to return??
-        value = Math.Round(value, 10)
+        value = Math.Round(value, Key.RQSValue.RoundDecimals)
         ' The target was rounded to 10 places above to match this, so 0.1 + 0.2
         ' (0.30000000000000004) still finds an answer written as 0.3.
-        Dim kvpResult = Me.FirstOrDefault(Function(_Item) [Shared].EvaluateExpression(_Item.Value.Value, 10) = value) ' already rounded, don't round again
+        Dim kvpResult = Me.FirstOrDefault(Function(_Item) [Shared].EvaluateExpression(_Item.Value.Value, Key.RQSValue.RoundDecimals) = value) ' already rounded, don't round again
         If Not kvpResult.Equals(New KeyValuePair(Of String, CorrectAnswer)) Then Return kvpResult.Key
         Return String.Empty
     End Function
@@ -183,7 +183,7 @@ Public Class CorrectAnswers
         For Each pAnswer As CorrectAnswer In Me.Values
             ' Entries stay in the collection; only their Points change, so PointsAsString
             ' shows -999 for each afterwards.
-            pAnswer.Points = -999.0
+            pAnswer.Points = Key.RQSValue.Undefined
         Next
     End Sub
 

@@ -55,12 +55,12 @@ Public Class Answers
     ''' <returns>Returns ID. Returns empty string if value is not found.</returns>
     Public Function FindByNumber(ByVal value As Double) As String
         'Round so that Double rounding errors don't interfere with the comparison
-        value = Math.Round(value, 10)
+        value = Math.Round(value, Key.RQSValue.RoundDecimals)
 
         ' The evaluation is given 10 here, matching the rounding of the input to 10 places.
         ' Equality is still exact. For example, an input of 0.30000000000000004 becomes 0.3.
         Dim _Item = (From _Item1 In Me
-                     Where EvaluateExpression(_Item1.Value.Value, 10) = value
+                     Where EvaluateExpression(_Item1.Value.Value, Key.RQSValue.RoundDecimals) = value
                      Select _Item1).FirstOrDefault
 
         If Not _Item.Equals(New KeyValuePair(Of String, Answer)) Then

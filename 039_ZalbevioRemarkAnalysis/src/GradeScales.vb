@@ -643,10 +643,7 @@ Public Class GradeScales
       MySB.Append(GradeScaleToString(Me(id), delimiter, itemDelimter) & scaleDelimiter)
     Next
 
-    Dim _X = MySB.ToString
-
-    _X = _X.TrimEnd(scaleDelimiter)
-    Return _X
+    Return MySB.ToString.TrimEnd(scaleDelimiter)
   End Function
 
 #End Region

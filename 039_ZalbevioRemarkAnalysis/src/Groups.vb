@@ -9,7 +9,7 @@ Public Class Group
   ''' at -999, not 0.
   ''' </summary>
   Sub New()
-    Benchmark = -999
+    Benchmark = Key.RQSValue.Undefined
     Name = String.Empty
     Description = String.Empty
     GradeScaleID = String.Empty

@@ -16,7 +16,7 @@ Public Class Question
     ''' <summary>
     ''' Benchmark
     ''' </summary>
-    Private _Benchmark As Double = -999
+    Private _Benchmark As Double = Key.RQSValue.Undefined
 
     ''' <summary>
     ''' Identification of Groups in which a question belongs.

@@ -24,9 +24,9 @@ Public Class QuestionPoints
     ''' -999 is the default for both range bounds, and Reset restores it. Question.Benchmark uses
     ''' the same number as its default.
     ''' </summary>
-    Private _RangeMin As Double = -999
+    Private _RangeMin As Double = Key.RQSValue.Undefined
 
-    Private _RangeMax As Double = -999
+    Private _RangeMax As Double = Key.RQSValue.Undefined
 
 #Region "Property Declarations"
 
@@ -100,8 +100,8 @@ Public Class QuestionPoints
         _Correct = 0
         _Incorrect = 0
         _NoResponse = 0
-        _RangeMin = -999
-        _RangeMax = -999
+        _RangeMin = Key.RQSValue.Undefined
+        _RangeMax = Key.RQSValue.Undefined
     End Sub
 
 End Class

@@ -196,7 +196,7 @@ Public Class ScaledScore
         t = t & "ScaledScoreValues" & delimiter & CInt(Me.ValueType) & itemDelimter
         t = t & "ScaledScoreLearningObjectivePrimary" & delimiter & Me.ObjectivePrimaryID & itemDelimter
         t = t & "ScaledScoreLearningObjectiveSecondary" & delimiter & Me.ObjectiveSecondaryID & itemDelimter
-        t = t & "ScaledScorePrecision" & delimiter & CInt(Me.Precision) & itemDelimter
+        t = t & "ScaledScorePrecision" & delimiter & Me.Precision & itemDelimter
 
         t = t & "ScaledScoreDBName" & delimiter & Me.DB.Name & itemDelimter
         t = t & "ScaledScoreDBCatalog" & delimiter & Me.DB.Catalog & itemDelimter
@@ -207,7 +207,7 @@ Public Class ScaledScore
         t = t & "ScaledScoreDBMaxFieldSecondary" & delimiter & Me.DB.MaxFieldSecondary & itemDelimter
         t = t & "ScaledScoreDBScoreField" & delimiter & Me.DB.ScoreField & itemDelimter
         t = t & "ScaledScoreDBScoreGrade" & delimiter & Me.DB.ScoreGrade & itemDelimter
-        t = t & "ScaledScoreDBType" & delimiter & CInt(Me.DB.DBType) & itemDelimter
+        t = t & "ScaledScoreDBType" & delimiter & Me.DB.DBType & itemDelimter
         t = t & "ScaledScoreDBDSNBased" & delimiter & CInt(Me.DB.DSNBased) & itemDelimter
         t = t & "ScaledScoreDBDirectoryBased" & delimiter & CInt(Me.DB.DirectoryBased) & itemDelimter
         t = t & "ScaledScoreDBDSNName" & delimiter & Me.DB.DSNName & itemDelimter

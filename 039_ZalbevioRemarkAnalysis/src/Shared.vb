@@ -61,7 +61,7 @@ Public Module [Shared]
 
     Public Function ReturnHighestNumericValue(values As List(Of String), Optional ByRef valueIndex As Integer = 0) As Double
         ' An empty list returns -999; otherwise the first value seeds the search.
-        Dim maximum As Double = -999
+        Dim maximum As Double = Key.RQSValue.Undefined
 
         If values.Any Then : maximum = InvariantStringToDouble(values.First) : End If
         For valueIndex = 1 To values.Count - 1
@@ -76,7 +76,7 @@ Public Module [Shared]
 
     Public Function ReturnLowestNumericValue(values As List(Of String), Optional ByRef valueIndex As Integer = 0) As Double
         ' An empty list returns -999; otherwise the first value seeds the search.
-        Dim minimum As Double = -999
+        Dim minimum As Double = Key.RQSValue.Undefined
 
         If values.Any Then : minimum = InvariantStringToDouble(values.First) : End If
         For valueIndex = 1 To values.Count - 1
@@ -107,7 +107,7 @@ Public Module [Shared]
             Return True
         Else
             Try
-                Dim result As Double = EvaluateExpression(expression, 10)
+                EvaluateExpression(expression, Key.RQSValue.RoundDecimals)
                 Return True
             Catch ex As Exception
                 Return False
@@ -610,7 +610,7 @@ Public Module [Shared]
         keyData = keyData.TrimEnd(ControlChars.Cr)
         ' The benchmark is read before Groups.Clear and restored on the first group after
         ' AddDefaults. A value of -999 means no group existed.
-        Dim benchmark As Double = If(key.Groups.HasAny, key.Groups.First.Benchmark, -999)
+        Dim benchmark As Double = If(key.Groups.HasAny, key.Groups.First.Benchmark, Key.RQSValue.Undefined)
         ' Always fall back to versions, if values are for all versions
         Dim assignKeyValuesToAllVersionsOnImport As Boolean = ((Instr(1, keyData, ",") > 0) OrElse (Instr(1, keyData, "&") > 0))
 
@@ -674,7 +674,7 @@ Public Module [Shared]
             End If
             ' The first row fills the existing first version and edits the base questions in
             ' place; later rows build a new version from copies.
-            Dim keyVersion = If(rowIndex > rows.GetLowerBound(0), New Version, CType(key.Versions.First, Version))
+            Dim keyVersion = If(rowIndex > rows.GetLowerBound(0), New Version, key.Versions.First)
             keyVersion.Identifier = values(values.GetLowerBound(0))
 
             Dim valueIndex = values.GetLowerBound(0) + 1
@@ -857,7 +857,7 @@ Public Module [Shared]
 
         ' The benchmark survives Groups.Clear and is put back on the first group after
         ' AddDefaults; -999 means there was none.
-        Dim benchmark As Double = If(key.Groups.HasAny, key.Groups.First.Benchmark, -999)
+        Dim benchmark As Double = If(key.Groups.HasAny, key.Groups.First.Benchmark, Key.RQSValue.Undefined)
 
         key.Groups.Clear()
         For questionIndex = 0 To key.Questions.Count - 1
@@ -1363,7 +1363,7 @@ Public Module [Shared]
         For length As Integer = expression.Length To 1 Step -1
             Dim outValue As Double
             If Double.TryParse(expression.Substring(0, length), outValue) Then
-                Return CDbl(outValue)
+                Return outValue
             End If
         Next
         Return 0
@@ -1375,7 +1375,7 @@ Public Module [Shared]
         End If
         Dim outValue As Double
         If Double.TryParse(expression.ToString, outValue) Then
-            Return CDbl(outValue)
+            Return outValue
         End If
 
         Dim outBoolean As Boolean
@@ -1395,7 +1395,7 @@ Public Module [Shared]
     Friend Function Val(expression As Char) As Integer
         Dim outValue As Integer
         If Integer.TryParse(expression.ToString, outValue) Then
-            Return CInt(outValue)
+            Return outValue
         Else
             Return 0
         End If

@@ -23,7 +23,7 @@
     Private _ScaledScore As New ScaledScore
 
     ''' <summary>Gets or sets the benchmark.</summary>
-    Private _Benchmark As Double = -999
+    Private _Benchmark As Double = Key.RQSValue.Undefined
 
     ''' <summary>Gets or sets the name of this objective.</summary> 
     Private _Name As String

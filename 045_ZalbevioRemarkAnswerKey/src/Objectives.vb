@@ -181,9 +181,9 @@
             Dim bAdded As Boolean = False
             ' find the existing overall objective; if multiple, use the first one found
             Dim oOverall As Objective = Nothing
-            For Each oQuestion As Objective In ToArray()
-                If (oQuestion.IsOverall) Then
-                    oOverall = oQuestion
+            For Each oObjective As Objective In ToArray()
+                If (oObjective.IsOverall) Then
+                    oOverall = oObjective
                     Exit For
                 End If
             Next
@@ -241,7 +241,7 @@
             MyBase.Clear()
             ' ensure the collection contains an overall objective 
             ' with every question in it
-            Dim bDummy = AddOverallObjective()
+            AddOverallObjective()
         Catch ex As Exception
             Throw
         End Try

@@ -62,9 +62,9 @@ Private _Points As New QuestionPoints
 ''' Graph bounds and benchmark all start at -999.0. No setter checks that the minimum lies below
 ''' the maximum.
 ''' </summary>
-Private _GraphMinValue As Double = -999.0
-Private _GraphMaxValue As Double = -999.0
-Private _Benchmark As Double = -999.0
+Private _GraphMinValue As Double = Key.RQSValue.Undefined
+Private _GraphMaxValue As Double = Key.RQSValue.Undefined
+Private _Benchmark As Double = Key.RQSValue.Undefined
 
 Private _MaxSelectedAnswers As Key.RQSMultiplesPermitted = Key.RQSMultiplesPermitted.None
 ''' <summary>

@@ -39,7 +39,7 @@ Public Class ReportHeader
                     For Each kvp As System.Collections.Generic.KeyValuePair(Of String, String) In Me
                         ' A key holding "=" or a key or value holding a line break will not
                         ' read back as written.
-                        sw.WriteLine(kvp.Key & "=" & CType(kvp.Value, String))
+                        sw.WriteLine(kvp.Key & "=" & kvp.Value)
                     Next
                     sw.Close()
                 End Using

@@ -342,7 +342,7 @@ Imports System.Xml
                 XMLChild.SetAttribute(ScaledScoreDatabase.MaximumFieldSecondaryXML, _Database.MaxFieldSecondary)
                 XMLChild.SetAttribute(ScaledScoreDatabase.ScoreFieldNameXML, _Database.ScoreField)
                 XMLChild.SetAttribute(ScaledScoreDatabase.ScoreGradeFieldNameXML, _Database.ScoreGrade)
-                XMLChild.SetAttribute(ScaledScoreDatabase.TypeNameXML, CInt(_Database.Type).ToString)
+                XMLChild.SetAttribute(ScaledScoreDatabase.TypeNameXML, _Database.Type.ToString)
                 ' CInt of a Boolean gives -1 for True and 0 for False. ImportXML reads any
                 ' nonzero value as True, so -1 round-trips.
                 XMLChild.SetAttribute(ScaledScoreDatabase.IsDSNBasedNameXML, CInt(_Database.IsDSNBased).ToString)
