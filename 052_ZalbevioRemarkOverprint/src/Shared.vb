@@ -245,11 +245,11 @@ Friend Module [Shared]
             Return False
         End If
 
-        If (textElement.Font.Underline = True) AndAlso (library.SetTextUnderline(1) = 0) Then
+        If (textElement.Font.Underline = True) AndAlso (library.SetTextUnderline(DocumentFonts.TextUnderlineStyle.SingleLine) = 0) Then
             Return False
         End If
 
-        If (textElement.Font.Strikeout = True) AndAlso (library.SetTextUnderline(3) = 0) Then
+        If (textElement.Font.Strikeout = True) AndAlso (library.SetTextUnderline(DocumentFonts.TextUnderlineStyle.Strikeout) = 0) Then
             Return False
         End If
 

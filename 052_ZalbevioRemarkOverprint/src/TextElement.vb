@@ -321,24 +321,24 @@ Public Class TextElement
 	Friend Shared Function GetCharSet(ByRef font As Font) As Integer
 
 		Select Case font.GdiCharSet
-			Case 0 : Return QPLCharSet.ANSI
-			Case 2 : Return QPLCharSet.SYMBOL
-			Case 128 : Return QPLCharSet.SHIFTJIS
-			Case 129 : Return QPLCharSet.HANGEUL
-			Case 134 : Return QPLCharSet.GB2312
-			Case 136 : Return QPLCharSet.CHINESEBIG5
-			Case 255 : Return QPLCharSet.OEM
-			Case 130 : Return QPLCharSet.JOHAB
-			Case 177 : Return QPLCharSet.HEBREW
-			Case 178 : Return QPLCharSet.ARABIC
-			Case 161 : Return QPLCharSet.GREEK
-			Case 162 : Return QPLCharSet.TURKISH
-			Case 163 : Return QPLCharSet.VIETNAMESE
-			Case 222 : Return QPLCharSet.THAI
-			Case 238 : Return QPLCharSet.EASTEUROPE
-			Case 204 : Return QPLCharSet.RUSSIAN
-			Case 77 : Return QPLCharSet.MAC
-			Case 186 : Return QPLCharSet.BALTIC
+			Case CharSet.ANSI : Return QPLCharSet.ANSI
+			Case CharSet.SYMBOL : Return QPLCharSet.SYMBOL
+			Case CharSet.SHIFTJIS : Return QPLCharSet.SHIFTJIS
+			Case CharSet.HANGEUL : Return QPLCharSet.HANGEUL
+			Case CharSet.GB2312 : Return QPLCharSet.GB2312
+			Case CharSet.CHINESEBIG5 : Return QPLCharSet.CHINESEBIG5
+			Case CharSet.OEM : Return QPLCharSet.OEM
+			Case CharSet.JOHAB : Return QPLCharSet.JOHAB
+			Case CharSet.HEBREW : Return QPLCharSet.HEBREW
+			Case CharSet.ARABIC : Return QPLCharSet.ARABIC
+			Case CharSet.GREEK : Return QPLCharSet.GREEK
+			Case CharSet.TURKISH : Return QPLCharSet.TURKISH
+			Case CharSet.VIETNAMESE : Return QPLCharSet.VIETNAMESE
+			Case CharSet.THAI : Return QPLCharSet.THAI
+			Case CharSet.EASTEUROPE : Return QPLCharSet.EASTEUROPE
+			Case CharSet.RUSSIAN : Return QPLCharSet.RUSSIAN
+			Case CharSet.MAC : Return QPLCharSet.MAC
+			Case CharSet.BALTIC : Return QPLCharSet.BALTIC
 			Case Else : Return QPLCharSet.eDEFAULT
 		End Select
 
