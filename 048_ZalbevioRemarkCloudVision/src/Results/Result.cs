@@ -76,7 +76,7 @@ namespace Zalbevio.Remark.Cloud.Vision.Results {
     public Result() {
     }
 
-    public string ToJson() => JsonConvert.SerializeObject(this).ToString();
+    public string ToJson() => JsonConvert.SerializeObject(this);
 
     internal Result(OperationStatus status) => Status = status;
 
