@@ -374,7 +374,7 @@ Friend Class ConnectionPropertiesForm
                 bProperiesSet = True
 
             Else
-                ' New-site defaults are passive transfer, rename on existing file, "*.*" filter,
+                ' New-site defaults are binary transfer, overwrite on existing file, "*.*" filter,
                 ' inactive and minutes. Lock timeout, upload delay and retry values still come
                 ' from the properties, so the caller supplies those defaults.
                 oPropertiesForm.txtDescription.Text = String.Empty
