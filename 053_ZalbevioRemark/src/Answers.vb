@@ -50,7 +50,7 @@ Public Class Answers
         ' A HighCode of -999 is taken as no codes yet, so the first choice gets code 1.
         ' Otherwise the new code is one above the highest; for example, codes 1, 2 and 5 give
         ' 6.
-        Add(choice, If(code <> -999, (code + 1), 1))
+        Add(choice, If(code <> ConstantValues.Undefined, (code + 1), 1))
     End Sub
 
     ''' <summary>
@@ -79,7 +79,7 @@ Public Class Answers
         ' All codes are worked out before anything is added and run on from the highest code.
         ' For example, highest code 3 and three texts give 4, 5 and 6. An empty array adds
         ' nothing.
-        Dim highestCode As Double = If(code <> -999, code, 0)
+        Dim highestCode As Double = If(code <> ConstantValues.Undefined, code, 0)
         Dim codes As New List(Of Double)
         For i As Integer = 0 To valuesArr.Length - 1
             highestCode += 1
@@ -334,12 +334,12 @@ Public Class Answers
     Public Function FindByNumber(ByVal value As Double) As String
         ' Both sides are rounded to three decimals, so 2.0004 and 1.9996 both match an answer
         ' text of "2".
-        value = Math.Round(value, 3)
+        value = Math.Round(value, ConstantValues.RoundDecimals)
         ' This compares the answer's text, not its code. Val reads the leading number of the
         ' text and gives 0 when the text does not start with one, so a search for 0 also
         ' matches non-numeric answers. Val always uses a period as the decimal point.
         Dim findAnswer As Answer = Me(Function(pair As KeyValuePair(Of String, Answer)) _
-             Math.Round(Val(pair.Value.Value), 3) = value)
+             Math.Round(Val(pair.Value.Value), ConstantValues.RoundDecimals) = value)
         If findAnswer IsNot Nothing Then
             Return findAnswer.Key
         End If
@@ -413,7 +413,7 @@ Public Class Answers
         Dim valuesArr As String() = Split(values, CStr(delimiter))
         Dim index As Integer = 0
         Dim code As Double = HighCode(index)
-        Dim highestCode As Double = If(code <> -999, code, 0)
+        Dim highestCode As Double = If(code <> ConstantValues.Undefined, code, 0)
         Dim codes As New List(Of Double)
         For i As Integer = 0 To valuesArr.Length - 1
             highestCode += 1

@@ -103,8 +103,8 @@ Public Class Attributes
     Public Function Copy() As Attributes
         Dim t As Attributes = New Attributes
 
-        For Each key As KeyValuePair(Of String, Object) In Me
-            t.Add(key.Key, key.Value)
+        For Each pair As KeyValuePair(Of String, Object) In Me
+            t.Add(pair.Key, pair.Value)
         Next
 
         Return t

@@ -49,7 +49,7 @@ Public Class BarcodeField
         f.Top = Me.Top
         f.Type = Me.Type
         f.Attributes.AddRange(Me.Attributes.Copy)
-        Return DirectCast(f, BarcodeField)
+        Return f
     End Function
 
 End Class

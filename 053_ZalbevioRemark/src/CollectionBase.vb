@@ -3,7 +3,6 @@ Imports System.Globalization
 Imports System.Linq
 Imports Open.Collections
 
-' --- CL-01: CollectionBase ---
 Public MustInherit Class CollectionBase(Of TKey, TValue)
     Inherits OrderedDictionary(Of String, TValue)
 

@@ -1,6 +1,5 @@
 Imports System.Linq
 
-' --- CL-11: Elements ---
 <Serializable()> _
 Public Class Elements
     Inherits CollectionBase(Of String, String)
@@ -27,9 +26,7 @@ Public Class Elements
 
     Public Function AsString(Optional ByVal delimiter As String = ControlChars.Tab, Optional ByVal subStringDelimiter As String = "=") As String
 
-        Dim s As String
-        s = Utilities.DictionaryToString(Me, delimiter, subStringDelimiter, True)
-        Return s
+        Return Utilities.DictionaryToString(Me, delimiter, subStringDelimiter, True)
 
     End Function
     Public Sub AddDelimitedString(ByVal stringElements As String, Optional ByVal delimiter As String = ControlChars.Tab, Optional ByVal subStringDelimiter As String = "=")

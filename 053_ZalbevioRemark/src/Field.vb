@@ -544,9 +544,9 @@ Public MustInherit Class Field
             ' Later members of a link group resolve to the group's first field, because the
             ' group's items are indexed there.
             If omr.IsSubsequentPartOfLinkGroup Then
-                Dim firstFieldKey As Integer = p.LinkFirst(omr.LinkGroup)
-                If Not Fields.Exists(firstFieldKey) Then Throw New InvalidOperationException(My.Resources.ExceptionInvalidLinkGroup)
-                f = Fields(firstFieldKey)
+                Dim firstFieldIndex As Integer = p.LinkFirst(omr.LinkGroup)
+                If Not Fields.Exists(firstFieldIndex) Then Throw New InvalidOperationException(My.Resources.ExceptionInvalidLinkGroup)
+                f = Fields(firstFieldIndex)
             End If
         End If
 
@@ -586,8 +586,7 @@ Public MustInherit Class Field
         ' A field outside any Fields collection has no index, so this throws instead of returning
         ' a position.
         If parentFields Is Nothing Then Throw New NullReferenceException(My.Resources.ExceptionMissingFields())
-        Dim key As String = Me.Key                                                          'get the field key
-        Return parentFields.IndexOf(key)
+        Return parentFields.IndexOf(Me.Key)
 
     End Function
     Public Function ReturnTemplateBasedIndex() As Integer

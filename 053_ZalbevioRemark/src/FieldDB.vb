@@ -1,6 +1,5 @@
 Imports System.Collections.Generic
 
-' --- CL-07: FieldDB ---
 Public Class FieldDB
 
     ''' <summary>

@@ -1,7 +1,6 @@
 Imports System.Collections.Generic
 Imports System.Text
 
-' --- CL-08: FieldExtra ---
 Public Class FieldExtra
     Inherits List(Of Short)
 
@@ -20,8 +19,7 @@ Public Class FieldExtra
     Public Function Copy() As FieldExtra
 
         ' The elements are Short values, so the clone shares nothing with this list.
-        Dim clone As New FieldExtra(Me)
-        Return clone
+        Return New FieldExtra(Me)
 
     End Function
 
@@ -41,7 +39,7 @@ Public Class FieldExtra
             For Each value As Short In Me
                 ' {3, -1} with "," gives "3,-1"; the trailing delimiter is removed below, and
                 ' an empty list gives "".
-                sb.Append(CStr(CInt(value)) & delimiter)
+                sb.Append(CStr(value) & delimiter)
             Next
 
             s = sb.ToString

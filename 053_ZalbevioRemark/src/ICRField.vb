@@ -9,7 +9,7 @@ Public Class ICRField
     Public Sub New()
         MyBase.New()
         Me._RecognitionType = Template.RecognitionType.ICR
-        Me.Threshold = 50
+        Me.Threshold = ThresholdDefault.ICR
     End Sub
 
 
@@ -37,6 +37,6 @@ Public Class ICRField
         f.TriggerValue = Me.TriggerValue
         f.Type = Me.Type
         f.Attributes.AddRange(Me.Attributes.Copy)
-        Return DirectCast(f, ICRField)
+        Return f
     End Function
 End Class

@@ -19,7 +19,7 @@ Public Class ImageField
     Public Sub New()
         MyBase.New()
         Me._RecognitionType = Template.RecognitionType.Image
-        Me.Threshold = 3
+        Me.Threshold = ThresholdDefault.Image
     End Sub
 
 
@@ -56,7 +56,7 @@ Public Class ImageField
         f.Top = Me.Top
         f.Type = Me.Type
         f.Attributes.AddRange(Me.Attributes.Copy)
-        Return DirectCast(f, ImageField)
+        Return f
     End Function
 
 
@@ -92,13 +92,13 @@ Public Class ImageField
             bwDelete = True
         End If
 
-        Dim tmp As Integer = Nothing
+        Dim result As Integer = Nothing
 
         ' Loading, registration and unloading share one loaded image, so they run under
         ' Template.ImageLock.
         SyncLock (Template.ImageLock)
             If Utilities.LoadImage(imageFile2, CShort(p.XDPI), CShort(p.YDPI), CShort(p.ImageWidth), CShort(p.ImageHeight)) Then
-                tmp = Utilities.RegisterImage(Me)
+                result = Utilities.RegisterImage(Me)
             End If
             Externs.CUnloadImage()
         End SyncLock
@@ -107,6 +107,6 @@ Public Class ImageField
             System.IO.File.Delete(imageFile2)
         End If
 
-        Return tmp
+        Return result
     End Function
 End Class

@@ -9,7 +9,7 @@ Public Class OCRField
     Public Sub New()
         MyBase.New()
         Me._RecognitionType = Template.RecognitionType.OCR
-        Me.Threshold = 70
+        Me.Threshold = ThresholdDefault.OCR
     End Sub
 
 
@@ -37,6 +37,6 @@ Public Class OCRField
         f.Top = Me.Top
         f.Type = Me.Type
         f.Attributes.AddRange(Me.Attributes.Copy)
-        Return DirectCast(f, OCRField)
+        Return f
     End Function
 End Class

@@ -29,7 +29,7 @@ Public Class OMRField
     Public Sub New()
         MyBase.New()
         Me._RecognitionType = Template.RecognitionType.OMR
-        Me.Threshold = 3
+        Me.Threshold = ThresholdDefault.OMR
     End Sub
 
     Public Function Clone() As OMRField
@@ -131,27 +131,26 @@ Public Class OMRField
     ''' <param name="bottom">bottom edge (in dpiUnits coordinate system)</param>
     ''' <param name="right">right edge (in dpiUnits coordinate system)</param>
     Public Function LocateBubble(colIndex As Integer, rowIndex As Integer, ByRef top As Integer, ByRef left As Integer, ByRef bottom As Integer, ByRef right As Integer, Optional dpiUnits As Integer = 100, Optional margin As Integer = 0) As Boolean
-        Dim o As OMRField = Me
         Utilities.GetPage(Me, True)
         Dim pageDpi As Integer = 100
         Dim scale As Double = dpiUnits / pageDpi
 
         ' Non-bubble fields return the whole field box, and the indices are not checked.
-        If (o.RecognitionType <> Template.RecognitionType.OMR) Then
-            top = CInt(o.Top * scale + margin)
-            left = CInt(o.Left * scale - margin)
-            bottom = CInt(o.Bottom * scale + margin)
-            right = CInt(o.Right * scale - margin)
+        If (Me.RecognitionType <> Template.RecognitionType.OMR) Then
+            top = CInt(Me.Top * scale + margin)
+            left = CInt(Me.Left * scale - margin)
+            bottom = CInt(Me.Bottom * scale + margin)
+            right = CInt(Me.Right * scale - margin)
             Return True
         End If
 
-        If ((colIndex >= o.NumCols) OrElse (colIndex < 0) OrElse (rowIndex >= o.NumRows) OrElse (rowIndex < 0)) Then
+        If ((colIndex >= Me.NumCols) OrElse (colIndex < 0) OrElse (rowIndex >= Me.NumRows) OrElse (rowIndex < 0)) Then
             Throw New ArgumentException(My.Resources.ExceptionInvalidCoordinate)
         End If
 
         ' Needs the layout written by CalculateLayout. A shorter Extra makes the indexing below
         ' throw.
-        Dim extra As Short() = o.Extra.ToArray
+        Dim extra As Short() = Me.Extra.ToArray
 
         ' A column's left edge is the first-bubble offset plus the deltas up to that column, with
         ' extra(5) the zero for column 0. With offset 10 and deltas 0, 20, 20, column 2 sits 50 to
@@ -160,16 +159,16 @@ Public Class OMRField
         For c As Integer = 1 To colIndex + 1
             x += extra(4 + c)
         Next
-        left = o.Left + x
+        left = Me.Left + x
         right = left + extra(1)
 
         ' Row deltas start at index 5 + NumCols, whose entry is the zero for row 0.
         Dim y As Integer = extra(3)
         For c As Integer = 1 To rowIndex + 1
-            y += extra(4 + o.NumCols + c)
+            y += extra(4 + Me.NumCols + c)
         Next
 
-        top = o.Top + y
+        top = Me.Top + y
         bottom = top + extra(0)
 
         ' Scales from fixed 100 dpi units and widens the box by margin on every side. With

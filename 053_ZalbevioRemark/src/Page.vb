@@ -14,7 +14,7 @@ Public Class Page
 
 #Region "Fields"
 
-    Private WithEvents _Fields As Fields = Nothing 'Vs.1096
+    Private WithEvents _Fields As Fields = Nothing
     Private _TimingMarks As TimingMarks = Nothing
     Private _ImageFile As String = String.Empty
     Private _Tag As String = String.Empty
@@ -23,7 +23,7 @@ Public Class Page
     Private _ImageWidth As Integer
     Private _ImageHeight As Integer
     Private _DropOutColor As Template.DropOutColor = Zalbevio.Remark.Template.DropOutColor.None
-    Private _DropOutThreshold As Integer = 20
+    Private _DropOutThreshold As Integer = rooPageDefaultDropOutThreshold
     Private _ColumnWidth As Single = 0.167 '12/13/2011
     Private _WeightedRotate As Integer = -1 '11/3  3rd CT Base Diff -1 is "auto-detect"; any other value is the weighted rotation to use
     Private _FilledPixels As Integer = -1 'By default, we don't know this number
@@ -169,7 +169,6 @@ Public Class Page
         End Set
     End Property
 
-	'11/25/2019		VS.11024.2
 	Public Property FilledPixels() As Integer
 		Get
 			Return _FilledPixels
@@ -195,7 +194,7 @@ Public Class Page
 
 #End Region
 
-#Region "Methods" 'Vs.1096
+#Region "Methods"
 
     Public Function IsFront() As Boolean
         Dim _Template As Template = Utilities.GetTemplate(Me, True)
@@ -255,16 +254,16 @@ Public Class Page
 
     End Function
 
-    Public Function ItemCount(Optional ByVal itemType As rooItemAttribute = rooItemAttribute.None) As Integer 'Vs.1096
+    Public Function ItemCount(Optional ByVal itemType As rooItemAttribute = rooItemAttribute.None) As Integer
 
         Dim _Count As Integer = 0
 
         'Loop through our fields
-        For Each _Field As Field In Fields.Values 'Vs.1096
+        For Each _Field As Field In Fields.Values
             'Only count the questions of the group leader.
             If _Field.IsSubsequentPartOfLinkGroup = False Then
                 'Loop through our questions
-                For Each _Question As Question In _Field.Questions.Values 'Vs.1096
+                For Each _Question As Question In _Field.Questions.Values
                     'Only count the group leader, or if we are an ad-hoc respondent (IDAdd)
                     If _Question.IDType = Template.IDType.None OrElse _Question.IDAdd Then
                         Select Case itemType
@@ -295,10 +294,10 @@ Public Class Page
     Public Function LargestFieldIndex() As Integer
 
         Dim _MarkCount As Integer, _MarkIndex As Integer
-        For Index As Integer = 0 To Fields.Count - 1 'Vs.1096
+        For Index As Integer = 0 To Fields.Count - 1
             Select Case Fields.Item(Index).RecognitionType
                 Case Template.RecognitionType.OMR
-                    Dim markCount As Integer = DirectCast(Fields.Item(Index), OMRField).NumMarks 'Vs.1096
+                    Dim markCount As Integer = DirectCast(Fields.Item(Index), OMRField).NumMarks
                     If markCount > _MarkCount Then
                         _MarkIndex = Index
                         _MarkCount = markCount
@@ -377,22 +376,22 @@ Public Class Page
 
             'Loop through our fields
             Dim runningCount As Integer
-            For Each _Field As Field In Fields.Values 'Vs.1096
+            For Each _Field As Field In Fields.Values
                 'Only count the questions of the group leader.
                 If _Field.IsSubsequentPartOfLinkGroup = False Then
 
                     ' Only group leaders add to the running position, so positions match ItemCount
                     ' and Questions. fieldIndex, however, is the field's place among all fields.
-                    runningCount += _Field.ItemCount(False) 'Vs.1096.2
+                    runningCount += _Field.ItemCount(False)
 
                     'Our invalid value, if nested, is the last index. Use our nested field to calculate this number
                     If position < runningCount Then
 
-                        fieldIndex = _Field.ReturnIndex 'Vs.1096
+                        fieldIndex = _Field.ReturnIndex
                         ' Subtracting this field's count gives its start position. Example: fields
                         ' with 3 and 4 items and position 5 give runningCount 3, then 7, so
                         ' itemIndex = 5 - (7 - 4) = 2 in the second field.
-                        itemIndex = position - (runningCount - _Field.ItemCount(False)) 'Vs.1096.2
+                        itemIndex = position - (runningCount - _Field.ItemCount(False))
 
                         Return _Field.Questions.Item(itemIndex)
 
@@ -413,12 +412,12 @@ Public Class Page
 
         'Build a dictionary
         Dim depths As New Dictionary(Of String, Integer)
-        For Each _Field As Field In Fields.Values 'Vs.1096
+        For Each _Field As Field In Fields.Values
             If _Field.IsSubsequentPartOfLinkGroup = False Then
-                Dim depth As Integer = _Field.TriggerDepth 'Vs.1096
+                Dim depth As Integer = _Field.TriggerDepth
                 ' Dictionary.Add throws ArgumentException if two group leaders share a key. Fields
                 ' below minDepth, including depth 0 at the default, are left out.
-                If depth >= minDepth Then depths.Add(_Field.Key, depth) 'Vs.1096
+                If depth >= minDepth Then depths.Add(_Field.Key, depth)
             End If
         Next
 
@@ -440,7 +439,7 @@ Public Class Page
 
         'Need to subtract one from fieldIndex because for loop is non-inclusive of the fieldIndex
         For Index As Integer = 0 To fieldIndex - 1
-            actualIndex += Fields.Item(Index).ItemCount(False) 'Vs.1096.2
+            actualIndex += Fields.Item(Index).ItemCount(False)
         Next
 
         'The largest mark count (+/- 1)...
@@ -449,9 +448,9 @@ Public Class Page
             ' Example: earlier fields hold 3 and 4 items, so actualIndex is -1 + 7 = 6; a field
             ' with 2 items gives 7, its first item, and returnEnd gives 6 + 2 = 8, its last item.
             ' An empty field gives 6 either way.
-            actualIndex += Math.Abs(CInt(Fields.Item(fieldIndex).ItemCount(False) > 0)) 'Vs.1096.2
+            actualIndex += Math.Abs(CInt(Fields.Item(fieldIndex).ItemCount(False) > 0))
         Else
-            actualIndex += Fields.Item(fieldIndex).ItemCount(False) 'Vs.1096.2
+            actualIndex += Fields.Item(fieldIndex).ItemCount(False)
         End If
 
         'Return our position
@@ -461,14 +460,14 @@ Public Class Page
 
     Public Function IDFieldIndex(ByVal idType As Template.IDType, Optional ByRef questionIndex As Integer = -1) As Integer
 
-        For Each _Field As Field In Fields.Values 'Vs.1096
+        For Each _Field As Field In Fields.Values
             ' Only fields with Read set are searched, and link-group parts are not skipped. The
             ' first match in field order wins.
             If _Field.Read = True Then
-                For Each _Question As Question In _Field.Questions.Values 'Vs.1096
+                For Each _Question As Question In _Field.Questions.Values
                     If _Question.IDType = idType Then
-                        questionIndex = _Question.ReturnIndex 'Vs.1096
-                        Return _Field.ReturnIndex 'Vs.1096
+                        questionIndex = _Question.ReturnIndex
+                        Return _Field.ReturnIndex
                     End If
                 Next
             End If
@@ -596,10 +595,10 @@ Public Class Page
 
     Public Function IsRegistered() As Boolean
 
-        For Each _Field As Field In Fields.Values 'Vs.1096
+        For Each _Field As Field In Fields.Values
             Select Case _Field.RecognitionType
                 Case Template.RecognitionType.OMR
-                    If DirectCast(_Field, OMRField).IsRegistered = False Then Return False 'Vs.1096
+                    If DirectCast(_Field, OMRField).IsRegistered = False Then Return False
                 Case Template.RecognitionType.Image
                     If DirectCast(_Field, ImageField).IsRegistered = False Then Return False
             End Select
@@ -627,7 +626,7 @@ Public Class Page
 
                 ' The page image is used when no black-and-white copy was made. Only that
                 ' temporary copy is marked for deletion, never ImageFile itself.
-                If Not IO.File.Exists(_SourceImage) Then 'Vs.2745 
+                If Not IO.File.Exists(_SourceImage) Then
                     _SourceImage = Me.ImageFile
                 Else
                     _DeleteSourceImage = True
@@ -637,7 +636,6 @@ Public Class Page
                     Throw New Exception("Failed to load image for registration.")
                 End If
 
-                ' cUC-5577
                 For Each _Field As Field In Fields.Values
 
                     ' Registration stops at the first field that fails, so later fields keep their
@@ -710,7 +708,7 @@ Public Class Page
                 With Me
                     ' Without a stored image there is nothing to export, so this throws instead of
                     ' saving an empty stream.
-                    If Not IO.File.Exists(.ImageFile) Then Throw New Cloud.Common.Exceptions.ResourceNotFoundException(.ImageFile) 'Vs.3618
+                    If Not IO.File.Exists(.ImageFile) Then Throw New Cloud.Common.Exceptions.ResourceNotFoundException(.ImageFile)
                     _ImageCollection.Load(.ImageFile)
                     Return _ImageCollection.Save(imageStream, imageFileType)
                 End With
@@ -731,9 +729,9 @@ Public Class Page
             'Open our image library
             Using _ImageCollection As New Zalbevio.Remark.Image.ImageCollection("YOUR_LICENSE_ID", "YOUR_LICENSE_KEY")
                 With _ImageCollection
-                    If .Load(imageFile, pageIndex) Then 'Vs.2745
+                    If .Load(imageFile, pageIndex) Then
                         ' The message reports pageIndex + 1, a 1-based page number.
-                        If .PageCount >= pageIndex Then 'Vs.2745
+                        If .PageCount >= pageIndex Then
                             Return ImageImport(_ImageCollection)
                         Else
                             Throw New Exception(String.Format(System.Globalization.CultureInfo.InvariantCulture, My.Resources.ExceptionImageImportPageNotFound, imageFile, .PageCount, pageIndex + 1))
@@ -747,7 +745,7 @@ Public Class Page
 
     End Function
 
-    Friend Function ImageImport(ByVal image As Image.ImageCollection) As Boolean 'Vs.2745
+    Friend Function ImageImport(ByVal image As Image.ImageCollection) As Boolean
 
         'Are we authenticated?
         If Not Utilities.GetTemplate(Pages, True).Authenticated Then
@@ -778,7 +776,7 @@ Public Class Page
         Dim imageFile As String = IO.Path.Combine(IO.Path.GetTempPath, Guid.NewGuid.ToString)
         ' Temp files get GUID names so concurrent imports cannot collide. The image is always
         ' stored as PNG, whatever the source format.
-        If image.SavePage(imageFile, Zalbevio.Remark.Image.ImageFileType.PNG) Then 'Vs.2745
+        If image.SavePage(imageFile, Zalbevio.Remark.Image.ImageFileType.PNG) Then
 
             'Delete our old image file if it exists
             If IO.File.Exists(_ImageFile) Then IO.File.Delete(_ImageFile)
@@ -789,9 +787,9 @@ Public Class Page
             _YDPI = CInt(image.YDPI)
             _ImageWidth = image.Width
             _ImageHeight = image.Height
-            'Vs.11024.2 FilledPixels is unknown at this point in time, as we only load 1 page pf a file; in the future, if we add support for images where we load more than 1 page at a time,
+            'FilledPixels is unknown at this point in time, as we only load 1 page pf a file; in the future, if we add support for images where we load more than 1 page at a time,
             '               it could potentially by known (if only 1 page was loaded)
-            _FilledPixels = -1 'Vs.11024.2
+            _FilledPixels = -1
 
             'Return success
             Return IO.File.Exists(imageFile)
@@ -820,14 +818,14 @@ Public Class Page
 
     End Function
 
-    Public Function ReturnTemplateBasedIndex() As Integer 'Vs.1000
+    Public Function ReturnTemplateBasedIndex() As Integer
 
         ' Converts the page index into the template-wide item index.
         Return Utilities.GetTemplate(Me, True).GetItemIndex(ReturnIndex)
 
     End Function
 
-    Public Function Link(ByVal fieldKeys As List(Of String)) As Integer 'Vs.2274
+    Public Function Link(ByVal fieldKeys As List(Of String)) As Integer
 
         'Validate our arguments
         If fieldKeys Is Nothing Then Throw New ArgumentNullException("fieldKeys")
@@ -839,7 +837,7 @@ Public Class Page
                 For Each _Field As String In fieldKeys
                     fieldCursor += 1
                     If Not Fields.Exists(_Field) Then Throw New ArgumentException(My.Resources.ExceptionInvalidListOfFields)
-                    currentIndex = Fields.Item(_Field).ReturnIndex 'Vs.2745
+                    currentIndex = Fields.Item(_Field).ReturnIndex
                     If minIndex = -1 OrElse minIndex > currentIndex Then minIndex = currentIndex
                     If maxIndex = -1 OrElse maxIndex < currentIndex Then maxIndex = currentIndex
                 Next
@@ -862,12 +860,12 @@ Public Class Page
 
     End Function
 
-    Public Function UnLink(ByVal linkGroup As Integer) As Boolean 'Vs.2274
+    Public Function UnLink(ByVal linkGroup As Integer) As Boolean
 
         ' Group numbers of 0 or below mean "not linked" and are ignored. The result is True only
         ' if some field was actually unlinked.
         If linkGroup > 0 Then
-            For Each _Field As OMRField In From f As Field In Fields.Values Where f.RecognitionType = Template.RecognitionType.OMR 'Vs.2745
+            For Each _Field As OMRField In From f As Field In Fields.Values Where f.RecognitionType = Template.RecognitionType.OMR
                 If _Field.LinkGroup = linkGroup Then
                     _Field.LinkGroup = 0
                     _Field.LinkStart = False
@@ -878,31 +876,31 @@ Public Class Page
 
     End Function
 
-    Public Function LinkFirst(ByVal linkGroup As Integer) As Integer 'Vs.2274
+    Public Function LinkFirst(ByVal linkGroup As Integer) As Integer
 
         ' "First" and "last" follow Fields enumeration order. The result is -1 when no OMR field
         ' is in the group.
-        Dim _Field As Field = (From f As Field In Fields.Values Where f.RecognitionType = Template.RecognitionType.OMR Select DirectCast(f, OMRField)).FirstOrDefault(Function(f) f.LinkGroup = linkGroup) 'Vs.2745
+        Dim _Field As Field = (From f As Field In Fields.Values Where f.RecognitionType = Template.RecognitionType.OMR Select DirectCast(f, OMRField)).FirstOrDefault(Function(f) f.LinkGroup = linkGroup)
         If Not _Field Is Nothing Then
-            Return _Field.ReturnIndex 'Vs.2745
+            Return _Field.ReturnIndex
         Else
             Return -1
         End If
 
     End Function
 
-    Public Function LinkLast(ByVal linkGroup As Integer) As Integer 'Vs.2274
+    Public Function LinkLast(ByVal linkGroup As Integer) As Integer
 
-        Dim _Field As Field = (From f As Field In Fields.Values Where f.RecognitionType = Template.RecognitionType.OMR Select DirectCast(f, OMRField)).LastOrDefault(Function(f) f.LinkGroup = linkGroup) 'Vs.2745
+        Dim _Field As Field = (From f As Field In Fields.Values Where f.RecognitionType = Template.RecognitionType.OMR Select DirectCast(f, OMRField)).LastOrDefault(Function(f) f.LinkGroup = linkGroup)
         If Not _Field Is Nothing Then
-            Return _Field.ReturnIndex 'Vs.2745
+            Return _Field.ReturnIndex
         Else
             Return -1
         End If
 
     End Function
 
-    Public Function LinkNext(ByVal fieldIndex As Integer) As Integer 'Vs.2274
+    Public Function LinkNext(ByVal fieldIndex As Integer) As Integer
 
         Dim nextIndex As Integer = -1
 
@@ -913,14 +911,14 @@ Public Class Page
             'Loop through our fields
             If linkGroup > 0 AndAlso
                Fields.Exists(fieldIndex + 1) AndAlso Fields.Item(fieldIndex + 1).RecognitionType = Template.RecognitionType.OMR AndAlso
-               linkGroup = DirectCast(Fields.Item(fieldIndex + 1), OMRField).LinkGroup Then nextIndex = fieldIndex + 1 'Vs.2745
+               linkGroup = DirectCast(Fields.Item(fieldIndex + 1), OMRField).LinkGroup Then nextIndex = fieldIndex + 1
         End If
 
         Return nextIndex
 
     End Function
 
-    Public Function LinkPrevious(ByVal fieldIndex As Integer) As Integer 'Vs.2274
+    Public Function LinkPrevious(ByVal fieldIndex As Integer) As Integer
 
         Dim previousIndex As Integer = -1
 
@@ -943,7 +941,7 @@ Public Class Page
     ''' <summary>
     ''' Answers the Fields collection's request for its owning page.
     ''' </summary>
-    Private Sub _Fields_GetParent(ByRef parent As Page) Handles _Fields.GetParent 'Vs.1096
+    Private Sub _Fields_GetParent(ByRef parent As Page) Handles _Fields.GetParent
         parent = Me
     End Sub
 

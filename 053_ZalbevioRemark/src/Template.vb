@@ -1371,13 +1371,13 @@ fieldMatch As Func(Of Field, Boolean)
           Dim idValues As New Dictionary(Of String, Integer)
           ' A step of 2 pairs each front with its back for duplex templates not read as Office;
           ' otherwise every page counts as its own sheet.
-          Dim idAttr = If(_Duplex And _Type <> ReadType.Office, 2, 1)
-          For pageCounter = 0 To Pages.Count - 1 Step idAttr
+          Dim pagesPerSheet = If(_Duplex And _Type <> ReadType.Office, 2, 1)
+          For pageCounter = 0 To Pages.Count - 1 Step pagesPerSheet
             fieldIndex = Pages(pageCounter).IDFieldIndex(idType, itemIndex)
 
             ' Every sheet needs a page ID on its front or, in duplex, on its back.
             If fieldIndex < 0 Then
-              If (idAttr = 2 AndAlso Pages.Exists(pageCounter + 1)) Then
+              If (pagesPerSheet = 2 AndAlso Pages.Exists(pageCounter + 1)) Then
                 fieldIndex = Pages(pageCounter + 1).IDFieldIndex(idType, itemIndex)
 
                 If fieldIndex < 0 Then
@@ -1404,7 +1404,7 @@ fieldMatch As Func(Of Field, Boolean)
               End If
             End If
 
-            If idAttr = 2 AndAlso Pages.Exists(pageCounter + 1) Then
+            If pagesPerSheet = 2 AndAlso Pages.Exists(pageCounter + 1) Then
               fieldIndex = Pages(pageCounter + 1).IDFieldIndex(idType, itemIndex)
 
               If fieldIndex >= 0 Then
@@ -1430,7 +1430,7 @@ fieldMatch As Func(Of Field, Boolean)
               Return False
             End If
 
-            If (idAttr = 2 AndAlso Pages.Exists(pageCounter + 1) AndAlso Pages(pageCounter + 1).IDCount(idType) > 1) Then
+            If (pagesPerSheet = 2 AndAlso Pages.Exists(pageCounter + 1) AndAlso Pages(pageCounter + 1).IDCount(idType) > 1) Then
               message = String.Format(InvariantCulture, My.Resources.ExceptionInvalidPageIDMultiple,
                 pageCounter + 2, Pages(pageCounter + 1).IDCount(idType))
 
@@ -1461,14 +1461,14 @@ fieldMatch As Func(Of Field, Boolean)
           Next
 
           Dim respondentIDHidden As Boolean
-          Dim idAttr = If(_Duplex And _Type <> ReadType.Office, 2, 1)
+          Dim pagesPerSheet = If(_Duplex And _Type <> ReadType.Office, 2, 1)
           ' Each sheet after the header pages needs a respondent ID on its front or, in duplex,
           ' on its back.
-          For pageCounter = HeaderPageCount To Pages.Count - 1 Step idAttr
+          For pageCounter = HeaderPageCount To Pages.Count - 1 Step pagesPerSheet
             fieldIndex = Pages(pageCounter).IDFieldIndex(idType, itemIndex)
 
             If fieldIndex < 0 Then
-              If (idAttr = 2 AndAlso Pages.Exists(pageCounter + 1)) Then
+              If (pagesPerSheet = 2 AndAlso Pages.Exists(pageCounter + 1)) Then
                 fieldIndex = Pages(pageCounter + 1).IDFieldIndex(idType, itemIndex)
                 If fieldIndex < 0 Then
                   message = String.Format(InvariantCulture, My.Resources.ExceptionInvalidRespondentIDMissingSheetBased, pageCounter + 1.0)
@@ -1495,7 +1495,7 @@ fieldMatch As Func(Of Field, Boolean)
               Return False
             End If
 
-            If (idAttr = 2 AndAlso Pages.Exists(pageCounter + 1) AndAlso Pages(pageCounter + 1).IDCount(idType) > 1) Then
+            If (pagesPerSheet = 2 AndAlso Pages.Exists(pageCounter + 1) AndAlso Pages(pageCounter + 1).IDCount(idType) > 1) Then
               message = String.Format(InvariantCulture, My.Resources.ExceptionInvalidRespondentIDMultiple,
                 pageCounter + 2, Pages(pageCounter + 1).IDCount(idType))
 

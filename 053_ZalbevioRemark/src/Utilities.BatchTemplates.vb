@@ -332,7 +332,7 @@ Partial Friend Module Utilities
 		Dim rooNum, rooStatus As Double
 
 		' An empty list returns -999. Val turns non-numeric text into 0, so {"abc", "-5"} gives 0.
-		rooNum = -999 ' Init value.
+		rooNum = ConstantValues.Undefined ' Init value.
 		If values.Any Then
 			' Example: {"2", "10", "7"} gives 10.
 			rooNum = Val(values.First())
@@ -352,7 +352,7 @@ Partial Friend Module Utilities
 		Dim rooNum, rooStatus As Double
 
 		' An empty list returns -999. Val turns non-numeric text into 0, so {"abc", "5"} gives 0.
-		rooNum = -999 ' Init value.
+		rooNum = ConstantValues.Undefined ' Init value.
 		If values.Any Then
 			rooNum = Val(values.First())
 		End If

@@ -91,7 +91,7 @@ Partial Friend Module Utilities
                 Throw ex
         End Select
 
-        Dim encrypted = False
+        Dim dbUnicode = False
 
         For Each pair As KeyValuePair(Of String, String) In section
             ' Keys are trimmed and upper-cased before matching. Where two aliases set the same
@@ -121,7 +121,7 @@ Partial Friend Module Utilities
                     End Select
 
                 Case "DBUNICODE"
-                    encrypted = (Val(pair.Value) <> 0)
+                    dbUnicode = (Val(pair.Value) <> 0)
 
                 Case "DBCONNECT"
                     field.DB.Connect = pair.Value.TrimStart()
@@ -234,17 +234,17 @@ Partial Friend Module Utilities
         ' in the section, so its flag is collected in the loop and only applied here.
         If String.IsNullOrWhiteSpace(field.DB.Connect) = False Then
             field.DB.Connect = Decrypt(field.DB.Connect)
-            If encrypted Then field.DB.Connect = TDes.HexToUnicode(field.DB.Connect)
+            If dbUnicode Then field.DB.Connect = TDes.HexToUnicode(field.DB.Connect)
         End If
 
         If String.IsNullOrWhiteSpace(field.DB.User) = False Then
             field.DB.User = Decrypt(field.DB.User)
-            If encrypted Then field.DB.User = TDes.HexToUnicode(field.DB.User)
+            If dbUnicode Then field.DB.User = TDes.HexToUnicode(field.DB.User)
         End If
 
         If String.IsNullOrWhiteSpace(field.DB.Password) = False Then
             field.DB.Password = Decrypt(field.DB.Password)
-            If encrypted Then field.DB.Password = TDes.HexToUnicode(field.DB.Password)
+            If dbUnicode Then field.DB.Password = TDes.HexToUnicode(field.DB.Password)
         End If
 
         field.DB.Valid = True

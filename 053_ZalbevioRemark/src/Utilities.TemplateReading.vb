@@ -20,7 +20,7 @@ Partial Friend Module Utilities
         Dim result As Boolean = False
         Dim section As New Dictionary(Of String, String)()
         If ProcessSection(stream, section) Then
-            Dim s As String = String.Empty
+            Dim invalidReason As String = String.Empty
             For Each setting In section
                 Select Case setting.Key.Trim.ToUpperInvariant
                     Case "ATTRIBUTES"
@@ -87,15 +87,15 @@ Partial Friend Module Utilities
                         formTemplate.Version = setting.Value.Trim
 
 		Case "INVALIDREASON"
-			s = setting.Value.Trim
+			invalidReason = setting.Value.Trim
 
 		' The reason text only reaches the message if INVALIDREASON was enumerated
 		' before VALID. Any nonzero value marks the form valid.
 		Case "VALID"
 			formTemplate.Valid = Not (Val(setting.Value) = 0)
 			Dim reason As String = My.Resources.ExceptionFormInvalid
-			If Not String.IsNullOrWhiteSpace(s) Then
-				reason = reason & vbCrLf & vbCrLf & s
+			If Not String.IsNullOrWhiteSpace(invalidReason) Then
+				reason = reason & vbCrLf & vbCrLf & invalidReason
 			End If
 			' An invalid form throws here unless it is being opened for editing.
 			' In that case it loads with Valid left False.

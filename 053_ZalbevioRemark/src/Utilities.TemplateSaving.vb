@@ -10,9 +10,8 @@ Partial Friend Module Utilities
     Friend Const rooPageDefaultDropOutThreshold As Integer = 20
     Private Const TemplateKeyCode As String = "ROO3316^" 'workaround to decrypt documents created with previous Template Manager apps.
 
-    ' 3/1/12 TFS #0005274 - Support UNICODE content in Synchronization keys and template text.
     ' This method has been modified to support the new UNICODE format, as well as continuing to work with template files that were created with Template Designer 6.5, which doesn't support UNICODE.
-    ' 10/22/14 TFS #234437 - As STMO does not support unicode, provide option to force save the stream in system default encoding.
+    ' As STMO does not support unicode, provide option to force save the stream in system default encoding.
     Friend Function SaveTemplate(ByVal fileName As String, ByVal template As Template, ByRef isTemplateInvalid As Boolean, ByRef warningMessage As String, ByVal registerFields As Boolean, ByVal includeImages As Boolean, ByVal forceSystemDefaultEncoding As Boolean) As Boolean
 
         ' Every temporary file for this save goes in this directory, so the Finally block can
@@ -22,7 +21,6 @@ Partial Friend Module Utilities
             ' Create a temporary file to compress into a zip file
             Dim tempTemplate As String = GetRandomTemplateName(tempDirectory)
 
-            ' Set ProjectTfs 1004249 - Show meeting minutes in template for end user review before generating minutes
             ' Use the specified encoding.
             Dim encoding As System.Text.Encoding
             ' Encoding.Default is the system ANSI code page and writes no byte-order mark.
@@ -43,15 +41,12 @@ Partial Friend Module Utilities
             ' A backup is made only when writing Unicode and IsUnicodeTemplate reports False
             ' for the existing file. Every other existing file is deleted.
             If File.Exists(fileName) Then
-                ' Set ProjectTfs 1004249 - Show meeting minutes in template for end user review before generating minutes
                 ' Only backup the template if we're using Unicode and therefore know that the file is not an Template Designer 6.5 template.
                 ' We don't want to create backup files at all with Template Designer 6.5 templates.
                 If encoding Is System.Text.Encoding.Unicode AndAlso Not IsUnicodeTemplate(fileName) Then
 
-                    ' FB 5833
-                    FileBackup(fileName, True, rooPageDefaultDropOutThreshold)
+                    FileBackup(fileName, True, 20)
                 Else
-                    ' Set ProjectTfs 1004249 - Show meeting minutes in template for end user review before generating minutes
                     ' Always delete the file if it exists. This preserves the previous behavior when backups were created.
                     Try
                         ' Clearing attributes such as read-only lets Delete go ahead. A
@@ -64,11 +59,9 @@ Partial Friend Module Utilities
             End If
 
             ' Create template file.
-            ' 12/16/09 - TFS 14223
             Using z As ZipFile = New ZipFile(fileName)
                 z.Encryption = EncryptionAlgorithm.PkzipWeak
 
-                ' 3/1/12 TFS #0005274 - Support UNICODE content in Synchronization keys and template text.
                 ' Since the template file extension is ".dat" and not zip, we must use the legacy password instead of fileToCompress.
                 z.Password = TemplateKeyCode
                 ' An empty directory path puts the entry at the root of the archive. The image
@@ -76,8 +69,6 @@ Partial Friend Module Utilities
                 z.AddFile(tempTemplate, String.Empty)
 
                 If includeImages Then
-                    ' 7/15/19 - Challenge #006029 - Modernize MoM module
-                    ' Renamed to avoid compiler warning.
                     Dim basename As String = Path.GetFileNameWithoutExtension(tempTemplate)
                     Dim imageFiles As List(Of String) = GetTemplateImageFiles(template, tempDirectory, basename)
                     z.AddFiles(imageFiles, String.Empty)
@@ -95,8 +86,6 @@ Partial Friend Module Utilities
         End Try
     End Function
 
-    ' 7/15/19 - Challenge #006029 - Modernize MoM module
-    ' Changed parameter type to fix compiler warning.
     Private Function GetTemplateImageFiles(ByVal template As Template, ByVal tempDirectory As String, ByVal basename As String) As List(Of String)
 
         Dim imageFiles As New List(Of String)
@@ -118,7 +107,6 @@ Partial Friend Module Utilities
         Return imageFiles
     End Function
 
-    ' 4/2/24 - Challenge #8414 - Close handles on files to avoid modifying main templates
     ''' <summary>
     ''' Tries to delete a file or directory at the given path. No exception will be thrown if this fails.
     ''' </summary>
@@ -139,9 +127,8 @@ Partial Friend Module Utilities
         End Try
     End Sub
 
-    ' 3/1/12 TFS #0005274 - Support UNICODE content in Synchronization keys and template text.
     ' This method has been modified to support the new UNICODE format, as well as continuing to work with template files that were created with Template Designer 6.5, which doesn't support UNICODE.
-    ' 10/22/14 TFS #234437 - As STMO does not support unicode, provide option to force save the stream in system default encoding.
+    ' As STMO does not support unicode, provide option to force save the stream in system default encoding.
     Friend Function SaveTemplate(ByVal outputStream As Stream, ByVal template As Template, ByRef isTemplateInvalid As Boolean, ByVal warningMessage As String, ByVal registerFields As Boolean, ByVal includeImages As Boolean, ByVal forceSystemDefaultEncoding As Boolean) As Boolean
         Dim tempFileName As String = String.Empty
 

@@ -28,8 +28,8 @@ Partial Friend Module Utilities
         ' The count is captured before registration so a shrinking Pages collection can be
         ' detected before writing.
         Dim pageCount As Integer = template.Pages.Count
-        Dim Formval As Field = Nothing
-        Dim Formquest As Question = Nothing
+        Dim idField As Field = Nothing
+        Dim idQuestion As Question = Nothing
         ' The checks run in the order form, page, respondent, and stop at the first failure.
         ' warningMessage therefore describes only that first failure. The value of
         ' isTemplateInvalid passed in is kept unless one of these checks overwrites it.
@@ -110,36 +110,36 @@ Partial Friend Module Utilities
                         ' Both the ID field and its question must be found before any
                         ' attribute is written, so a page never carries a partial set of ID
                         ' keys.
-                        Formval = page.IDField(Template.IDType.Form, Formquest)
-                        If Formval IsNot Nothing AndAlso Formquest IsNot Nothing Then
+                        idField = page.IDField(Template.IDType.Form, idQuestion)
+                        If idField IsNot Nothing AndAlso idQuestion IsNot Nothing Then
                             ' Indexes are stored 1-based. For example, a field at ReturnIndex
                             ' 0 is saved as "1". GetItemIndex below is offset the same way.
-                            page.Attributes(FormIDField) = CStr(Formval.ReturnIndex() + 1)
-                            page.Attributes(FormIDQuestion) = CStr(Formquest.ReturnIndex() + 1)
-                            page.Attributes(FormIDIndex) = CStr(Formval.GetItemIndex(Formquest.ReturnIndex()) + 1)
-                            page.Attributes(FormIDValue) = Formquest.IDValue
-                            page.Attributes(FormIDAdd) = CStr(CInt(Formquest.IDAdd))
+                            page.Attributes(FormIDField) = CStr(idField.ReturnIndex() + 1)
+                            page.Attributes(FormIDQuestion) = CStr(idQuestion.ReturnIndex() + 1)
+                            page.Attributes(FormIDIndex) = CStr(idField.GetItemIndex(idQuestion.ReturnIndex()) + 1)
+                            page.Attributes(FormIDValue) = idQuestion.IDValue
+                            page.Attributes(FormIDAdd) = CStr(CInt(idQuestion.IDAdd))
                         End If
                     End If
 
                     If If(template.Attributes.ContainsKey(PageIDFieldsValid), CBoolean(template.Attributes(PageIDFieldsValid)), False) Then
-                        Formval = page.IDField(Template.IDType.Page, Formquest)
-                        If Formval IsNot Nothing AndAlso Formquest IsNot Nothing Then
-                            page.Attributes(PageIDField) = CStr(Formval.ReturnIndex() + 1)
-                            page.Attributes(PageIDQuestion) = CStr(Formquest.ReturnIndex() + 1)
-                            page.Attributes(PageIDIndex) = CStr(Formval.GetItemIndex(Formquest.ReturnIndex()) + 1)
-                            page.Attributes(PageIDValue) = Formquest.IDValue
-                            page.Attributes(PageIDAdd) = CStr(CInt(Formquest.IDAdd))
+                        idField = page.IDField(Template.IDType.Page, idQuestion)
+                        If idField IsNot Nothing AndAlso idQuestion IsNot Nothing Then
+                            page.Attributes(PageIDField) = CStr(idField.ReturnIndex() + 1)
+                            page.Attributes(PageIDQuestion) = CStr(idQuestion.ReturnIndex() + 1)
+                            page.Attributes(PageIDIndex) = CStr(idField.GetItemIndex(idQuestion.ReturnIndex()) + 1)
+                            page.Attributes(PageIDValue) = idQuestion.IDValue
+                            page.Attributes(PageIDAdd) = CStr(CInt(idQuestion.IDAdd))
                             ' Respondent ID tagging is nested inside a successful page ID
                             ' tagging, matching the rule that respondent validity is only
                             ' computed when page IDs are valid.
                             If If(template.Attributes.ContainsKey(RespondentIDFieldsValid), CBoolean(template.Attributes(RespondentIDFieldsValid)), False) Then
-                                Formval = page.IDField(Template.IDType.Respondent, Formquest)
-                                If Formval IsNot Nothing AndAlso Formquest IsNot Nothing Then
-                                    page.Attributes(RespondentIDField) = CStr(Formval.ReturnIndex() + 1)
-                                    page.Attributes(RespondentIDQuestion) = CStr(Formquest.ReturnIndex() + 1)
-                                    page.Attributes(RespondentIDIndex) = CStr(Formval.GetItemIndex(Formquest.ReturnIndex()) + 1)
-                                    page.Attributes(RespondentIDAdd) = CStr(CInt(Formquest.IDAdd))
+                                idField = page.IDField(Template.IDType.Respondent, idQuestion)
+                                If idField IsNot Nothing AndAlso idQuestion IsNot Nothing Then
+                                    page.Attributes(RespondentIDField) = CStr(idField.ReturnIndex() + 1)
+                                    page.Attributes(RespondentIDQuestion) = CStr(idQuestion.ReturnIndex() + 1)
+                                    page.Attributes(RespondentIDIndex) = CStr(idField.GetItemIndex(idQuestion.ReturnIndex()) + 1)
+                                    page.Attributes(RespondentIDAdd) = CStr(CInt(idQuestion.IDAdd))
                                 End If
                             End If
                         End If
@@ -197,7 +197,6 @@ Partial Friend Module Utilities
                         ' registration. Other recognition types are not checked here.
                         Try
                             For Each currField As Field In page.Fields.Values
-                                ' RXQA-1001: Remove the 'free-form' page validity check, i.e. no image on page, so the fix to RX-574 is reversed here:
                                 If currField.RecognitionType = Template.RecognitionType.OMR Then
                                     ' Description: Does each page's OMR fields' register bounds -coordinates not (0,0) up to image width x height?
                                     ' Result: The page fails with 'Template is NOT registered. NO image for OMR fields.'.
@@ -268,8 +267,8 @@ Partial Friend Module Utilities
         stream.WriteLine("SelfScore=" & CInt(template.HardwareScore))
         stream.WriteLine("Tag=" & Utilities.Methods.ReplaceAll(template.Tag, lines, Space(1)))
         ' Version is always 9. CompatibleVersion drops to 8 when no field is async.
-        stream.WriteLine("Version=" & 9)
-        stream.WriteLine("CompatibleVersion=" & If(template.FieldCount(Function(_Field) _Field.IsAsync()) > 0, 9, 8))
+        stream.WriteLine("Version=" & CInt(VersionType.Current))
+        stream.WriteLine("CompatibleVersion=" & CInt(If(template.FieldCount(Function(_Field) _Field.IsAsync()) > 0, VersionType.CompatibleWithCloudAsync, VersionType.CompatibleWithoutCloudAsync)))
         ' A reason is written only for an invalid template whose message is not blank. A
         ' Valid=0 file may therefore have no InvalidReason line.
         If Not template.Valid AndAlso Not String.IsNullOrWhiteSpace(warningMessage) Then stream.WriteLine("InvalidReason=" & Utilities.Methods.ReplaceAll(warningMessage, lines, Space(1)))

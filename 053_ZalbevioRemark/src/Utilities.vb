@@ -16,7 +16,6 @@ Partial Friend Module Utilities
 	Private Function AlignOMRField(resolution As Integer, field As OMRField, ByRef xOffset As Short, ByRef yOffset As Short) As Boolean
 		Dim retCode As Short
 		Dim largestWhite As Short
-		Dim success As Boolean
 
 		If field Is Nothing Then Throw New ArgumentNullException("field")
 		If field.RecognitionType <> RecognitionType.OMR Then Throw New InvalidOperationException
@@ -43,8 +42,7 @@ Partial Friend Module Utilities
 			End If
 		End If
 
-		success = (retCode = 0)
-		Return success
+		Return retCode = 0
 	End Function
 
 	Public Sub ApplyOffsets(field As Field, xOffset As Integer, yOffset As Integer)
@@ -105,11 +103,11 @@ Partial Friend Module Utilities
 
 	Friend Function LinkOMR(template As Template, pageIndex As Integer, startFieldIndex As Integer, endFieldIndex As Integer) As Integer
 		Dim nextLinkGroup As Integer
-		Dim allowCodeReset As Boolean
+		Dim clearNAChoice As Boolean
 		Dim delimStr() As String
 
+		Dim naChoiceFieldIndex As Integer = -1
 		Dim naChoiceQuestionIndex As Integer = -1
-		Dim naChoiceAnswerIndex As Integer = -1
 		If (AllowLink(template.Pages.Item(pageIndex), startFieldIndex, endFieldIndex)) Then
 			nextLinkGroup = NextLink(template)
 			Dim startField As OMRField = CType(template.Pages.Item(pageIndex).Fields.Item(startFieldIndex), OMRField)
@@ -126,14 +124,13 @@ Partial Friend Module Utilities
 					' Linked fields lose SelectBest, which becomes None, except on Grid
 					' fields.
 					If (field.Questions(questionIndex).MultsAllowed = OMRMultipleResponses.SelectBest) Then
-						field.Questions(questionIndex).MultsAllowed = CType(If(field.Type = OMRFieldType.Grid, field.Questions(questionIndex).MultsAllowed, OMRMultipleResponses.None), OMRMultipleResponses)
+						field.Questions(questionIndex).MultsAllowed = If(field.Type = OMRFieldType.Grid, field.Questions(questionIndex).MultsAllowed, OMRMultipleResponses.None)
 					End If
 					' Records the first question in the range whose NAChoice points at an
-					' existing answer (1 to Answers.Count). naChoiceQuestionIndex holds the
-					' field index, naChoiceAnswerIndex the question index.
-					If (naChoiceQuestionIndex = -1 AndAlso naChoiceAnswerIndex = -1 AndAlso field.Questions(questionIndex).NAChoice > 0 AndAlso field.Questions(questionIndex).NAChoice <= field.Questions(questionIndex).Answers.Count) Then
-						naChoiceQuestionIndex = fieldIndex
-						naChoiceAnswerIndex = questionIndex
+					' existing answer (1 to Answers.Count).
+					If (naChoiceFieldIndex = -1 AndAlso naChoiceQuestionIndex = -1 AndAlso field.Questions(questionIndex).NAChoice > 0 AndAlso field.Questions(questionIndex).NAChoice <= field.Questions(questionIndex).Answers.Count) Then
+						naChoiceFieldIndex = fieldIndex
+						naChoiceQuestionIndex = questionIndex
 					End If
 				Next
 
@@ -144,7 +141,7 @@ Partial Friend Module Utilities
 								' Collects each question's answer codes from every field,
 								' tab-joined, so duplicates can be found across the whole
 								' group.
-								codeString(questionIndex) = CStr(codeString(questionIndex) & field.Questions(questionIndex).Answers.CodesAsString(vbTab, False) & vbTab)
+								codeString(questionIndex) = codeString(questionIndex) & field.Questions(questionIndex).Answers.CodesAsString(vbTab, False) & vbTab
 							Next
 						End If
 				End Select
@@ -187,13 +184,13 @@ Partial Friend Module Utilities
 							' For that question index, NAChoice is cleared in every later
 							' field of the range, so the group keeps one not-applicable
 							' choice. Earlier fields and other question indexes are untouched.
-							allowCodeReset = False
+							clearNAChoice = False
 							For fieldIndex As Integer = startFieldIndex To endFieldIndex
-								If (allowCodeReset) Then
+								If (clearNAChoice) Then
 									template.Pages(pageIndex).Fields(fieldIndex).Questions(questionIndex).NAChoice = 0
 								End If
-								If (fieldIndex = naChoiceQuestionIndex AndAlso questionIndex = naChoiceAnswerIndex) Then
-									allowCodeReset = True
+								If (fieldIndex = naChoiceFieldIndex AndAlso questionIndex = naChoiceQuestionIndex) Then
+									clearNAChoice = True
 								End If
 							Next
 						Next
@@ -252,9 +249,9 @@ Partial Friend Module Utilities
 	End Function
 
 	Private Function ReadTemplate(streamReader As StreamReader, template As Template, forEdit As Boolean) As Boolean
-		Dim currentPageIndex As Integer
-		Dim currentFieldIndex As Integer
-		Dim currentFieldCount As Integer
+		Dim lastLinkGroup As Integer
+		Dim linkGroup As Integer
+		Dim linkFieldCount As Integer
 		Dim insideLink As Boolean
 		Dim includeQuestionSection As Boolean
 
@@ -282,26 +279,26 @@ Partial Friend Module Utilities
 						Exit While
 					End If
 				Case "[LINK]", "[JOIN]"
-					If Not ProcessLinkSection(streamReader, template, currentFieldCount) Then
+					If Not ProcessLinkSection(streamReader, template, linkFieldCount) Then
 						Exit While
 					End If
 					' Only a link of more than one field marks the next field as linked, and
 					' insideLink is cleared after that field.
-					insideLink = (currentFieldCount > 1)
-					currentPageIndex += 1
-					currentFieldIndex = currentPageIndex
+					insideLink = (linkFieldCount > 1)
+					lastLinkGroup += 1
+					linkGroup = lastLinkGroup
 				Case "[FIELD]"
-					If Not ProcessFieldSection(streamReader, template, insideLink, currentFieldIndex, forEdit, includeQuestionSection) Then
+					If Not ProcessFieldSection(streamReader, template, insideLink, linkGroup, forEdit, includeQuestionSection) Then
 						Exit While
 					End If
-					If (currentFieldCount > 0) Then
-						currentFieldCount -= 1
+					If (linkFieldCount > 0) Then
+						linkFieldCount -= 1
 					Else
-						currentFieldIndex = 0
+						linkGroup = 0
 					End If
-					' currentFieldIndex returns to 0 once the link's field count is used up.
-					If (currentFieldCount = 0) Then
-						currentFieldIndex = 0
+					' linkGroup returns to 0 once the link's field count is used up.
+					If (linkFieldCount = 0) Then
+						linkGroup = 0
 					End If
 					insideLink = False
 				Case "[QUESTION]"
@@ -325,7 +322,6 @@ Partial Friend Module Utilities
 	End Function
 
 	Private Function IsTempFile(fileName As String) As Boolean
-		Dim isTemp As Boolean
 		Dim tempFolderPath As String
 		Dim fileFolderPath As String
 
@@ -333,8 +329,7 @@ Partial Friend Module Utilities
 		' Compares only the leading part of the folder with the temp path, case-insensitively,
 		' so temp subfolders count too.
 		fileFolderPath = Left(Path.GetDirectoryName(fileName), tempFolderPath.Length)
-		isTemp = String.Compare(tempFolderPath, fileFolderPath, StringComparison.InvariantCultureIgnoreCase) = 0
-		Return isTemp
+		Return String.Compare(tempFolderPath, fileFolderPath, StringComparison.InvariantCultureIgnoreCase) = 0
 	End Function
 
 
