@@ -347,9 +347,8 @@ Public Class Digest
             Return Me._Base(id)
         End Get
         Set(ByVal value As Object)
-            ' value is typed Object, so Base is resolved late, at run time. The value given
-            ' must expose a Base member or the assignment fails when it runs.
-            Me._Base(id) = value.Base
+            ' value is typed Object and is stored as given, the same way Add stores it.
+            Me._Base(id) = value
         End Set
     End Property
 
@@ -398,7 +397,7 @@ Public Class Digest
     Public Sub Add(ByVal id As String, ByVal value As Object, Optional ByVal beforeKey As Object = Nothing, Optional ByVal afterKey As Object = Nothing)
         ' Nothing is rejected before it reaches the base collection.
         If value Is Nothing Then Throw New ArgumentNullException("value")
-        ' Unlike the Item setter, Add stores value itself, not a Base member of it.
+        ' Like the Item setter, Add stores value itself, not a Base member of it.
         Me._Base.Add(id, value, beforeKey, afterKey)
     End Sub
 
