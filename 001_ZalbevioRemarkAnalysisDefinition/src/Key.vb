@@ -236,6 +236,7 @@ Public Class Key
 	Public Function OpenFile(file As String) As Boolean
 		' The handler is attached before the open, so it is already in place if the base
 		' raises LoadLegacyKey during the load.
+		RemoveHandler _Base.LoadLegacyKey, AddressOf Legacy.LoadLegacyKey
 		AddHandler _Base.LoadLegacyKey, AddressOf Legacy.LoadLegacyKey
 		Return _Base.OpenFile(file)
 	End Function
