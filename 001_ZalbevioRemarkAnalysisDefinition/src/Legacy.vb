@@ -199,7 +199,7 @@ Friend Module Legacy
                     question.MissingText = .MissingText
                     question.MissingValue = .MissingValue
                     question.MultiplesPermitted = .MultiplesPermitted
-                    question.MultipleText = .MissingText
+                    question.MultipleText = .MultipleText
                     question.MultipleValue = .MultipleValue
                     question.Name = .QuestionName
                     question.NAValue = .NAValue

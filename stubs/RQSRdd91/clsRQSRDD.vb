@@ -16,7 +16,7 @@
 '   [QUESTION]           one section per question, in order: QuestionName, QuestionText, Topic,
 '                        Benchmark, BlankText, BlankValue, CorrectAnd, DataType, Difficulty,
 '                        ExtraCredit, IDField, IncludeGrade, IncludeTally, Keywords, Miscellaneous,
-'                        MissingText, MissingValue, MultiplesPermitted, MultipleValue, NAValue,
+'                        MissingText, MissingValue, MultiplesPermitted, MultipleText, MultipleValue, NAValue,
 '                        Notes, PartialCredit, CorrectPoints, IncorrectPoints, NoResponsePoints,
 '                        SubjectivePoints, MinValue, Reference, SubjectiveField;
 '                        AnswerValues and AnswerCodes (lists); CorrectAnswers and
@@ -253,6 +253,7 @@ Namespace RQSRdd91
         Public Property MissingText As String = ""
         Public Property MissingValue As Double
         Public Property MultiplesPermitted As Integer
+        Public Property MultipleText As String = ""
         Public Property MultipleValue As Double
         Public Property NAValue As Integer
         Public Property Notes As String = ""
