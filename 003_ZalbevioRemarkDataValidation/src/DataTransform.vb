@@ -271,6 +271,9 @@ Public Class DataTransform
             Case ">="
                 result = iData >= iValue
 
+            Case "<"
+                result = iData < iValue
+
             Case "<="
                 result = iData <= iValue
 
@@ -298,7 +301,7 @@ Public Class DataTransform
     ''' Strips the surrounding brackets, e.g. "[A&amp;B]" becomes "A&amp;B".
     ''' </summary>
     Private Shared Function TrimKeyword(keyword As String) As String
-        If keyword.StartsWith("[") OrElse keyword.EndsWith("]") Then
+        If keyword.StartsWith("[") AndAlso keyword.EndsWith("]") Then
             Return keyword.Substring(1, keyword.Length - 2)
         End If
         Return keyword
@@ -379,12 +382,13 @@ Public Class DataTransform
         Public ReadOnly Property TemplateRefs As TemplateReferences
 
         ''' <summary>
-        ''' The index must be below both counts, so data and flags are always read from the same
-        ''' position.
+        ''' The index must be non-negative and below both counts, so data and flags are always read
+        ''' from the same position.
         ''' </summary>
         Private ReadOnly Property IsCompareIndexValid As Boolean
             Get
-                Return Me.CompareIndex < Me.AllData.Count AndAlso
+                Return Me.CompareIndex >= 0 AndAlso
+                       Me.CompareIndex < Me.AllData.Count AndAlso
                        Me.CompareIndex < Me.AllFlags.Count
             End Get
         End Property
@@ -548,9 +552,9 @@ Public Class DataTransform
         If q Is Nothing Then Return New KeywordMatchResults
 
         Dim index As Integer = q.ReturnTemplateBasedIndex
-        ' An answer index beyond the captured data gives no match, so the keyword falls through to
+        ' An answer index outside the captured data gives no match, so the keyword falls through to
         ' the date and time tests.
-        If index >= data.Count Then Return New KeywordMatchResults
+        If index < 0 OrElse index >= data.Count Then Return New KeywordMatchResults
 
         Return New KeywordMatchResults(value.Replace(keyword, data(index)))
     End Function
