@@ -52,6 +52,9 @@ Friend Module Persistence
     Friend Function LoadProfile(filename As String, templateReferences As TemplateReferences, ByRef compatibility As Validator.ProfileCompatibility) As Profile
 
         Dim loadedProfile As Profile = Profile.FromJson(File.ReadAllText(filename))
+        If loadedProfile Is Nothing Then
+            Return Nothing
+        End If
         loadedProfile.Migrate()
         loadedProfile.Name = filename
 
@@ -316,7 +319,7 @@ Friend Module Persistence
             ' LoadProfile flags it for review.
             Dim index = ReferenceMap(questionReference.Id).Index
 
-            If index < templateRefs.Questions.Count Then
+            If index >= 0 AndAlso index < templateRefs.Questions.Count Then
                 Return templateRefs.Questions.ElementAt(index)
             Else
                 Return Nothing
