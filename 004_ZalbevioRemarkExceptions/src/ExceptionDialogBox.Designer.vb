@@ -23,8 +23,9 @@ Partial Class ExceptionDialogBox
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
         Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(ExceptionDialogBox))
-        Me.tipSupport = New System.Windows.Forms.ToolTip()
-        Me.imlWindows = New System.Windows.Forms.ImageList()
+        Me.components = New System.ComponentModel.Container()
+        Me.tipSupport = New System.Windows.Forms.ToolTip(Me.components)
+        Me.imlWindows = New System.Windows.Forms.ImageList(Me.components)
         Me.tlpWindows = New System.Windows.Forms.TableLayoutPanel()
         Me.lblWindowsIcon = New System.Windows.Forms.Label()
         Me.lblWindowsUser = New System.Windows.Forms.Label()
