@@ -176,7 +176,9 @@ Public Class ExceptionDialogBox
             Dim bmpImage As New Bitmap(Me.Width, Me.Height)
             ' Copies screen pixels at the form's location, so any window overlapping the dialog is
             ' captured as well.
-            Graphics.FromImage(bmpImage).CopyFromScreen(Me.Location, New Point(0, 0), Me.Size)
+            Using g As Graphics = Graphics.FromImage(bmpImage)
+                g.CopyFromScreen(Me.Location, New Point(0, 0), Me.Size)
+            End Using
             My.Computer.Clipboard.Clear()
             ' Must come before the RichTextBox Paste, which reads this image back off the
             ' clipboard.
@@ -229,6 +231,7 @@ Public Class ExceptionDialogBox
                 ' and the report.
                 txt.Copy()
             End Using
+            bmpImage.Dispose()
 
             If MessageBox.Show(String.Format(My.Resources.SupportPrompt, vbNewLine & vbNewLine, vbNewLine & vbNewLine) _
                                , My.Resources.SupportPromptTitle, MessageBoxButtons.YesNo, MessageBoxIcon.Information) = DialogResult.Yes Then
@@ -260,7 +263,11 @@ Public Class ExceptionDialogBox
         Dim iHeightDelta As Integer = lblMessage.Height - _initialMessageHeight + (iTotalPanelHeight - _initialPanelHeights)
 
         'This calculates the size of the form to make the label control dynamically grow or shrink to fit all the message
-        If iHeightDelta > 0 Then Me.Height += iHeightDelta
+        If iHeightDelta > 0 Then
+            Me.Height += iHeightDelta
+            _initialMessageHeight = lblMessage.Height
+            _initialPanelHeights = tlpHeader.Height + tlpBody.Height + tlpFooter.Height + tlpWindows.Height
+        End If
         Me.CenterToScreen()
     End Sub
 
@@ -280,7 +287,7 @@ Public Class ExceptionDialogBox
         Try
             ' Newlines become spaces so the message stays on one query line.
             Diagnostics.Process.Start(New ProcessStartInfo With {
-                                  .FileName = String.Format("http://translate.google.com/#auto/en/{0}{1}{2}", lblTitle.Text, Space(1), lblMessage.Text.Replace(vbCrLf, Space(1))),
+                                  .FileName = "http://translate.google.com/#auto/en/" & Uri.EscapeDataString(lblTitle.Text & Space(1) & lblMessage.Text.Replace(vbCrLf, Space(1))),
                                   .WindowStyle = ProcessWindowStyle.Normal
                               })
         Catch ex As Exception
