@@ -135,7 +135,6 @@ Public Class OfficeField
 	' Returns if the Field has been Freed
 	Public ReadOnly Property WasFreed As Boolean
 		Get
-			Me.CheckInitialization()
 			Return (Me._Base Is Nothing)
 		End Get
 	End Property
