@@ -500,13 +500,13 @@ End Class
 
     Public Sub Insert(ByVal index As Integer, ByVal page As OfficePage)
         index -= 1      '1 Based Input
-        Add(page, KeyFromIndex(index))
+        Add(page, _Base.KeyFromIndex(index))
     End Sub
 
     Public Sub Add(ByVal page As OfficePage, Optional ByVal beforeKey As Object = Nothing, Optional ByVal afterKey As Object = Nothing)
         'see also OfficeFields.Add if you change this one!
-        If beforeKey IsNot Nothing AndAlso IsNumeric(beforeKey) Then beforeKey = beforeKey + 1      '1 based input
-        If afterKey IsNot Nothing AndAlso IsNumeric(afterKey) Then afterKey = afterKey + 1          '1 based input
+        If beforeKey IsNot Nothing AndAlso IsNumeric(beforeKey) Then beforeKey = beforeKey - 1      '1 based input
+        If afterKey IsNot Nothing AndAlso IsNumeric(afterKey) Then afterKey = afterKey - 1          '1 based input
         ' A blank or already-used key is replaced with a new GUID so the collection never holds a
         ' duplicate key. If the page already belongs to a collection, the Key setter throws
         ' instead.
