@@ -31,9 +31,9 @@ Public Class MELTEDORRepositionControls
                            Dim sItemText As String
                            Dim iItemTextWidth As Integer
 
-                           ' An empty combo throws here, and the catch ends the whole loop, so
-                           ' later controls in the list keep their width.
-                           iMaxItemTextWidth = CInt(e.Graphics.MeasureString(CType(oCombo.Items(0).Text, String), oControl.Font).Width)
+                           ' Start from zero so an empty combo measures no items and the loop
+                           ' goes on to the later controls in the list.
+                           iMaxItemTextWidth = 0
                            ' The bound is inclusive, so up to iMaxComboItems + 1 items are
                            ' measured.
                            For I As Integer = 0 To Math.Min(oCombo.Items.Count - 1, iMaxComboItems)
