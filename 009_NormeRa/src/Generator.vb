@@ -361,6 +361,16 @@ Public Class Generator
                 oCodeBook.BuildFromString(sr.ReadToEnd())
             End Using
 
+            ' The codebook numbers source columns without the image columns, which the save
+            ' skips, so they are mapped back onto the host columns here.
+            Dim lstHostColumns As New List(Of Integer)
+            For iCol As Integer = 1 To oIO.Columns.Count - 1
+                If Not oIO.Columns(iCol).IsImage Then lstHostColumns.Add(iCol)
+            Next
+            For Each oEntry In oCodeBook.Entries
+                If oEntry.RooSourceColumn <= lstHostColumns.Count Then oEntry.RooSourceColumn = lstHostColumns(oEntry.RooSourceColumn - 1)
+            Next
+
             ' A blank template takes its columns from the codebook. A codebook that doesn't
             ' match the current template stops the load before any grid cell is written.
             If oIO.Columns.IncludeCount = 0 Then
@@ -515,12 +525,16 @@ Public Class Generator
 
                                 lstStringValues.Clear()
                                 sCellValue = oGrid.Text
-                                ' A leading "(" marks a multi value, and the first and last
-                                ' characters are dropped, so "(a,b)" becomes "a,b".
-                                If sCellValue.Length > 0 AndAlso sCellValue(0) = "("c Then
-                                    sCellValue = sCellValue.Substring(1, sCellValue.Length - 2)
+                                ' In a multi column, a leading "(" marks a multi value, and the
+                                ' first and last characters are dropped, so "(a,b)" becomes "a,b".
+                                If oIo.Columns(Entry.RooSourceColumn).MultsAllowed > 0 Then
+                                    If sCellValue.Length > 1 AndAlso sCellValue(0) = "("c Then
+                                        sCellValue = sCellValue.Substring(1, sCellValue.Length - 2)
+                                    End If
+                                    lstStringValues.AddRange(sCellValue.Split(","c))
+                                Else
+                                    lstStringValues.Add(sCellValue)
                                 End If
-                                lstStringValues.AddRange(sCellValue.Split(","c))
                             End If
 
                             If lstStringValues.Count > 0 Then 'we want to finish off a multi that doesnt have its full amount of responses
@@ -625,13 +639,13 @@ Public Class Generator
                         If oIOColumn.MultsAllowed > 0 Then
                             ' A multi's width is the longest answer rather than the longest
                             ' cell, because each slot holds one answer. With no answers the
-                            ' width is 0.
+                            ' width found from the cells is kept.
                             iCurLength = 0
                             For Each sAnswer As String In oIOColumn.AnswerList.StrArray
                                 If iCurLength < sAnswer.Length Then iCurLength = sAnswer.Length
                             Next
 
-                            Entry.Length = iCurLength
+                            If iCurLength > 0 Then Entry.Length = iCurLength
                             ' On load, slots are regrouped by equal, non-empty question text,
                             ' so an empty question is replaced by the name to keep the slots
                             ' together.
