@@ -126,7 +126,7 @@ Public Class Progress
     End Sub
 
     Private Sub ShowProgress()
-        If progressIndicator IsNot Nothing AndAlso Not progressIndicator.IsRunning Then
+        If progressIndicator IsNot Nothing Then
             progressIndicator.Start()
         End If
     End Sub
