@@ -51,6 +51,7 @@ Public Class ProgressDots
         canvas = New Bitmap(canvasWidth, canvasHeight)
         canvasGraphics = Graphics.FromImage(canvas)
         container.Image = canvas
+        AddHandler container.Disposed, AddressOf ReleaseCanvas
         Me.NumberOfDots = dotCount
         Me.DotFillColor = dotColor
         Me.DotOutlineColor = dotBorderColor
@@ -58,7 +59,8 @@ Public Class ProgressDots
 
     Public Sub Start()
         ' The array is rebuilt for the current NumberOfDots, but the static index in
-        ' AnimateProgress keeps its value.
+        ' AnimateProgress keeps its value. A pending stop is cancelled.
+        isStopping = False
         ReDim dotLocations(0 To NumberOfDots - 1)
         ResetProgressDots()
         progressTimer.Start()
@@ -66,7 +68,7 @@ Public Class ProgressDots
 
     Public Sub [Stop]()
         ' The timer is not halted here; it stops when the current pass ends (stage reaches 3), and
-        ' only there is the flag cleared.
+        ' only there, or by Start, is the flag cleared.
         isStopping = True
     End Sub
 
@@ -125,6 +127,12 @@ Public Class ProgressDots
 
     Private Sub progressTimer_Tick(sender As Object, e As EventArgs) Handles progressTimer.Tick
         AnimateProgress()
+    End Sub
+
+    Private Sub ReleaseCanvas(sender As Object, e As EventArgs)
+        progressTimer.Dispose()
+        canvasGraphics.Dispose()
+        canvas.Dispose()
     End Sub
 
 End Class
