@@ -332,10 +332,11 @@ Public Class SoftwareUpdates
             fResponse.ReleaseNotes = updateItem.ReleaseNotes
             fResponse.BannerItems = updateItem.Banners
             ' ShowDialog blocks until the form closes, and Windows Forms does not dispose a
-            ' form shown modally when it closes, so fResponse_Disposed may not run. That is
-            ' why isBusy is cleared here.
+            ' form shown modally when it closes, so it is disposed here to run
+            ' fResponse_Disposed. isBusy is also cleared here.
             If _IsModal Then
                 fResponse.ShowDialog(sourceRequester.hWnd)
+                fResponse.Dispose()
                 isBusy = False 'This is set when nonmodal instead of after
             Else
                 ' A form shown with Show is disposed when it closes. fResponse_Disposed then
