@@ -56,7 +56,7 @@ Friend Module Utilities
                 Using disabledButtonTextBrush As New SolidBrush(Themes.GetDisabledButtonTextColor(Themes.Theme))
                     ' Ampersands are removed because DrawString would otherwise show the mnemonic
                     ' marker literally.
-                    e.Graphics.DrawString(strButtonText.Replace("&", String.Empty), button.Font, disabledButtonTextBrush, e.ClipRectangle, objStringFormat)
+                    e.Graphics.DrawString(strButtonText.Replace("&", String.Empty), button.Font, disabledButtonTextBrush, button.ClientRectangle, objStringFormat)
                 End Using
             End If
 
@@ -303,7 +303,7 @@ Friend Module Utilities
                             ' the label.
                             Dim coordX As Integer = CInt(systemNameLabel.Right - stringMeasurement.Width - 4)
                             Dim coordY As Integer = systemNameLabel.Top + systemNameLabel.Height + 1
-                            screenShotGraphics.DrawString(Cloud.sourceRequester.FingerPrint.ToUpper(), stringFont, New SolidBrush(Color.DarkGray), New Point(coordX, coordY))
+                            screenShotGraphics.DrawString(Cloud.sourceRequester.FingerPrint.ToUpper(), stringFont, Brushes.DarkGray, New Point(coordX, coordY))
                         End Using
                     End If
 
