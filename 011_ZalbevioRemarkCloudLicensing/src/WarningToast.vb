@@ -179,10 +179,9 @@ Public Class WarningToast
 
         Dim oHandle As IntPtr = e.Argument
 
-        ' AnimateWindow blocks for FadeOutTime. The handle is passed in from the UI thread so the
-        ' form itself is not touched from this thread. Cancellation is only checked after the
-        ' slide-out finishes.
-        AnimateWindow(oHandle, FadeOutTime, AnimationDirection.Down Or AnimationMethod.Slide Or AnimationMethod.Blend Or AW_HIDE)
+        ' AnimateWindow blocks for FadeOutTime. The call runs on the UI thread, which owns the
+        ' window. Cancellation is only checked after the slide-out finishes.
+        Me.Invoke(New Action(Sub() AnimateWindow(oHandle, FadeOutTime, AnimationDirection.Down Or AnimationMethod.Slide Or AnimationMethod.Blend Or AW_HIDE)))
         If oAnimationWorker.CancellationPending() Then
             bIsAbortExit = True
         End If
