@@ -286,6 +286,10 @@ Imports Syncfusion.XlsIO
                                                     ' once. The frame count is refreshed only when a new
                                                     ' file is loaded.
                                                     If oImage Is Nothing OrElse Not String.Equals(oImage.Tag.ToString, sCell) Then
+                                                        If oImage IsNot Nothing Then
+                                                            oImage.Dispose()
+                                                            oImage = Nothing
+                                                        End If
                                                         oImage = New System.Drawing.Bitmap(sCell)
                                                         oImage.Tag = sCell
                                                         iFrameCount = oImage.GetFrameCount(System.Drawing.Imaging.FrameDimension.Page)
@@ -355,7 +359,7 @@ Imports Syncfusion.XlsIO
             Catch ex As Exception
             End Try
             Try
-                ' The cached bitmap is disposed once, at the end.
+                ' The last cached bitmap is disposed at the end.
                 If oImage IsNot Nothing Then oImage.Dispose()
             Catch ex As Exception
             End Try
@@ -585,7 +589,7 @@ Imports Syncfusion.XlsIO
                         End If
                     Next
 
-                    If iSheetIndex >= 0 Then
+                    If iSheetIndex >= 0 AndAlso iSheetIndex < oWorkbook.TabSheets.Count Then
                         oWorkbook.ActiveSheetIndex = iSheetIndex
 
                         Dim oWorksheet As IWorksheet = oWorkbook.ActiveSheet
@@ -638,6 +642,8 @@ Imports Syncfusion.XlsIO
                                 End If
                             Next
                         End If
+                    Else
+                        HandleError(oError, New StackTrace(New StackFrame(True)).GetFrame(0).GetFileLineNumber(), String.Format(My.Resources.ExceptionSheetNotFound, sSheetName), Assembly.GetExecutingAssembly.GetName().Name + "." + MethodBase.GetCurrentMethod().Name, 9000)
                     End If
                 End Using
             Else
@@ -665,7 +671,7 @@ Imports Syncfusion.XlsIO
                         End If
                     Next
 
-                    If iSheetIndex >= 0 Then
+                    If iSheetIndex >= 0 AndAlso iSheetIndex < oWorkbook.TabSheets.Count Then
                         oWorkbook.ActiveSheetIndex = iSheetIndex
 
                         Dim oWorksheet As IWorksheet = oWorkbook.ActiveSheet
@@ -688,6 +694,8 @@ Imports Syncfusion.XlsIO
 
                             oColumns = aColumns.ToArray
                         End If
+                    Else
+                        HandleError(oError, New StackTrace(New StackFrame(True)).GetFrame(0).GetFileLineNumber(), String.Format(My.Resources.ExceptionSheetNotFound, sSheetName), Assembly.GetExecutingAssembly.GetName().Name + "." + MethodBase.GetCurrentMethod().Name, 9000)
                     End If
                 End Using
             Else
