@@ -110,7 +110,7 @@ Public Class Text
                     ElseIf lsMissingFields.Count > 0 AndAlso oIO.Resize = 1 Then
                         Dim res As MsgBoxResult = MsgBox(String.Format(My.Resources.Resources.ExceptionMissingFields, vbCrLf & vbCrLf, Join(lsMissingFields.ToArray, ", "), vbCrLf & vbCrLf), MsgBoxStyle.Question Or MsgBoxStyle.OkCancel, My.Resources.Resources.ExceptionMissingFieldsTitle)
                         If res = MsgBoxResult.Cancel Then Return False
-                        bSaveHeaders = False ' remove field headers on append action if user accepts to save missing fields
+                        bFilelocked = True
                     Else
                         ' Any other case keeps the existing column layout, so the excluded-column
                         ' removal below is skipped.
