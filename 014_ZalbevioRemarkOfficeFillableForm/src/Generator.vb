@@ -32,7 +32,12 @@ Public Class Generator
     End Sub
 
     Private Sub cmdGenerate_Click(sender As Object, e As EventArgs) Handles cmdGenerate.Click
-        Me.GenerateFillableAnswerSheets(txtTemplateDirectory.Text)
+        Try
+            Me.GenerateFillableAnswerSheets(txtTemplateDirectory.Text)
+        Catch ex As Exception
+            MessageBox.Show(ex.Message, "Generation Error", MessageBoxButtons.OK, MessageBoxIcon.Warning Or MessageBoxIcon.Error)
+            EnableButtons()
+        End Try
     End Sub
 
     Private Sub CleanupExistingFiles(directory As DirectoryInfo)
@@ -204,12 +209,16 @@ Public Class Generator
             Path.GetDirectoryName(templateFileName),
             Path.GetFileNameWithoutExtension(templateFileName) & ExceptionLogSuffix)
 
-        ' Logs the exception to the appropriate text file in the template directory.
-        Using fs As New FileStream(exceptionLogPath, FileMode.Create, FileAccess.ReadWrite, FileShare.None)
-            Using wr As StreamWriter = New StreamWriter(fs)
-                wr.Write(ex.ToString)
+        ' Logs the exception to the appropriate text file in the template directory. A log that
+        ' cannot be written is skipped, so generation goes on with the next template.
+        Try
+            Using fs As New FileStream(exceptionLogPath, FileMode.Create, FileAccess.ReadWrite, FileShare.None)
+                Using wr As StreamWriter = New StreamWriter(fs)
+                    wr.Write(ex.ToString)
+                End Using
             End Using
-        End Using
+        Catch
+        End Try
     End Sub
 
     Private Sub EnableButtons()
