@@ -381,8 +381,8 @@ Public Class AbbyyOptions
 
     Public Property OneLine As Boolean
         Get
-            ' Reads .Value with no fallback, unlike ConstraintType and HandWritingStyle.
-            Return _Base.OneLine.Value
+            ' An unset value reads back as False, like ConstraintType and HandWritingStyle.
+            Return _Base.OneLine.GetValueOrDefault()
         End Get
         Set(value As Boolean)
             _Base.OneLine = value
@@ -391,8 +391,7 @@ Public Class AbbyyOptions
 
     Public Property OneWordPerLine As Boolean
         Get
-            ' Same as OneLine: .Value is read with no fallback.
-            Return _Base.OneWordPerLine.Value
+            Return _Base.OneWordPerLine.GetValueOrDefault()
         End Get
         Set(value As Boolean)
             _Base.OneWordPerLine = value
@@ -401,8 +400,7 @@ Public Class AbbyyOptions
 
     Public Property NumPlaceholders As Integer
         Get
-            ' Same as OneLine: .Value is read with no fallback.
-            Return _Base.NumPlaceholders.Value
+            Return _Base.NumPlaceholders.GetValueOrDefault()
         End Get
         Set(value As Integer)
             _Base.NumPlaceholders = value
