@@ -59,6 +59,7 @@ Public Class CustomPrompt
             Return chkRemember.Visible
         End Get
         Set(value As Boolean)
+            _ShowRememberOption = value
             If value Then
                 chkRemember.Show()
             Else
