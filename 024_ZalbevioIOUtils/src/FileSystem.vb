@@ -342,7 +342,7 @@ Public Class FileSystem
                 ' An existing lock returns False at once, with no waiting.
                 If Not File.Exists(sLockName) Then
                     Try
-                        Using fs As StreamWriter = File.CreateText(sLockName)
+                        Using fs As FileStream = New FileStream(sLockName, FileMode.CreateNew)
                             ' Lock created
                         End Using
                         bLockApplied = True
@@ -444,7 +444,7 @@ Public Class FileSystem
                     Try
                         ' Creating the empty file is the lock. The stream is closed at once, so no
                         ' handle stays open on the lock file.
-                        Using fs As StreamWriter = File.CreateText(sLockName)
+                        Using fs As FileStream = New FileStream(sLockName, FileMode.CreateNew)
                             ' Lock created
                         End Using
                         ' Locked
@@ -457,9 +457,9 @@ Public Class FileSystem
                         Thread.Sleep(100)
                     End If
                 Loop Until (bLockApplied = True) Or (iFails >= maxRetries)
-                ' The result is read back from disk, so it is True whenever a lock file exists at
-                ' the end.
-                bLockApplied = File.Exists(sLockName)
+                ' The result is read back from disk, so it is True only when this call created a
+                ' lock file that still exists at the end.
+                bLockApplied = bLockApplied AndAlso File.Exists(sLockName)
             End If
         Catch ex As Exception
             Throw
