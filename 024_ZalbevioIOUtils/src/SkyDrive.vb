@@ -26,7 +26,7 @@ Public Class SkyDrive
         Try
             ' SkyDrive user folder which directory path is indicated in
             ' the registry HKEY_CURRENT_USER\Software\Microsoft\SkyDrive\UserFolder
-            Dim sFolder As String = My.Computer.Registry.GetValue(SkyDriveRegistryPath, SkyDriveRegistryKey, String.Empty).ToString()
+            Dim sFolder As String = Convert.ToString(My.Computer.Registry.GetValue(SkyDriveRegistryPath, SkyDriveRegistryKey, String.Empty))
             ' A path that does not exist on disk is returned as an empty string.
             If Not Directory.Exists(sFolder) Then
                 sFolder = String.Empty
