@@ -439,7 +439,7 @@ Friend Module Omrapi
  ''' gives 0UI, and the same conversion works for every member except SR_ERROR_TERM.
  ''' </summary>
  Friend Declare Function OMR_GetLastError Lib "OMRAPI.dll" () As UInteger
- Friend Declare Function OMR_FormatMessage Lib "OMRAPI.dll" (ByVal status As UInteger, ByVal iLanguage As Integer) As Byte
+ Friend Declare Function OMR_FormatMessage Lib "OMRAPI.dll" (ByVal status As UInteger, ByVal iLanguage As Integer) As IntPtr
  Friend Declare Function OMR_GetST Lib "OMRAPI.dll" (ByVal iPage As Integer) As Byte
  Friend Declare Function OMR_SetNumberOfColumnsToRead Lib "OMRAPI.dll" (ByVal iColumns As Integer) As Integer
  Friend Declare Function OMR_GetNumberOfColumnsToRead Lib "OMRAPI.dll" () As Integer
