@@ -50,7 +50,11 @@ Public Class Reader
 
         WriteTraceLog(New System.Diagnostics.StackTrace(True), ex.ToString())
 
-        System.Diagnostics.EventLog.WriteEntry(My.Application.Info.AssemblyName, ex.ToString(), EventLogEntryType.Error)
+        Try
+            System.Diagnostics.EventLog.WriteEntry(My.Application.Info.AssemblyName, ex.ToString(), EventLogEntryType.Error)
+        Catch
+            ' The trace entry above already records the error.
+        End Try
 
         ' With logOnly the error is only recorded; otherwise the caller receives the built
         ' exception.
