@@ -405,8 +405,9 @@ Public Partial Class RichTextEditor
         End Get
         Set(ByVal value As Boolean)
             rtbMain.ReadOnly = value
-            ' The toolbar is usable only when the text is editable and the box is enabled.
-            EnableToolbar(Not value AndAlso rtbMain.Enabled)
+            ' The toolbar is usable only when the text is editable, the box is enabled and the
+            ' rich text toolbar is switched on.
+            EnableToolbar(Not value AndAlso rtbMain.Enabled AndAlso bEnableRichTextToolbar)
             Try
                 If (value) Then
                     ' lblTitle.Tag holds the title image stashed by the constructor, and it is
@@ -538,7 +539,7 @@ Public Partial Class RichTextEditor
                 cboFontColor.SelectedColor = rtbMain.SelectionColor
                 cboBackColor.SelectedColor = rtbMain.SelectionBackColor
 
-                cmdTextLeft.Checked = CBool((oAlignment And HorizontalAlignment.Left) = 0)
+                cmdTextLeft.Checked = (oAlignment = HorizontalAlignment.Left)
                 cmdTextCenter.Checked = CBool((oAlignment And HorizontalAlignment.Center) = HorizontalAlignment.Center)
                 cmdTextRight.Checked = CBool((oAlignment And HorizontalAlignment.Right) = HorizontalAlignment.Right)
                 cmdBullets.Checked = rtbMain.SelectionBullet
@@ -671,7 +672,7 @@ Public Partial Class RichTextEditor
                                 ' toggled by its Click handler.
                                 oTempRTB.SelectionFont = New Font(oTempRTB.SelectionFont, oNewStyle)
                             Else
-                                oTempRTB.SelectionFont = New Font(oTempRTB.SelectionFont, oTempRTB.SelectionFont.Style Or oStyle)
+                                If oTempRTB.SelectionFont IsNot Nothing Then oTempRTB.SelectionFont = New Font(oTempRTB.SelectionFont, oTempRTB.SelectionFont.Style Or oStyle)
                             End If
                         ElseIf iEnd < iStart Then
                             ' No word was found, so the one character after the caret is styled.
@@ -914,6 +915,7 @@ Public Partial Class RichTextEditor
                     SelectActiveWord(oTempRTB)
                 End If
                 rtbMain.Rtf = oTempRTB.Rtf
+                oTempRTB.Dispose()
             End If
             ' Runs whether or not a colour was chosen, because previews leave rtbMain with only
             ' SelectionStart restored.
@@ -1230,6 +1232,7 @@ Public Partial Class RichTextEditor
             End If
         End If
 
+        oFontFamily.Dispose()
         Return oReturnStyle
     End Function
 
