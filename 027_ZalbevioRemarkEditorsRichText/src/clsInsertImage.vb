@@ -27,6 +27,8 @@ Public Class clsInsertImage
         buffer() As Byte, ByVal mappingMode As Integer, ByVal flags As _
         EMFToWMFBitsFlags) As UInteger
 
+    Private Declare Function DeleteEnhMetaFile Lib "gdi32.dll" (ByVal hemf As IntPtr) As Boolean
+
     Public Property MaxImageFileSize() As Long
         Get
             Return lImageSizeLimit
@@ -57,8 +59,9 @@ Public Class clsInsertImage
                         oRichTextBox = oRTB
                         ' The extension match ignores case, so ".ICO" also goes through Icon.
                         If String.Compare(IO.Path.GetExtension(sFileName), ".ico", True) = 0 Then
-                            Dim oIcon As System.Drawing.Icon = New Drawing.Icon(sFileName)
-                            oImage = System.Drawing.Bitmap.FromHicon(oIcon.Handle)
+                            Using oIcon As System.Drawing.Icon = New Drawing.Icon(sFileName)
+                                oImage = System.Drawing.Bitmap.FromHicon(oIcon.Handle)
+                            End Using
                         Else
                             oImage = System.Drawing.Image.FromFile(sFileName)
                         End If
@@ -75,8 +78,11 @@ Public Class clsInsertImage
                                 Dim sClipboard As String = System.Windows.Forms.Clipboard.GetText
                                 System.Windows.Forms.Clipboard.SetImage(oImage)
                                 oRichTextBox.Paste()
-                                System.Windows.Forms.Clipboard.SetText(sClipboard)
+                                If Not String.IsNullOrEmpty(sClipboard) Then
+                                    System.Windows.Forms.Clipboard.SetText(sClipboard)
+                                End If
                             End Try
+                            oImage.Dispose()
                         End If
                     Else
                         System.Windows.Forms.MessageBox.Show("The specified image is too large and cannot be inserted. The size limit is " & lImageSizeLimit.ToString & " bytes.", My.Application.Info.Title, System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Exclamation)
@@ -95,6 +101,11 @@ Public Class clsInsertImage
         If oFont IsNot Nothing Then
             Dim sbFontTable As New System.Text.StringBuilder
             Dim hdFonts As New System.Collections.Specialized.HybridDictionary
+            hdFonts.Add("Arial", "fswiss")
+            hdFonts.Add("Microsoft Sans Serif", "fswiss")
+            hdFonts.Add("Times New Roman", "froman")
+            hdFonts.Add("Courier New", "fmodern")
+            hdFonts.Add("UNKNOWN", "fnil")
             sbFontTable.Append("{\fonttbl{\f0\")
             If hdFonts.Contains(oFont.FontFamily.Name) Then
                 sbFontTable.Append(hdFonts(oFont.FontFamily.Name))
@@ -163,6 +174,7 @@ Public Class clsInsertImage
                 Dim iBufferSize As UInteger = GdipEmfToWmfBits(iHDC, 0, Nothing, 8, EMFToWMFBitsFlags.Default)
                 Dim bBuffer(CInt(iBufferSize - 1)) As Byte
                 GdipEmfToWmfBits(iHDC, iBufferSize, bBuffer, 8, EMFToWMFBitsFlags.Default)
+                DeleteEnhMetaFile(iHDC)
                 ' Each byte becomes two hex digits, so the text is twice the size of the metafile
                 ' data.
                 For i As Integer = 0 To bBuffer.Length - 1
