@@ -50,6 +50,7 @@ Public Class Generator
     ''' </summary>
     Friend Function Save(ByRef oIO As Object, ByVal oGrid As Object, ByVal oCheckedTemplate As Template) As Boolean
         Dim bSaved As Boolean = False
+        _AssumptionMessages.Clear()
         Try
             Using oTemplate As Template = If(oCheckedTemplate, New Template("YOUR_LICENSE_ID", "YOUR_LICENSE_KEY"))
                 Dim sTemplateName As String = oIO.TemplateName
@@ -97,13 +98,14 @@ Public Class Generator
                     ' Rows go to a temp file first. The real target is overwritten only after the
                     ' warnings are accepted.
                     Dim sOutputFile As String = Microsoft.VisualBasic.FileIO.FileSystem.GetTempFileName()
+                    Try
                     Using sw As New StreamWriter(sOutputFile)
                         For iRow As Integer = oIO.FirstRow To oIO.LastRow
                             Dim oText As Object = Nothing
                             ' The ID column is always positive here, because the index search
                             ' returns True only in that case.
                             oGrid.GetText(iRooStudentIDIndex, iRow, oText)
-                            oLine.Append(oText.ToString() & ",")
+                            oLine.Append(oText.ToString().Replace(",", "-") & ",")
 
                             ' This flag is sticky. Once any row has a blank ID it stays True, so
                             ' one blank ID anywhere raises the warning.
@@ -168,8 +170,10 @@ Public Class Generator
                             IO.File.Copy(sOutputFile, oIO.FileName, True)
                             bSaved = True
                         End If
-                        IO.File.Delete(sOutputFile)
                     End If
+                    Finally
+                        IO.File.Delete(sOutputFile)
+                    End Try
                 Else
                     Throw New Exception(My.Resources.Resources.TemplateLoadFailed)
                 End If
