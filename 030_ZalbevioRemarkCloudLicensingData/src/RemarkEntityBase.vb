@@ -243,7 +243,11 @@ Public MustInherit Class RemarkEntityBase
         Dim i As Integer
         Dim v As Byte() = New Byte(CInt(source.Length)) {}
 
-        i = source.Read(v, 0, CInt(source.Length))
+        Do While i < CInt(source.Length)
+            Dim n As Integer = source.Read(v, i, CInt(source.Length) - i)
+            If n = 0 Then Exit Do
+            i += n
+        Loop
 
         Return FromByteArrayToObject(Of T)(v)
     End Function
