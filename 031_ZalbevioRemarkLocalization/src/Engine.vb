@@ -120,15 +120,12 @@ Public Class Engine
     Try
       Select Case countType
         Case StringType.All
-          If (baseStrings Is Nothing OrElse refresh = True) Then
-            LoadBaseStrings(productIds, refresh)
-          End If
-          ' productIds only matter when the cache is empty or refresh is set; otherwise this
-          ' counts whatever set is cached.
+          LoadBaseStrings(productIds, refresh)
+          ' LoadBaseStrings decides whether the cached set can serve productIds.
           Return (baseStrings.Count)
         Case Else
           Dim matchTranslated As Boolean = (countType = StringType.Translated)
-          If (refresh = True OrElse IsInitialized(localeId) = False) Then
+          If (refresh = True OrElse IsInitialized(localeId) = False OrElse baseStrings Is Nothing) Then
             ' Passing False leaves untranslated entries empty, so isLocalized reports real
             ' translations. With base-string filler every entry is non-empty and counts as
             ' translated. A locale already loaded with filler is reused as is unless refresh is
@@ -264,7 +261,7 @@ Public Class Engine
   Public Function GetUntranslatedStrings(productIds() As Integer, localeId As Integer, Optional refresh As Boolean = False) As List(Of String)
     Try
       Dim untranslatedStrings As New List(Of String)
-      If (refresh = True OrElse IsInitialized(localeId) = False) Then
+      If (refresh = True OrElse IsInitialized(localeId) = False OrElse baseStrings Is Nothing) Then
         ' False keeps untranslated entries empty so they are found. A locale already loaded with
         ' base-string filler reports nothing untranslated unless refresh is set.
         Initialize(localeId, productIds, refresh, False)
@@ -293,8 +290,8 @@ Public Class Engine
   Public Function GetTranslatedStrings(productIds() As Integer, localeId As Integer, Optional refresh As Boolean = False) As List(Of String)
     Try
       Dim translatedStrings As New List(Of String)
-      If (refresh = True OrElse IsInitialized(localeId) = False) Then
-        Initialize(localeId, productIds, refresh)
+      If (refresh = True OrElse IsInitialized(localeId) = False OrElse baseStrings Is Nothing) Then
+        Initialize(localeId, productIds, refresh, False)
       End If
       For Each kvp As KeyValuePair(Of String, Integer) In Me.baseStrings
         Dim isLocalized As Boolean = False
@@ -799,11 +796,10 @@ Public Class Engine
     If (productIds Is Nothing OrElse (productIds.Length = 1 AndAlso productIds.First() = 0)) Then
       ReDim productIds(-1)
     End If
-    ' Reload when the cache is empty, refresh is set, or some requested product is not in the
-    ' cached set. An empty product list is always contained, so a request for all products
-    ' reuses a cache filtered to, say, product 1 until refresh is set or the cache is empty. A
-    ' request for {1} after loading {1,4} also reuses the larger set.
-    If (baseStrings Is Nothing OrElse baseStrings.Any() = False OrElse refresh = True OrElse ContainsAll(baseStringsProductIds, productIds) = False) Then
+    ' Reload when the cache is empty, refresh is set, some requested product is not in the
+    ' cached set, or all products are requested while the cache is filtered. A request for {1}
+    ' after loading {1,4} reuses the larger set.
+    If (baseStrings Is Nothing OrElse baseStrings.Any() = False OrElse refresh = True OrElse ContainsAll(baseStringsProductIds, productIds) = False OrElse (productIds.Any() = False AndAlso baseStringsProductIds.Any() = True)) Then
       Dim baseSQL As String = "SELECT id,string FROM base" & If(includeExcluded = False, " WHERE NOT exclude;", ";")
       Dim inSQL As String = "SELECT id,string FROM base INNER JOIN baseproductmap ON base.id = baseproductmap.baseid WHERE" & If(includeExcluded = False, " NOT base.exclude AND", String.Empty) & " ({0});"
       Dim sql As String
