@@ -1160,12 +1160,13 @@ Module Import
                         Dim files As FileInfo() = baseFileInfo.Directory.GetFiles("en*.json")
                         If files.Any Then
                             baseFileInfo = files.First
+                        Else
+                            ' The fallback keeps only the folder and builds "en" plus the rest of the
+                            ' import file name after its culture name. For example, "fr-FR-app.json"
+                            ' again becomes "en-app.json", and the import fails if that file does not
+                            ' exist.
+                            baseFileInfo = New FileInfo(Path.Combine(baseFileInfo.DirectoryName, $"en{importFileInfo.Name.Substring(destinationCultureInfo.Name.Length)}"))
                         End If
-                        ' The fallback keeps only the folder and builds "en" plus the rest of the
-                        ' import file name after its culture name. For example, "fr-FR-app.json"
-                        ' again becomes "en-app.json", and the import fails if that file does not
-                        ' exist.
-                        baseFileInfo = New FileInfo(Path.Combine(baseFileInfo.DirectoryName, $"en{importFileInfo.Name.Substring(destinationCultureInfo.Name.Length)}"))
                         If Not baseFileInfo.Exists Then
                             Throw New InvalidOperationException($"The file containing the base Set Of strings does Not exist: {baseFileInfo.FullName}")
                         End If
@@ -1255,7 +1256,7 @@ Module Import
 
         Try
             Using stream As FileStream = sourceFileInfo.OpenRead()
-                Using streamReader As StreamReader = New StreamReader(stream)
+                Using streamReader As StreamReader = New StreamReader(stream, Text.Encoding.Default)
                     ' The header scan and the code scan share one reader, so the order matters.
                     ' The header scan returns just after the "Attribute VB_Name =" line, and the
                     ' code scan starts from there. If a file has no VB_Name line, the header scan
@@ -1511,6 +1512,7 @@ Module Import
                 Dim searchStart As Integer = searchIndex
                 Dim item As String = GetItemFromString(line, searchIndex, """", """", itemStart, itemEnd)
                 If Not String.IsNullOrWhiteSpace(item) Then
+                    item = item.Replace(vbVerticalTab, """")
                     ' Stop at a comment
                     Dim commentLocation As Integer = GetCommentDirectiveLocation(line, searchStart, itemStart, itemEnd)
                     ' Once a comment apostrophe comes before the next quoted item, the rest of the
