@@ -169,11 +169,11 @@ Module Transform
 
             Using fs As FileStream = sourceFileInfo.OpenRead
 
-                Using sr As New StreamReader(fs)
+                Using sr As New StreamReader(fs, Text.Encoding.Default)
 
                     Using fs2 As FileStream = tempFileInfo.OpenWrite
 
-                        Using sw As New StreamWriter(fs2)
+                        Using sw As New StreamWriter(fs2, Text.Encoding.Default)
 
                             Do Until sr.EndOfStream
 
@@ -533,8 +533,8 @@ Module Transform
                             commentLocation = tempLine.IndexOf("'")
 
                             ' Shifts the scan past the inserted text. For "Hello" with quotes 6
-                            ' apart, the 26-character replacement moves it by 26 - 6 + 1 = 21.
-                            nextItemPosition += (replacement.Length - (closerPos - openerPos)) + 1
+                            ' apart, the 26-character replacement moves it by 26 - 6 - 1 = 19.
+                            nextItemPosition += (replacement.Length - (closerPos - openerPos)) - 1
 
                             changes += 1
 
