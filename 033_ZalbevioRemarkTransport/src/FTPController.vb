@@ -728,7 +728,13 @@ Public Class FTPController
                 Dim byBuffer(BUFFER_SIZE - 1) As Byte
                 Dim iBytesRead As Integer
 
-                Dim stmRequestStream As Stream = ftpRequest.GetRequestStream
+                Dim stmRequestStream As Stream = Nothing
+                Try
+                    stmRequestStream = ftpRequest.GetRequestStream
+                Catch
+                    fsLocalStream.Close()
+                    Throw
+                End Try
 
                 Try
 
@@ -753,6 +759,7 @@ Public Class FTPController
                     If oCfg.ConfigOK AndAlso oCfg.ThrowErrors Then
                         Throw New Exception(IIf(ex.Message.Contains(resUIMessages.UPLOAD_ERRMSG_PREFIX), ex.Message, resUIMessages.UPLOAD_ERRMSG_PREFIX + Space(1) + ex.Message))
                     End If
+                    Throw
 
                 Finally
                     'make sure you close the response stream
@@ -819,6 +826,7 @@ Public Class FTPController
             If oCfg.ConfigOK AndAlso oCfg.ThrowErrors Then
                 Throw New Exception(IIf(exWeb.Message.Contains(resUIMessages.UPLOAD_ERRMSG_PREFIX), exWeb.Message, resUIMessages.UPLOAD_ERRMSG_PREFIX + Space(1) + exWeb.Message))
             End If
+            Throw
 
         Catch ex As Exception
 
@@ -829,6 +837,7 @@ Public Class FTPController
             If oCfg.ConfigOK AndAlso oCfg.ThrowErrors Then
                 Throw New Exception(IIf(ex.Message.Contains(resUIMessages.UPLOAD_ERRMSG_PREFIX), ex.Message, resUIMessages.UPLOAD_ERRMSG_PREFIX + Space(1) + ex.Message))
             End If
+            Throw
 
         End Try
 
@@ -870,7 +879,7 @@ Public Class FTPController
 
             'is the file ready to use
             Dim iIterationCounter As Integer = 0
-            While (iIterationCounter >= 60 AndAlso GetExclusiveFileUse(sHistoryLogFile) = False)
+            While (iIterationCounter < 60 AndAlso File.Exists(sHistoryLogFile) AndAlso GetExclusiveFileUse(sHistoryLogFile) = False)
                 iIterationCounter += 1
                 System.Threading.Thread.Sleep(1000)
             End While
