@@ -627,6 +627,7 @@ Public Class Sender
                     End If
 
                     oMessage.Display()
+                    Return True
             End Select
         Catch ex As Exception
             If DisplayErrors Then
@@ -806,6 +807,7 @@ Public Class Sender
                 RemoveHandler othemp.Click, AddressOf oForm.cmdInsertMergeField
             Next
 
+            oForm.Dispose()
             Return bOK
         Catch ex As Exception
             If DisplayErrors Then

@@ -39,11 +39,9 @@ Module SendCommands
                                      Return Report(NewSender().ShowEmail(a.Skip(If(bZip, 5, 4)).ToArray(), a(0), a(1), a(2), a(3), bZip), "Email to " & a(0))
                                  End Function)
         ' send-client-show <to> <subject> <html body> [zip] <file>...: the message opened in the mail client.
-        ' ShowEmailClient returns no result; the mail client tells where the message went.
         Add("send-client-show", Function(a)
                                     Dim bZip As Boolean = a.Length > 3 AndAlso a(3) = "zip"
-                                    NewSender().ShowEmailClient(a.Skip(If(bZip, 4, 3)).ToArray(), Zalbevio.Transport.Sender.EmailClients.Outlook, a(0), a(1), a(2), bZip)
-                                    Return 0
+                                    Return Report(NewSender().ShowEmailClient(a.Skip(If(bZip, 4, 3)).ToArray(), Zalbevio.Transport.Sender.EmailClients.Outlook, a(0), a(1), a(2), bZip), "Mail client to " & a(0))
                                 End Function)
         ' send-client-send <to> <subject> <body> <file>...: the message sent through the mail client; to is ";"-separated.
         Add("send-client-send", Function(a)
