@@ -171,6 +171,12 @@ Public Class EmailMessage
             .EnableButtons()
             .ShowDialog()
 
+            If Not modUtils.oFont Is Nothing Then
+                .HeaderLabelFont.Dispose()
+                .SelectedTabFont.Dispose()
+            End If
+            .Dispose()
+
         End With
 
     End Sub
