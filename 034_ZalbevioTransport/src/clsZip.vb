@@ -271,7 +271,9 @@ Friend Class clsZip
     End Function
 
     Private Sub oZip_ZipMajorStatus(ByVal ItemName As String, ByVal Percent As Integer, ByRef iCancel As Integer) Handles oZip.ZipMajorStatus
-        RaiseEvent ZipStatusUpdate(ItemName, Percent, CBool(iCancel))
+        Dim bCancel As Boolean = CBool(iCancel)
+        RaiseEvent ZipStatusUpdate(ItemName, Percent, bCancel)
+        iCancel = CInt(bCancel)
     End Sub
 
     Private Sub oUnzip_UnZipMajorStatus(ByVal ItemName As String, ByVal Percent As Integer, ByRef bCancel As Integer) Handles oUnzip.UnZipMajorStatus
@@ -279,7 +281,9 @@ Friend Class clsZip
     End Sub
 
     Private Sub oUnzip_UnZipMinorStatus(ByVal ItemName As String, ByVal Percent As Integer, ByRef iCancel As Integer) Handles oUnzip.UnZipMinorStatus
-        RaiseEvent UnzipStatusUpdate(ItemName, Percent, CBool(iCancel))
+        Dim bCancel As Boolean = CBool(iCancel)
+        RaiseEvent UnzipStatusUpdate(ItemName, Percent, bCancel)
+        iCancel = CInt(bCancel)
     End Sub
 #End Region
 
