@@ -511,6 +511,7 @@ Partial Public Class frmEmailTemplates
                 Dim sFileName As String = CType(oComboItem.Tag, String)
 
                 If (File.Exists(sFileName)) Then
+                    iFileDeleteCounter = 0
 Retry:
                     Try
                         File.Delete(sFileName)
@@ -592,7 +593,7 @@ Retry:
 
             rteBody.Enabled = (bSelectionAvailable OrElse eMode = DialogModes.Create)
 
-            cmdInsert.Enabled = bSelectionAvailable OrElse eMode = DialogModes.Create AndAlso rteBody.RichTextBox.SelectionLength = 0
+            cmdInsert.Enabled = (bSelectionAvailable OrElse eMode = DialogModes.Create) AndAlso rteBody.RichTextBox.SelectionLength = 0
 
             cmdDelete.Enabled = bSelectionAvailable AndAlso eMode = DialogModes.View
         Catch ex As Exception
@@ -908,6 +909,7 @@ Retry:
         ' is probed on a copy so the user's selection is not moved.
         If oRTB IsNot Nothing AndAlso oRTB.SelectionLength > 0 Then
             ' When no scratch box is passed, a new one is created for this call.
+            Dim bDisposeTempRTB As Boolean = oTempRTB Is Nothing
             If oTempRTB Is Nothing Then
                 oTempRTB = New RichTextBox
             End If
@@ -923,6 +925,7 @@ Retry:
                     Exit For
                 End If
             Next iPos
+            If bDisposeTempRTB Then oTempRTB.Dispose()
         End If
 
     End Function
@@ -1148,6 +1151,7 @@ Retry:
             Dim iPrecedingCharPos As Int32 = oRTB.SelectionStart
 
             If iPrecedingCharPos > 0 Then
+                Dim bDisposeTempRTB As Boolean = oTempRTB Is Nothing
                 If (oTempRTB Is Nothing) Then
                     oTempRTB = New RichTextBox()
                 End If
@@ -1155,7 +1159,8 @@ Retry:
                 oTempRTB.Rtf = oRTB.Rtf
 
                 oTempRTB.Select(iPrecedingCharPos - 1, 1)
-                Return oTempRTB.SelectionProtected
+                IsPreviousCharacterProtected = oTempRTB.SelectionProtected
+                If bDisposeTempRTB Then oTempRTB.Dispose()
             End If
         End If
 
