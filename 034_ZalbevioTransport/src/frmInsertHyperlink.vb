@@ -56,7 +56,7 @@ Public Class frmInsertHyperlink
                     If chkNewWindow.Checked Then
                         myNewWindow = " target=""_blank"""
                     End If
-                    myreturnvalue = "<a" & myNewWindow & " href=""" & txtAddress.Text & """>" & txtDisplay.Text & "</a>"
+                    myreturnvalue = "<a" & myNewWindow & " href=""" & txtAddress.Text & """>" & System.Net.WebUtility.HtmlEncode(txtDisplay.Text) & "</a>"
 
                 End If
 
@@ -125,7 +125,7 @@ Public Class frmInsertHyperlink
 
         Try
             ' DialogResult is set only for an absolute address, so an invalid one keeps the dialog
-            ' open. The address is not escaped here, unlike in Validating.
+            ' open. The address is not escaped here, as in Validating.
             If Not Uri.IsWellFormedUriString(txtAddress.Text, UriKind.Absolute) Then
                 MessageBox.Show(Me, "Please provide a fully qualified web address.", My.Settings.ApplicationName, MessageBoxButtons.OK, MessageBoxIcon.Error)
             Else
@@ -143,7 +143,7 @@ Public Class frmInsertHyperlink
 
     Private Sub txtAddress_Validating(sender As Object, e As CancelEventArgs) Handles txtAddress.Validating
         Try
-            If Not String.IsNullOrEmpty(txtAddress.Text) AndAlso Not Uri.IsWellFormedUriString(Uri.EscapeUriString(txtAddress.Text), UriKind.Absolute) Then
+            If Not String.IsNullOrEmpty(txtAddress.Text) AndAlso Not Uri.IsWellFormedUriString(txtAddress.Text, UriKind.Absolute) Then
                 If txtAddress.Text.StartsWith(MAILTO, CurrentCultureIgnoreCase) Then
 
                     txtAddress.Text = txtAddress.Text.Replace(" ", String.Empty)
