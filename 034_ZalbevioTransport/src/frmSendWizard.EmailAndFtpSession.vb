@@ -40,13 +40,14 @@ Partial Friend Class frmSendWizard
                 'Zip all the files together
                 'Add the password from the textbox
                 Dim vZip As New clsZip
+                Dim oZipFiles As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
                 If optSeparate.Checked Then
                     'Targetted zip files
                     'For each file, create a zip and attach it.
                     For Each lvi As ListViewItem In lstSendFiles.Items
                         If IO.File.Exists(lvi.Text) Then
                             'single file
-                            Dim sZipFileName As String = IO.Path.Combine(sTempFolder, IO.Path.GetFileName(lvi.Text) & ".zip")
+                            Dim sZipFileName As String = GetZipFileName(lvi.Text, oZipFiles)
                             Dim Files As New List(Of String)
                             Files.Add(lvi.Text)
                             ' IIf evaluates both branches. The password is an empty string
@@ -60,7 +61,7 @@ Partial Friend Class frmSendWizard
                             'wildcards
                             Dim matchingFiles As System.Collections.ObjectModel.ReadOnlyCollection(Of String) = FileIO.FileSystem.GetFiles(IO.Path.GetDirectoryName(lvi.Text), FileIO.SearchOption.SearchTopLevelOnly, FileIO.FileSystem.GetName(lvi.Text))
                             For Each sFilename As String In matchingFiles
-                                Dim sZipFileName As String = IO.Path.Combine(sTempFolder, IO.Path.GetFileName(sFilename) & ".zip")
+                                Dim sZipFileName As String = GetZipFileName(sFilename, oZipFiles)
                                 Dim Files As New List(Of String)
                                 Files.Add(sFilename)
                                 If vZip.Zip(sZipFileName, Files, IIf(Not chkZipEncrypt.Checked, String.Empty, txtZipPassword.Text)) Then
@@ -118,7 +119,7 @@ Partial Friend Class frmSendWizard
             If Not String.IsNullOrEmpty(slist.Replace(";", String.Empty)) Then
                 For Each s As String In parts
                     If Not String.IsNullOrEmpty(s.Trim) Then
-                        NewEmail.ToList.Add(New EmailAddress(s))
+                        NewEmail.ToList.Add(New EmailAddress(s.Trim))
                     End If
                 Next
             End If
@@ -178,13 +179,14 @@ Partial Friend Class frmSendWizard
                 'Zip all the files together
                 'Add the password from the textbox
                 Dim vZip As New clsZip
+                Dim oZipFiles As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
                 If optSeparate.Checked Then
                     'Targetted zip files
                     'For each file, create a zip and attach it.
                     For Each lvi As ListViewItem In lstSendFiles.Items
                         If IO.File.Exists(lvi.Text) Then
                             'single file
-                            Dim sZipFileName As String = IO.Path.Combine(sTempFolder, IO.Path.GetFileName(lvi.Text) & ".zip")
+                            Dim sZipFileName As String = GetZipFileName(lvi.Text, oZipFiles)
                             Dim vFiles As New List(Of String)
                             vFiles.Add(lvi.Text)
                             If vZip.Zip(sZipFileName, vFiles, IIf(Not chkZipEncrypt.Checked, String.Empty, txtZipPassword.Text)) Then
@@ -195,7 +197,7 @@ Partial Friend Class frmSendWizard
                             'wildcards
                             Dim matchingFiles As System.Collections.ObjectModel.ReadOnlyCollection(Of String) = FileIO.FileSystem.GetFiles(IO.Path.GetDirectoryName(lvi.Text), FileIO.SearchOption.SearchTopLevelOnly, FileIO.FileSystem.GetName(lvi.Text))
                             For Each sFilename As String In matchingFiles
-                                Dim sZipFileName As String = IO.Path.Combine(sTempFolder, IO.Path.GetFileName(sFilename) & ".zip")
+                                Dim sZipFileName As String = GetZipFileName(sFilename, oZipFiles)
                                 Dim vFiles As New List(Of String)
                                 vFiles.Add(sFilename)
                                 If vZip.Zip(sZipFileName, vFiles, IIf(Not chkZipEncrypt.Checked, String.Empty, txtZipPassword.Text)) Then
@@ -253,6 +255,20 @@ Partial Friend Class frmSendWizard
             Return Nothing
         End Try
 
+    End Function
+
+    ''' <summary>
+    ''' The zip for a file sent in a zip of its own: "report.pdf.zip" in sTempFolder, or "report.pdf (2).zip"
+    ''' when another file of this send already took that name.
+    ''' </summary>
+    Private Function GetZipFileName(ByVal sFile As String, ByVal oTaken As HashSet(Of String)) As String
+        Dim sZipFileName As String = IO.Path.Combine(sTempFolder, IO.Path.GetFileName(sFile) & ".zip")
+        Dim i As Integer = 1
+        While Not oTaken.Add(sZipFileName)
+            i += 1
+            sZipFileName = IO.Path.Combine(sTempFolder, IO.Path.GetFileName(sFile) & " (" & i & ").zip")
+        End While
+        Return sZipFileName
     End Function
 
 
