@@ -46,6 +46,7 @@ Module modTheme
                 ' This is local to each call, so it is only set in the pnlHeader call and only
                 ' affects that panel's direct children.
                 Dim oOriginalHeaderBackColor As Color = Color.Transparent
+                Dim oStartBackColor As Color = oControl.BackColor
                 Select Case eButtonTheme
                     Case Sender.ButtonTheme.Blue
                         eDotNetBarButtonColor = DevComponents.DotNetBar.eButtonColor.BlueWithBackground
@@ -70,7 +71,7 @@ Module modTheme
                             If oGroupPanel.Style.BackColor2 = oOriginalBackcolor Then oGroupPanel.Style.BackColor2 = oThemeBackcolor
                             oGroupPanel.Style.TextColor = Color.Black
                         ElseIf oThemeHeaderBackColor <> Color.Transparent AndAlso String.Compare(oControl.Name, "pnlHeader", True) = 0 Then
-                            If oOriginalHeaderBackColor = Color.Transparent Then oOriginalHeaderBackColor = oControl.BackColor
+                            If oOriginalHeaderBackColor = Color.Transparent Then oOriginalHeaderBackColor = oStartBackColor
                             oControl.BackColor = oThemeHeaderBackColor
                         End If
                     Case TypeOf oControl Is DevComponents.DotNetBar.ButtonX
