@@ -173,7 +173,7 @@ Module modUtils
             Randomize(CDbl(Now.Ticks + Now.Millisecond + My.Application.Info.Version.Revision + My.Application.Info.Version.Build))
 
             'Produces a random number between the min and max. NB: Add 1 since lMaxValue not included.
-            RandomNumber = CInt((lMaxValue - lMinValue + 1) * Rnd() + lMinValue)
+            RandomNumber = CInt(Int((lMaxValue - lMinValue + 1) * Rnd() + lMinValue))
 
         Catch ex As Exception
             Throw New Exception(String.Empty, ex)
