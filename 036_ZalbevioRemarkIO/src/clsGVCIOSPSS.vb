@@ -276,7 +276,10 @@ Public Class clsGVCIOSPSS
                                     ' this row. An empty cell gets the bare answer. Otherwise the
                                     ' parentheses are stripped and the list is rebuilt, e.g. "Red"
                                     ' plus "Blue" gives "(Red,Blue)".
-                                    Call oGrid.GetText(iOldCol, iRow, oAnswer)
+                                    Call oGrid.GetText(oQuestion.GridColumn, iRow, oAnswer)
+                                    If oAnswer Is Nothing Then
+                                        oAnswer = String.Empty
+                                    End If
                                     oAnswer = oAnswer.ToString.TrimStart("("c)
                                     oAnswer = oAnswer.ToString.TrimEnd(")"c)
 
@@ -286,7 +289,7 @@ Public Class clsGVCIOSPSS
                                         oAnswer = "(" & oAnswer.ToString() & "," & sAnswers & ")"
                                     End If
                                 Else
-                                    Call oGrid.GetText(iOldCol, iRow, oAnswer)
+                                    Call oGrid.GetText(oQuestion.GridColumn, iRow, oAnswer)
 
                                 End If
                             ElseIf oQuestion.DataType = GVCIODataType.GVCIODataTypeText AndAlso oQuestion.AnswerList.Count > 0 Then
@@ -801,6 +804,7 @@ Public Class clsGVCIOSPSS
                             String.Format(My.Resources.Localization.ERROR_OPEN_FILECLOSE, vbCr, GetErrorDetail(iRet)), _
                             "GVCSIOSPSS - clsGVCIOSPSS.Save", My.Resources.Localization.ERROR_SAVE_TITLE, , , , _
                             GVCErrorDefaultButton.GVCErrorDefaultButton1, , , , False, Nothing, GVCErrorStyle.GVCErrorStyleError)
+                        bSucceeded = False
                     End If
 
                 Else ' Open Write Failed
@@ -879,6 +883,9 @@ Public Class clsGVCIOSPSS
                             ' Multiple answers are held in the cell as "(a,b)", and a single
                             ' answer may lack the parentheses. E.g. "(Red,Blue)" splits into Red
                             ' and Blue.
+                            If oAnswer Is Nothing Then
+                                oAnswer = String.Empty
+                            End If
                             Dim sans As String = oAnswer.ToString()
                             sans = sans.TrimStart("("c)
                             sans = sans.TrimEnd(")"c)
@@ -933,6 +940,9 @@ Public Class clsGVCIOSPSS
                             ' matching answer text. Text not in the list, or non-numeric text for
                             ' a numeric question, becomes SPSSMissingValue, e.g. "abc" is written
                             ' as 99 if that is the missing value.
+                            If oAnswer Is Nothing Then
+                                oAnswer = String.Empty
+                            End If
                             Dim sValue As String = oAnswer.ToString()
                             If oQuestion.DataType = GVCIODataType.GVCIODataTypeText Then
                                 If hshAnswerList(iCol).ContainsKey(sValue) Then
@@ -1006,6 +1016,7 @@ Public Class clsGVCIOSPSS
                 ex.Message, _
                 "GVCSIOSPSS - clsGVCIOSPSS.WriteData", My.Resources.Localization.ERROR_SAVE_TITLE, , , , GVCErrorDefaultButton.GVCErrorDefaultButton1, _
                 , , , False, Nothing, GVCErrorStyle.GVCErrorStyleError)
+            WriteData = GVCIOSPSS_ERROR
         End Try
 
     End Function
@@ -1249,6 +1260,7 @@ Public Class clsGVCIOSPSS
                 ex.Message, _
                 "GVCSIOSPSS - clsGVCIOSPSS.ValidateOpen", My.Resources.Localization.ERROR_OPEN_TITLE, , , , GVCErrorDefaultButton.GVCErrorDefaultButton1, _
                 , , , False, Nothing, GVCErrorStyle.GVCErrorStyleError)
+            ValidateOpen = GVCIOSPSS_ERROR
         End Try
 
     End Function
@@ -1474,6 +1486,7 @@ ending:
                 ex.Message, _
                 "GVCSIOSPSS - clsGVCIOSPSS.OpenAppend", My.Resources.Localization.ERROR_SAVE_TITLE, , , , GVCErrorDefaultButton.GVCErrorDefaultButton1, _
                 , , , False, Nothing, GVCErrorStyle.GVCErrorStyleError)
+            OpenAppend = GVCIOSPSS_ERROR
 
         Finally
             iRet = spssCloseRead(iFilePtr)
@@ -1654,7 +1667,7 @@ ErrorHandler:
 
         ' Reached when showing or logging the error failed; the message box reports the original
         ' error instead.
-        MsgBox("Application error: (#" & Err.Number & ") " & Err.Number & " occurred while trying to display:" & vbCrLf & vbCrLf & "Error# " & ErrorNumber & ": " & ErrorDescription & ", Location: " & ErrorSource, MsgBoxStyle.Exclamation, "Application Error")
+        MsgBox("Application error: (#" & Err.Number & ") " & Err.Description & " occurred while trying to display:" & vbCrLf & vbCrLf & "Error# " & ErrorNumber & ": " & ErrorDescription & ", Location: " & ErrorSource, MsgBoxStyle.Exclamation, "Application Error")
 
     End Function
 
