@@ -1374,7 +1374,7 @@ Public Class ImageCollection
                 'Crop out the border
                 bmpFilterResults = bmpImageFilter.Clone(rectCrop, PixelFormat.Format1bppIndexed)
 
-                oIMPage = New ImImage(bmpFilterResults)
+                oIMPage = New ImImage(bmpFilterResults) With {.Tag = oIMPage.Tag}
 
                 If RaisePageChangedEvent = True Then
 
@@ -1493,7 +1493,7 @@ Public Class ImageCollection
                 bmpImageFilter = bmpFilterResults.Clone(rectCrop, PixelFormat.Format1bppIndexed)
 
                 'Update the imImage object
-                oIMPage = New ImImage(bmpImageFilter)
+                oIMPage = New ImImage(bmpImageFilter) With {.Tag = oIMPage.Tag}
 
                 'Raise the PageChanged Event
                 If RaisePageChangedEvent = True Then
@@ -2096,6 +2096,8 @@ Public Class ImageCollection
 
             Clear()
 
+            _FileName = String.Empty
+
             oImages = New DRARITEC.ImageMan.ImageCollection
 
             For Each sImageFile As String In sImageFileArr
@@ -2125,6 +2127,15 @@ Public Class ImageCollection
         Catch ex As Exception
 
             Throw
+
+        Finally
+
+            If oImages IsNot Nothing Then
+
+                Clear(oImages)
+                oImages.Dispose()
+
+            End If
 
         End Try
 
@@ -2188,6 +2199,15 @@ Public Class ImageCollection
         Catch ex As Exception
 
             Throw
+
+        Finally
+
+            If oImages IsNot Nothing Then
+
+                Clear(oImages)
+                oImages.Dispose()
+
+            End If
 
         End Try
 
@@ -2924,9 +2944,11 @@ Public Class ImageCollection
                     If bSideBySide Then
 
                         oMergeCommand.xOffset = lstOffsets(iPage - iStartPageIndex)
+                        oMergeCommand.yOffset = 0
 
                     Else
 
+                        oMergeCommand.xOffset = 0
                         oMergeCommand.yOffset = lstOffsets(iPage - iStartPageIndex)
 
                     End If
@@ -2939,6 +2961,9 @@ Public Class ImageCollection
                     RemovePage(iStartPageIndex)
 
                 Next
+
+                'Assign a guid as its key
+                oCombined.Tag = Guid.NewGuid.ToString
 
                 ' When the range ran to the end of the collection, iStartPageIndex now equals
                 ' Count, so the page is appended instead of inserted.
@@ -3023,6 +3048,8 @@ Public Class ImageCollection
                 If oIMImages.Count = 0 OrElse ePasteAction = ImagePasteAction.Append Then
 
                     oIMImages.Add(oImage)
+
+                    If oIMImages.Count = 1 Then LoadPage()
 
                 ElseIf ePasteAction = ImagePasteAction.Insert Then
 
@@ -4006,10 +4033,6 @@ Public Class ImageCollection
         Dim oPdfDecoder As PdfDecoder
 
         Try
-
-            ' This empties the loaded pages as a side effect, even though only the page count is
-            ' read.
-            Clear()
 
             If File.Exists(sFileName) Then
 
