@@ -210,21 +210,22 @@ Module basPublic
                             End Using
 
                         Case ImageFileType.EMF
-                            ' Not wrapped in Using. The bit-depth check here repeats the logic
-                            ' of AdjustBitdepth and shares the same lazily created command.
-                            Dim oEmfEncoder As DRARITEC.ImageMan.Codecs.EmfEncoder = New DRARITEC.ImageMan.Codecs.EmfEncoder()
+                            ' The bit-depth check here repeats the logic of AdjustBitdepth and
+                            ' shares the same lazily created command.
+                            Using oEmfEncoder As DRARITEC.ImageMan.Codecs.EmfEncoder = New DRARITEC.ImageMan.Codecs.EmfEncoder()
 
-                            ' Adjust the bit depth as necessary
-                            If Not oEmfEncoder.IsCompatiblePixelFormat(oImageCollection.CurrentImage.PixelFormat) Then
-                                If oBitDepthCommand Is Nothing Then
-                                    oBitDepthCommand = New ModifyBitDepthCommand
+                                ' Adjust the bit depth as necessary
+                                If Not oEmfEncoder.IsCompatiblePixelFormat(oImageCollection.CurrentImage.PixelFormat) Then
+                                    If oBitDepthCommand Is Nothing Then
+                                        oBitDepthCommand = New ModifyBitDepthCommand
+                                    End If
+
+                                    oBitDepthCommand.PixelFormat = CType(oEmfEncoder, ImEncoder).SupportedPixelFormats.Cast(Of PixelFormat).Last
+                                    oImageCollection.CurrentImage = oBitDepthCommand.Process(oImageCollection.CurrentImage)
                                 End If
 
-                                oBitDepthCommand.PixelFormat = CType(oEmfEncoder, ImEncoder).SupportedPixelFormats.Cast(Of PixelFormat).Last
-                                oImageCollection.CurrentImage = oBitDepthCommand.Process(oImageCollection.CurrentImage)
-                            End If
-
-                            oEmfEncoder.Save(oStream, oImageCollection.CurrentImage)
+                                oEmfEncoder.Save(oStream, oImageCollection.CurrentImage)
+                            End Using
 
                         Case ImageFileType.GIF
                             Using oGifEncoder As DRARITEC.ImageMan.Codecs.GifEncoder = New DRARITEC.ImageMan.Codecs.GifEncoder()
