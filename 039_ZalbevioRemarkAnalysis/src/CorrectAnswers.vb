@@ -58,11 +58,11 @@ Public Class CorrectAnswers
         'Round so that Double rounding errors don't interfere with the comparison
         value = Math.Round(value, 10)
 
-        ' After the input is rounded, equality must be exact. For example, 0.1 + 0.2 gives
+        ' After the input and each entry are rounded, equality must be exact. For example, 0.1 + 0.2 gives
         ' 0.30000000000000004, which rounds to 0.3 and so matches an entry whose value evaluates
         ' to 0.3. Entries are evaluated one by one until one matches.
         Dim _Item = (From _Item1 In Me
-                     Where EvaluateExpression(_Item1.Value.Value) = value
+                     Where Math.Round(EvaluateExpression(_Item1.Value.Value), 10) = value
                      Select _Item1).FirstOrDefault
 
         If Not _Item.Equals(New KeyValuePair(Of String, CorrectAnswer)) Then
