@@ -549,7 +549,7 @@ Public Class GradeScales
     For _Index = 0 To gradeScale.Count - 1
       _Builder.AppendLine(gradeScale(_Index).Grade & vbTab & gradeScale(_Index).StartValue)
     Next
-    Return _Builder.ToString.TrimEnd(vbCr)
+    Return _Builder.ToString.TrimEnd(ControlChars.Cr, ControlChars.Lf)
   End Function
 
   ''' <summary>
