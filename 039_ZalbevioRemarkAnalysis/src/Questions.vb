@@ -22,7 +22,7 @@ Public Class Questions
                 RaiseEvent GetKey(key)
                 ' Val reads the leading number from the string, so "2" gives 2.
                 Dim index As Integer = Val(value)
-                If index >= 0 AndAlso index < key.Versions.Count Then _VersionID = key.Versions.KeyFromIndex(index)
+                If key IsNot Nothing AndAlso index >= 0 AndAlso index < key.Versions.Count Then _VersionID = key.Versions.KeyFromIndex(index)
             End If
         End Set
     End Property
@@ -271,7 +271,7 @@ Public Class Questions
     Public Function NextIDField(Optional ByVal questionID As Object = Nothing) As String
         Dim key As Key = Nothing
         Dim version As Version = GetVersion(key)
-        Return version.NextIDField(key, questionID)
+        Return If(version Is Nothing, String.Empty, version.NextIDField(key, questionID))
     End Function
 
     Public Function NextExtraCredit(Optional ByVal questionID As Object = Nothing) As String
