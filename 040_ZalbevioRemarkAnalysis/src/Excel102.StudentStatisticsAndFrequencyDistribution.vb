@@ -302,6 +302,7 @@ Partial Public Class Excel102
 
                 'Percent Benchmark
                 If bShowPercentSection Then
+                    iScoreCol = iColBegin
                     oSheet(iRowGrade, iColBegin, iRowSTC, iColBegin + 1).BorderAround(ExcelLineStyle.Thin)
                     ' This is reached only when total possible points is non-zero, so the division
                     ' is defined. A mean of 42 out of 60 possible gives 70.
@@ -547,7 +548,7 @@ Partial Public Class Excel102
                     Dim chart As IChartShape = oSheet.Charts.Add()
 
                     oChart = chart.Series.Add()
-                    chart.DataRange = oSheet(iCurrentRow, oCounter, iRowSTC + 1, oCounter)
+                    chart.DataRange = oSheet(iCurrentRow, oCounter, iRowSTC, oCounter)
                     ' The values come from the Percent column (oCounter + 8), so the axis maximum
                     ' of 100 fits them.
                     oChart.Values = oSheet(iCurrentRow, oCounter + 8, iRowSTC, oCounter + 8)
