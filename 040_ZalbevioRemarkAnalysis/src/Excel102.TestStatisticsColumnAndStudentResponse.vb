@@ -245,12 +245,12 @@ Partial Public Class Excel102
 
             For Each DataRow In DataTable.Rows
                 ' The row advances before the null check. A record without a Respondent ID leaves
-                ' a blank name cell, and its RecordID is not added to the answer list.
+                ' a blank name cell, and its RecordID is still added to the answer list.
                 iCurrentRow += 1
                 If Not TypeOf (DataRow.Item(0)) Is DBNull Then
                     oSheet.Item(iCurrentRow, iCurrentCol).Text = DataRow.Item(0)
-                    RecordIDs.Add(DataRow.Item(1))
                 End If
+                RecordIDs.Add(DataRow.Item(1))
             Next
 
             iCurrentRow += 1
@@ -359,7 +359,11 @@ Partial Public Class Excel102
                 ' correct answers into a percentage, e.g. 15 correct of 20 answered gives 75.
                 ' StudentCount counts only non-empty responses, so blank answers do not lower the
                 ' mean.
-                oSheet.Item(iCurrentRow, iCurrentCol).Number = Total / StudentCount * (If(HeaderTopic.IsSubjective, 1, 100))
+                If StudentCount > 0 Then
+                    oSheet.Item(iCurrentRow, iCurrentCol).Number = Total / StudentCount * (If(HeaderTopic.IsSubjective, 1, 100))
+                Else
+                    oSheet.Item(iCurrentRow, iCurrentCol).Text = My.Resources.Resources.DataInvalidChar
+                End If
                 oSheet.Item(iCurrentRow, iCurrentCol).NumberFormat = My.Resources.NumberFormatDecimal
                 oSheet.Item(iCurrentRow, iCurrentCol).HorizontalAlignment = ExcelHAlign.HAlignCenter
                 oSheet.Item(iCurrentRow, iCurrentCol).CellStyle.Color = HeaderBackgroundColor
