@@ -289,7 +289,7 @@ Partial Public Class Excel102
             Dim oChart As IChartShape = oSheet.Charts.Add
             oChart.HasLegend = False
             oChart.PrimaryCategoryAxis.TickLabelSpacing = 1
-            oChart.DataRange = oSheet.Range(iDataStartIndex, 1, iDataStartIndex + oQuestion.Answers.Count, 1)
+            oChart.DataRange = oSheet.Range(iDataStartIndex, 1, iDataStartIndex + oQuestion.Answers.Count - 1, 1)
             ' Chart values are percentages, so the axis is fixed at 0 to 100 rather than scaled to
             ' the data.
             oChart.PrimaryValueAxis.MaximumValue = 100
@@ -317,21 +317,19 @@ Partial Public Class Excel102
 
                     If oQuestion.NumberBlank > 0 Then
 
-                        oSheet.Range(iCurrentRowIndex, 1, iCurrentRowIndex, 2).Merge()
                         oSheet.Range(iCurrentRowIndex, 1).Text = My.Resources.NoResponse
-                        oSheet.Range(iCurrentRowIndex, 3).Number = oQuestion.NumberBlank
-                        oSheet.Range(iCurrentRowIndex, 4).Number = oQuestion.NumberBlank / iNumRespondents * 100
-                        oSheet.Range(iCurrentRowIndex, 4).CellStyle.NumberFormat = My.Resources.NumberFormatDecimal
+                        oSheet.Range(iCurrentRowIndex, 2).Number = oQuestion.NumberBlank
+                        oSheet.Range(iCurrentRowIndex, 3).Number = oQuestion.NumberBlank / iNumRespondents * 100
+                        oSheet.Range(iCurrentRowIndex, 3).CellStyle.NumberFormat = My.Resources.NumberFormatDecimal
                         iCurrentRowIndex += 1
 
                     End If
                     ' On tests, missing and multiple marks are reported together under one row.
                     If oQuestion.NumberMissing + oQuestion.NumberMultiple > 0 Then
-                        oSheet.Range(iCurrentRowIndex, 1, iCurrentRowIndex, 2).Merge()
                         oSheet.Range(iCurrentRowIndex, 1).Text = My.Resources.NumMissing
-                        oSheet.Range(iCurrentRowIndex, 3).Number = oQuestion.NumberMissing + oQuestion.NumberMultiple
-                        oSheet.Range(iCurrentRowIndex, 4).Number = (oQuestion.NumberMissing + oQuestion.NumberMultiple) / iNumRespondents * 100
-                        oSheet.Range(iCurrentRowIndex, 4).CellStyle.NumberFormat = My.Resources.NumberFormatDecimal
+                        oSheet.Range(iCurrentRowIndex, 2).Number = oQuestion.NumberMissing + oQuestion.NumberMultiple
+                        oSheet.Range(iCurrentRowIndex, 3).Number = (oQuestion.NumberMissing + oQuestion.NumberMultiple) / iNumRespondents * 100
+                        oSheet.Range(iCurrentRowIndex, 3).CellStyle.NumberFormat = My.Resources.NumberFormatDecimal
                         iCurrentRowIndex += 1
 
                     End If
@@ -392,12 +390,12 @@ Partial Public Class Excel102
 
             End If
 
-            oSheet.Range(iCurrentRowIndex, 1, iCurrentRowIndex, 2).Merge()
+            If Not IsTest Then oSheet.Range(iCurrentRowIndex, 1, iCurrentRowIndex, 2).Merge()
             oSheet.Range(iCurrentRowIndex, 1).Text = My.Resources.Total
-            oSheet.Range(iCurrentRowIndex, 3).Number = iNumRespondents
+            oSheet.Range(iCurrentRowIndex, If(IsTest, 2, 3)).Number = iNumRespondents
             ' The total row always shows 100 percent rather than a sum of the rows above.
-            oSheet.Range(iCurrentRowIndex, 4).Number = 100
-            oSheet.Range(iCurrentRowIndex, 4).CellStyle.NumberFormat = My.Resources.NumberFormatDecimal
+            oSheet.Range(iCurrentRowIndex, If(IsTest, 3, 4)).Number = 100
+            oSheet.Range(iCurrentRowIndex, If(IsTest, 3, 4)).CellStyle.NumberFormat = My.Resources.NumberFormatDecimal
             oSheet.Range(iFirstRowIndex, 1, iCurrentRowIndex, 6).BorderAround(Syncfusion.XlsIO.ExcelLineStyle.Thick)
             ' This leaves one empty row before the next question. The caller's row index is
             ' advanced through ByRef.
