@@ -70,9 +70,9 @@ Partial Public Class Excel11
                         Next
                         ' Every factor starts with "*", and Substring(1) drops the first one
                         ' before the SUM wraps them. This needs at least one answer in the loop
-                        ' above. On an empty string Substring(1) throws, and the method returns
-                        ' False.
-                        sCalculateNumCorrectResponse = "SUM(" & sCalculateNumCorrectResponse.Substring(1) & ")"
+                        ' above. With no answers the string stays empty and the correct count
+                        ' shows a dash.
+                        sCalculateNumCorrectResponse = If(sCalculateNumCorrectResponse = "", "", "SUM(" & sCalculateNumCorrectResponse.Substring(1) & ")")
                     End If
                     ' Graded responses are the non-empty ones minus those equal to this question's
                     ' blank, missing and multiple-response markers.
@@ -84,7 +84,11 @@ Partial Public Class Excel11
                     oSheet.Range(iCurrentRow, 3).Formula = "COUNTA(Data!" & oQuestion.Reference & ")"
                     ' This is written as an array formula because the SUM must test every response
                     ' cell in the range one by one.
-                    oSheet.Range(iCurrentRow, 4).FormulaArray = sCalculateNumCorrectResponse
+                    If sCalculateNumCorrectResponse = "" Then
+                        oSheet.Range(iCurrentRow, 4).Text = "-"
+                    Else
+                        oSheet.Range(iCurrentRow, 4).FormulaArray = sCalculateNumCorrectResponse
+                    End If
                     If oQuestion.Answers.Count > 0 Then
                         ' Incorrect is the graded count minus the correct count in column 4 of the
                         ' same row.
@@ -165,8 +169,8 @@ Partial Public Class Excel11
             oSheet.Range(iCurrentRow, 4).Text = My.Resources.Resources.Mean
             oSheet.Range(iCurrentRow, 4).HorizontalAlignment = ExcelHAlign.HAlignCenter
             oSheet.Range(iCurrentRow, 5, iCurrentRow, 7).Merge()
-            oSheet.Range(iCurrentRow, 1, iCurrentRow, 5).BorderAround(ExcelLineStyle.Medium)
-            oSheet.Range(iCurrentRow, 1, iCurrentRow, 5).CellStyle.Color = HeaderBackgroundColor
+            oSheet.Range(iCurrentRow, 1, iCurrentRow, 7).BorderAround(ExcelLineStyle.Medium)
+            oSheet.Range(iCurrentRow, 1, iCurrentRow, 7).CellStyle.Color = HeaderBackgroundColor
 
             For Each oQuestion As Question In oAnswerKey.Questions
                 ' Questions without answers get no row.
