@@ -307,6 +307,7 @@ Partial Public Class Excel11
                 InCol = InCol + 3
 
                 If StudentStats Then
+                    ColSave = InCol
                     oSheet(IDRow, InCol, NextRow, InCol + 1).BorderAround(ExcelLineStyle.Thin)
                     ' The mean percent is the average earned divided by the possible points, times
                     ' 100. For example, an average of 15 out of 20 gives 75.
