@@ -192,12 +192,12 @@ Partial Public Class Excel11
 				LeftBorder = LeftBorder + 1
 				ChartShape = oSheet.Charts.Add
 				ChartSerie = ChartShape.Series.Add
-				ChartShape.DataRange = oSheet(ChartsTopRow, ChartLeftBorder, TopBorder + 1, ChartLeftBorder)
+				ChartShape.DataRange = oSheet(ChartsTopRow, ChartLeftBorder, TopBorder, ChartLeftBorder)
 				' The chart plots the Frequency column.
 				ChartSerie.Values = oSheet(ChartsTopRow, ChartLeftBorder + 7, TopBorder, ChartLeftBorder + 7)
 				ChartShape.ChartType = ExcelChartType.Column_Stacked
 				ChartShape.HasLegend = False
-				ChartShape.PrimaryCategoryAxis.CategoryLabels = oSheet(ChartsTopRow, ChartLeftBorder, TopBorder + 1, ChartLeftBorder)
+				ChartShape.PrimaryCategoryAxis.CategoryLabels = oSheet(ChartsTopRow, ChartLeftBorder, TopBorder, ChartLeftBorder)
 				ChartSerie.SerieFormat.CommonSerieOptions.IsVaryColor = True
 				' The chart fills the ten rows below the last grade row and spans the block's
 				' columns.
