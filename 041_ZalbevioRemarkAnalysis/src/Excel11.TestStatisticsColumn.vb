@@ -124,7 +124,7 @@ Partial Public Class Excel11
             Dim sZValue As String
 
             ' 95 percent
-            sZValue = LookupZValue(95, _NumRespondents)
+            sZValue = LookupZValue(95, _NumRespondents).ToString(System.Globalization.CultureInfo.InvariantCulture)
             ' The result is mean ± t·SD/√COUNT, rounded to 2 places and joined as text, so the
             ' cell holds a string, not a number. For example, with n = 25 the degrees of freedom
             ' are 24 and t is 2.064. A mean of 70 with SD 10 gives 70 ± 4.128, shown as "65.87 -
@@ -136,7 +136,7 @@ Partial Public Class Excel11
             iCurrentRow += 1
 
             ' 99 percent
-            sZValue = LookupZValue(99, _NumRespondents)
+            sZValue = LookupZValue(99, _NumRespondents).ToString(System.Globalization.CultureInfo.InvariantCulture)
             oSheet(iCurrentRow, iCurrentCol).Formula = "ROUND(AVERAGE(Data!" + sSubtestNamedRange & ")-(" & sZValue & ")*(STDEV.P(Data!" + sSubtestNamedRange & ")/SQRT(COUNT(Data!" + sSubtestNamedRange & "))),2) & "" - "" & ROUND(AVERAGE(Data!" + sSubtestNamedRange & ")+(" & sZValue & ")*(STDEV.P(Data!" + sSubtestNamedRange & ")/SQRT(COUNT(Data!" + sSubtestNamedRange & "))),2)"
             oSheet(iCurrentRow, iCurrentCol).HorizontalAlignment = ExcelHAlign.HAlignRight
 
