@@ -16,6 +16,7 @@ Partial Public Class Excel11
             Dim itemCount As String
             Dim oCellStart As Integer
             Dim iPos As Integer
+            Dim iQuestionNum As Integer
 
             If Not IsTest Then Throw New Exception(My.Resources.ExcCannotGenTestReport.Replace("#", My.Resources.CondensedTestReport))
 
@@ -156,7 +157,8 @@ Partial Public Class Excel11
 
                 'print the question data
                 c = 1
-                oSheet(iRow, c).Number = iRow - oCellStart + 1
+                iQuestionNum += 1
+                oSheet(iRow, c).Number = iQuestionNum
 
                 c += 1
                 oSheet(iRow, c).Text = oQuestion.Name
@@ -256,21 +258,21 @@ Partial Public Class Excel11
                 'formulas for the percent correct in the upper and lower partitions
                 c += 1
 
-                ' The partition size is floor(respondents * PartitionFactor / 100). For example,
-                ' 37 respondents at 27 gives floor(9.99) = 9 students per group.
-                iNumberOfStudents = CInt(Math.Floor(_NumRespondents * Me.PartitionFactor / 100))
+                ' The partition size is floor(respondents * PartitionFactor / 100), and at least one.
+                ' For example, 37 respondents at 27 gives floor(9.99) = 9 students per group.
+                iNumberOfStudents = Math.Max(1, CInt(Math.Floor(_NumRespondents * Me.PartitionFactor / 100)))
 
                 'highest scoring students who selected the correct answer
                 itemCount = "("
-                ' For rank iPos, LARGE finds the iPos-th highest total and MATCH finds its
-                ' position in the range. ROW+position-1 gives the Data row, and the question's
-                ' column is read there through an R1C1 address, since ADDRESS uses a1=0 and
-                ' INDIRECT uses FALSE. MATCH with 0 returns the first row holding that score, so
-                ' students with equal totals resolve to the same row.
+                ' For rank iPos, LARGE finds the iPos-th highest total and AGGREGATE picks the
+                ' Data row of the k-th student holding that total, where k is iPos less the count
+                ' of strictly higher totals, so students with equal totals resolve to different
+                ' rows. The question's column is read there through an R1C1 address, since
+                ' ADDRESS uses a1=0 and INDIRECT uses FALSE.
                 For iPos = 1 To iNumberOfStudents
-                    itemCount = itemCount & "IF(INDIRECT(ADDRESS(ROW(Data!" & sTotalPossiblePoints & _
-                    ")+MATCH(LARGE(Data!" & sTotalPossiblePoints & "," & iPos & "),Data!" & _
-                    sTotalPossiblePoints & ",0)-1," & _
+                    itemCount = itemCount & "IF(INDIRECT(ADDRESS(AGGREGATE(15,6,ROW(Data!" & sTotalPossiblePoints & _
+                    ")/(Data!" & sTotalPossiblePoints & "=LARGE(Data!" & sTotalPossiblePoints & "," & iPos & "))," & iPos & _
+                    "-COUNTIF(Data!" & sTotalPossiblePoints & ","">""&LARGE(Data!" & sTotalPossiblePoints & "," & iPos & ")))," & _
                      _QuestionColumns(oQuestion.Reference) & _
                     ",1,0,""Data""),FALSE)=INDEX(Data!" & My.Resources.AnswerKeyExcelName & "," & _
                      _QuestionColumns(oQuestion.Reference) & "),1,0)+"
@@ -280,8 +282,8 @@ Partial Public Class Excel11
                 itemCount = itemCount.Trim("+"c) & ")/" & iNumberOfStudents & "*100"
                 oSheet(iRow, c).Formula = itemCount
 
-                'lowest scoring students who selected the correct answer - use the same formula as before, but change large to small
-                oSheet(iRow, c + 1).Formula = itemCount.Replace("LARGE", "SMALL")
+                'lowest scoring students who selected the correct answer - use the same formula as before, but change large to small and > to <
+                oSheet(iRow, c + 1).Formula = itemCount.Replace("LARGE", "SMALL").Replace(""">""", """<""")
 
                 c += 2
                 ' The point-biserial is an array formula, comparing each student's response with
