@@ -106,7 +106,7 @@ Partial Public Class Excel11
             oChart.PrimaryValueAxis.MaximumValue = 100
             Dim oSerie As IChartSerie = oChart.Series.Add
             oSerie.SerieFormat.CommonSerieOptions.IsVaryColor = True
-            oSerie.CategoryLabels = oSheet(iStartRowIndexAnswers, 1, iStartRowIndexAnswers + oQuestion.Answers.Count, 1)
+            oSerie.CategoryLabels = oSheet(iStartRowIndexAnswers, 1, iStartRowIndexAnswers + oQuestion.Answers.Count - 1, 1)
             If IsTest Then
                 oSerie.Values = oSheet(iStartRowIndexAnswers, 3, iStartRowIndexAnswers + oQuestion.Answers.Count - 1, 3)
             Else
@@ -131,11 +131,11 @@ Partial Public Class Excel11
                 iCurrentRowIndex += 1
             End If
 
-            oSheet(iCurrentRowIndex, 1, iCurrentRowIndex, 2).Merge()
+            If Not IsTest Then oSheet(iCurrentRowIndex, 1, iCurrentRowIndex, 2).Merge()
             oSheet(iCurrentRowIndex, 1).Text = My.Resources.Resources.NoResponse
-            oSheet(iCurrentRowIndex, 3).Formula = "COUNTIF(Data!" & oQuestion.Reference & ",Data!" & My.Resources.Resources.ResponseBlankExcelName & oQuestion.Reference & ")"
-            oSheet(iCurrentRowIndex, 4).Formula = "COUNTIF(Data!" & oQuestion.Reference & ",Data!" & My.Resources.Resources.ResponseBlankExcelName & oQuestion.Reference & ")/" & sAnswerCountFormulaLogic & "*100"
-            oSheet(iCurrentRowIndex, 4).CellStyle.NumberFormat = My.Resources.Resources.DecimalFormat
+            oSheet(iCurrentRowIndex, If(IsTest, 2, 3)).Formula = "COUNTIF(Data!" & oQuestion.Reference & ",Data!" & My.Resources.Resources.ResponseBlankExcelName & oQuestion.Reference & ")"
+            oSheet(iCurrentRowIndex, If(IsTest, 3, 4)).Formula = "COUNTIF(Data!" & oQuestion.Reference & ",Data!" & My.Resources.Resources.ResponseBlankExcelName & oQuestion.Reference & ")/" & sAnswerCountFormulaLogic & "*100"
+            oSheet(iCurrentRowIndex, If(IsTest, 3, 4)).CellStyle.NumberFormat = My.Resources.Resources.DecimalFormat
             iCurrentRowIndex += 1
 
             If Not IsTest Then
@@ -148,20 +148,20 @@ Partial Public Class Excel11
                 iCurrentRowIndex += 1
             End If
 
-            oSheet(iCurrentRowIndex, 1, iCurrentRowIndex, 2).Merge()
+            If Not IsTest Then oSheet(iCurrentRowIndex, 1, iCurrentRowIndex, 2).Merge()
             oSheet(iCurrentRowIndex, 1).Text = My.Resources.Resources.NumMissing
             ' Missing includes both the missing and the multiple-response markers.
-            oSheet(iCurrentRowIndex, 3).Formula = "COUNTIF(Data!" & oQuestion.Reference & ",Data!" & My.Resources.Resources.ResponseMissingExcelName & oQuestion.Reference & ")+COUNTIF(Data!" & oQuestion.Reference & ",Data!" & My.Resources.Resources.ResponseMultipleExcelName & oQuestion.Reference & ")"
-            oSheet(iCurrentRowIndex, 4).Formula = "(COUNTIF(Data!" & oQuestion.Reference & ",Data!" & My.Resources.Resources.ResponseMissingExcelName & oQuestion.Reference & ")+COUNTIF(Data!" & oQuestion.Reference & ",Data!" & My.Resources.Resources.ResponseMultipleExcelName & oQuestion.Reference & "))/" & sAnswerCountFormulaLogic & "*100"
-            oSheet(iCurrentRowIndex, 4).CellStyle.NumberFormat = My.Resources.Resources.DecimalFormat
+            oSheet(iCurrentRowIndex, If(IsTest, 2, 3)).Formula = "COUNTIF(Data!" & oQuestion.Reference & ",Data!" & My.Resources.Resources.ResponseMissingExcelName & oQuestion.Reference & ")+COUNTIF(Data!" & oQuestion.Reference & ",Data!" & My.Resources.Resources.ResponseMultipleExcelName & oQuestion.Reference & ")"
+            oSheet(iCurrentRowIndex, If(IsTest, 3, 4)).Formula = "(COUNTIF(Data!" & oQuestion.Reference & ",Data!" & My.Resources.Resources.ResponseMissingExcelName & oQuestion.Reference & ")+COUNTIF(Data!" & oQuestion.Reference & ",Data!" & My.Resources.Resources.ResponseMultipleExcelName & oQuestion.Reference & "))/" & sAnswerCountFormulaLogic & "*100"
+            oSheet(iCurrentRowIndex, If(IsTest, 3, 4)).CellStyle.NumberFormat = My.Resources.Resources.DecimalFormat
             iCurrentRowIndex += 1
 
-            oSheet(iCurrentRowIndex, 1, iCurrentRowIndex, 2).Merge()
+            If Not IsTest Then oSheet(iCurrentRowIndex, 1, iCurrentRowIndex, 2).Merge()
             oSheet(iCurrentRowIndex, 1).Text = My.Resources.Resources.Total
-            oSheet(iCurrentRowIndex, 3).Formula = sAnswerCountFormulaLogic
+            oSheet(iCurrentRowIndex, If(IsTest, 2, 3)).Formula = sAnswerCountFormulaLogic
             ' Fixed at 100 rather than computed from the rows above.
-            oSheet(iCurrentRowIndex, 4).Number = 100
-            oSheet(iCurrentRowIndex, 4).CellStyle.NumberFormat = My.Resources.Resources.DecimalFormat
+            oSheet(iCurrentRowIndex, If(IsTest, 3, 4)).Number = 100
+            oSheet(iCurrentRowIndex, If(IsTest, 3, 4)).CellStyle.NumberFormat = My.Resources.Resources.DecimalFormat
 
             oSheet(iStartRowIndex, 1, iCurrentRowIndex, 6).BorderAround(ExcelLineStyle.Thick)
 
