@@ -320,9 +320,9 @@ Partial Public Class Excel11
                 numCol = 1
                 For Each oCellData In oDataRow.ItemArray
 
-                    ' A DBNull field makes CStr throw, which ends the whole build through the
-                    ' Catch.
-                    If IsNumberIntended(CStr(oCellData)) Then
+                    ' A DBNull field leaves its cell empty.
+                    If IsDBNull(oCellData) Then
+                    ElseIf IsNumberIntended(CStr(oCellData)) Then
                         oSheet.Range(nYR, numCol).Number = Val(oCellData)
                     Else
                         oSheet.Range(nYR, numCol).Text = CStr(oCellData)
@@ -694,7 +694,7 @@ Partial Public Class Excel11
                         For nNYzRow = 1 To _NumRespondents
                             'missing, multiple and blank responses get no value, all others the value of the matching response
 
-                            Dim sFormula As String = "IF(OR(INDEX(" & oQuestion.Reference & "," & nNYzRow & ")=" & My.Resources.MultipleResponseValueExcelName & oQuestion.Reference & ",INDEX(" & oQuestion.Reference & "," & nNYzRow & ")=" & My.Resources.ResponseMissingExcelName & oQuestion.Reference & ",INDEX(Data!" & oQuestion.Reference & "," & nNYzRow & ")=" & My.Resources.ResponseBlankExcelName & oQuestion.Reference & ",INDEX(Data!" & oQuestion.Reference & "," & nNYzRow & ")=""" & lzMissingKey & """),"""","
+                            Dim sFormula As String = "IF(OR(INDEX(" & oQuestion.Reference & "," & nNYzRow & ")=" & My.Resources.ResponseMultipleExcelName & oQuestion.Reference & ",INDEX(" & oQuestion.Reference & "," & nNYzRow & ")=" & My.Resources.ResponseMissingExcelName & oQuestion.Reference & ",INDEX(Data!" & oQuestion.Reference & "," & nNYzRow & ")=" & My.Resources.ResponseBlankExcelName & oQuestion.Reference & ",INDEX(Data!" & oQuestion.Reference & "," & nNYzRow & ")=""" & lzMissingKey & """),"""","
                             Dim nNumAnswers As Integer
                             For nNumAnswers = 1 To oQuestion.Answers.Count
                                 ' One IF term per answer. Only the term equal to the cell gives a
@@ -702,7 +702,7 @@ Partial Public Class Excel11
                                 sFormula = sFormula & "IF(INDEX(" & oQuestion.Reference & "," & nNYzRow & ")=INDEX(" & My.Resources.PossibleResponsesExcelName & oQuestion.Reference & "," & nNumAnswers & ")," & "INDEX(" & My.Resources.ResponseValuesExcelName & oQuestion.Reference & "," & nNumAnswers & ")" & ",0)+"
                             Next
                             ' Trim drops the trailing "+" left by the loop.
-                            oSheet.Range(nYR, numCol).Formula = sFormula.Trim("+"c) & ")))"
+                            oSheet.Range(nYR, numCol).Formula = sFormula.Trim("+"c) & ")"
 
                             nYR = nYR + 1
                         Next
