@@ -126,6 +126,7 @@ Partial Public Class Excel30
                 nCol = nCol + 3
                 'percent
                 If bIncludePercent Then
+                    nBenchmarkIndex = nCol
                     oSheet(nRow, nCol, nRow, nCol + 1).Merge()
                     FillCellWithText(oSheet, nRow, nCol, My.Resources.Percent, ExcelHAlign.HAlignGeneral, ExcelVAlign.VAlignTop)
                     oSheet(nRow, nCol + 1).ColumnWidth = 25
@@ -335,8 +336,8 @@ Partial Public Class Excel30
             ' last used column here.
             PrintTitle(sReportTitle, 1, oSheet, nCol - 1)
 
-            ' Freezes column A with the student IDs, along with the rows above row 10.
-            oSheet(10, 2).FreezePanes()
+            ' Freezes column A with the student IDs, along with the rows above the first student row.
+            oSheet(nBeginGroupIndex + 2, 2).FreezePanes()
             oSheet.AutofitColumn(1)
 
             Return True
