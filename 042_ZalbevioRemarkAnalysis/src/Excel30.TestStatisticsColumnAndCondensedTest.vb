@@ -171,6 +171,7 @@ Partial Public Class Excel30
             For Each sVersionID As Object In oStats.First.Keys
                 ' Set for each version before the question loop below reads oRDD.Questions.
                 oRDD.Questions.VersionID = sVersionID
+                sPreviousAnswerList = Chr(0)
                 iCurrentCol = 1
                 iCurrentRow = iCurrentRow + 2
                 PrintVersion(oSheet, sVersionID, iCurrentRow)
@@ -220,6 +221,7 @@ Partial Public Class Excel30
                 iMaxCols = iCurrentCol
                 'Loop through questions
                 Dim iFirstQuestion As Integer = iCurrentRow + 2
+                Dim iQuestionNumber As Integer = 0
                 For Each sQuestionID As Object In oRDD.Questions.Keys
                     Dim oQuestion As RQSRdd100.clsRQSRDDQuestion = oRDD.Questions.Item(sQuestionID)
                     Dim oQuestionStats As RQS101U.clsRQSQuestionStats = oStats.First.Item(sVersionID).Questions.Item(sQuestionID)
@@ -245,9 +247,10 @@ Partial Public Class Excel30
 
                         End If
                         iCurrentCol = 1
-                        ' The number comes from the row offset, e.g. iFirstQuestion 8 and row 10
-                        ' give 3.
-                        FillCellWithValue(oSheet, iCurrentRow, iCurrentCol, iCurrentRow - iFirstQuestion + 1, ExcelHAlign.HAlignLeft, , ExcelHAlign.HAlignRight, Excel30.WholeNumberFormat)
+                        ' The number counts graded questions in this version, so label rows do
+                        ' not affect it.
+                        iQuestionNumber = iQuestionNumber + 1
+                        FillCellWithValue(oSheet, iCurrentRow, iCurrentCol, iQuestionNumber, ExcelHAlign.HAlignLeft, , ExcelHAlign.HAlignRight, Excel30.WholeNumberFormat)
                         iCurrentCol = iCurrentCol + 1
                         FillCellWithText(oSheet, iCurrentRow, iCurrentCol, oQuestion.Name, ExcelHAlign.HAlignGeneral)
                         iCurrentCol = iCurrentCol + 1
