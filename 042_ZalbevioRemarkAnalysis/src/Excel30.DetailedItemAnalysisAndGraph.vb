@@ -118,7 +118,7 @@ Partial Public Class Excel30
             oChartShape.HasLegend = False
             oChartShape.PrimaryCategoryAxis.TickLabelSpacing = 1
             ' The category source is column 1, where the answer text is written.
-            oChartShape.DataRange = oSheet(iChartStartRow, 1, iChartStartRow + oQuestionStats.Answers.Count, 1)
+            oChartShape.DataRange = oSheet(iChartStartRow, 1, iChartStartRow + oQuestionStats.Answers.Count - 1, 1)
             oChartShape.PrimaryValueAxis.MaximumValue = 100
             ' Indexing series 0 relies on the DataRange assignment having created at least one
             ' series. The detailed chart never adds one itself.
@@ -151,19 +151,17 @@ Partial Public Class Excel30
                 If (CBool(iTotalResponses > 0)) Then
                     'print blanks
                     If (oQuestionStats.Blank.Total > 0) Then
-                        oSheet(iCurrentRow, 1, iCurrentRow, 2).Merge()
                         FillCellWithText(oSheet, iCurrentRow, 1, My.Resources.Resources.NoResponse, ExcelHAlign.HAlignGeneral, ExcelVAlign.VAlignTop)
-                        FillCellWithValue(oSheet, iCurrentRow, 3, oQuestionStats.Blank.Total, ExcelHAlign.HAlignGeneral, ExcelVAlign.VAlignTop, ExcelHAlign.HAlignRight, WholeNumberFormat)
-                        FillCellWithValue(oSheet, iCurrentRow, 4, oQuestionStats.Blank.Percent, ExcelHAlign.HAlignGeneral, ExcelVAlign.VAlignTop, ExcelHAlign.HAlignRight, Nothing)
+                        FillCellWithValue(oSheet, iCurrentRow, 2, oQuestionStats.Blank.Total, ExcelHAlign.HAlignGeneral, ExcelVAlign.VAlignTop, ExcelHAlign.HAlignRight, WholeNumberFormat)
+                        FillCellWithValue(oSheet, iCurrentRow, 3, oQuestionStats.Blank.Percent, ExcelHAlign.HAlignGeneral, ExcelVAlign.VAlignTop, ExcelHAlign.HAlignRight, Nothing)
                         iCurrentRow = iCurrentRow + 1
                     End If
 
                     'print multiples + Missing
                     If (CBool(oQuestionStats.Missing.Total + oQuestionStats.Multiple.Total > 0)) Then
-                        oSheet(iCurrentRow, 1, iCurrentRow, 2).Merge()
                         FillCellWithText(oSheet, iCurrentRow, 1, My.Resources.Resources.NumMissing, ExcelHAlign.HAlignGeneral, ExcelVAlign.VAlignTop)
-                        FillCellWithValue(oSheet, iCurrentRow, 3, oQuestionStats.Multiple.Total, ExcelHAlign.HAlignGeneral, ExcelVAlign.VAlignTop, ExcelHAlign.HAlignRight, WholeNumberFormat)
-                        FillCellWithValue(oSheet, iCurrentRow, 4, oQuestionStats.Multiple.Percent, ExcelHAlign.HAlignGeneral, ExcelVAlign.VAlignTop, ExcelHAlign.HAlignRight, Nothing)
+                        FillCellWithValue(oSheet, iCurrentRow, 2, oQuestionStats.Missing.Total + oQuestionStats.Multiple.Total, ExcelHAlign.HAlignGeneral, ExcelVAlign.VAlignTop, ExcelHAlign.HAlignRight, WholeNumberFormat)
+                        FillCellWithValue(oSheet, iCurrentRow, 3, oQuestionStats.Missing.Percent + oQuestionStats.Multiple.Percent, ExcelHAlign.HAlignGeneral, ExcelVAlign.VAlignTop, ExcelHAlign.HAlignRight, Nothing)
                         iCurrentRow = iCurrentRow + 1
                     End If
 
@@ -320,7 +318,7 @@ Partial Public Class Excel30
 
                 'after printing all of the items, move to the last row which was printed
                 'the number of rows printed in this loop is the larger of the printed columns.
-                iCurrentRowInSheet = iCurrentRowInSheet + 2
+                iCurrentRowInSheet = Max(iCurrentRowInSheet, iRows) + 2
 
             Next
 
