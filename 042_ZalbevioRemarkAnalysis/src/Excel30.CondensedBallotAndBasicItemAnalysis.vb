@@ -358,7 +358,7 @@ Partial Public Class Excel30
                     End If
                 Next kvpQuestionName
                 ' Increment the row:
-                iCurrentRow = iCurrentRow + 2
+                iCurrentRow = Math.Max(iCurrentRow, iMaxRow) + 2
 
             Next kvpVersion
 
