@@ -113,6 +113,7 @@ Partial Public Class Excel36
 
 				i += 3
 				If bDisplayPercent Then
+					n = i
 					' Percent spans two cells: the number, then a copy of it carrying the data
 					' bar.
 					oSheet(j, i, j, i + 1).Merge()
@@ -475,7 +476,7 @@ Partial Public Class Excel36
 				Dim my_Series As IChartSerie
 				my_Chart = oSheet.Charts.Add()
 				my_Series = my_Chart.Series.Add()
-				my_Chart.DataRange = oSheet(k, i, j + 1, i)
+				my_Chart.DataRange = oSheet(k, i, j, i)
 				' The series uses column i + 8, the percent-of-students column. That is why the
 				' axis maximum is 100.
 				my_Series.Values = oSheet(k, i + 8, j, i + 8)
