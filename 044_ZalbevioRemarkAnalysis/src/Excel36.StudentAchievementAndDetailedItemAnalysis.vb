@@ -458,7 +458,7 @@ Partial Public Class Excel36
 
             ' Column 1 supplies the answer labels as categories. The series values are replaced
             ' below with the percent column.
-            chart.DataRange = oSheet(iBaseDataStart, 1, iBaseDataStart + oQuestionStats.Answers.Count, 1)
+            chart.DataRange = oSheet(iBaseDataStart, 1, iBaseDataStart + oQuestionStats.Answers.Count - 1, 1)
 
             ' The percents are on a 0–100 scale, so the axis is fixed at 100 to make charts
             ' comparable across questions.
@@ -494,14 +494,12 @@ Partial Public Class Excel36
                     'Print additional information if needed, blank, missing, nothing, multiple selection
                     If oQuestionStats.Blank.Total > 0 Then
                         'print blank
-                        oSheet(iCurrentRow, 1, iCurrentRow, 2).Merge()
-
                         FillCellWithText(oSheet, iCurrentRow, 1, My.Resources.NoResponse, Syncfusion.XlsIO.ExcelHAlign.HAlignGeneral)
 
-                        FillCellWithValue(oSheet, iCurrentRow, 3, oQuestionStats.Blank.Total, Syncfusion.XlsIO.ExcelHAlign.HAlignGeneral, ,
+                        FillCellWithValue(oSheet, iCurrentRow, 2, oQuestionStats.Blank.Total, Syncfusion.XlsIO.ExcelHAlign.HAlignGeneral, ,
                                 Syncfusion.XlsIO.ExcelHAlign.HAlignRight, WholeNumberFormat)
 
-                        FillCellWithValue(oSheet, iCurrentRow, 4, oQuestionStats.Blank.Percent, Syncfusion.XlsIO.ExcelHAlign.HAlignGeneral, ,
+                        FillCellWithValue(oSheet, iCurrentRow, 3, oQuestionStats.Blank.Percent, Syncfusion.XlsIO.ExcelHAlign.HAlignGeneral, ,
                                                         Syncfusion.XlsIO.ExcelHAlign.HAlignRight)
 
                         iCurrentRow += 1
@@ -509,14 +507,12 @@ Partial Public Class Excel36
 
                     If oQuestionStats.Missing.Total + oQuestionStats.Multiple.Total > 0 Then
                         'print missing
-                        oSheet(iCurrentRow, 1, iCurrentRow, 2).Merge()
-
                         FillCellWithText(oSheet, iCurrentRow, 1, My.Resources.NumMissing, Syncfusion.XlsIO.ExcelHAlign.HAlignGeneral)
 
-                        FillCellWithValue(oSheet, iCurrentRow, 3, oQuestionStats.Multiple.Total, Syncfusion.XlsIO.ExcelHAlign.HAlignGeneral, ,
+                        FillCellWithValue(oSheet, iCurrentRow, 2, oQuestionStats.Missing.Total + oQuestionStats.Multiple.Total, Syncfusion.XlsIO.ExcelHAlign.HAlignGeneral, ,
                                                         Syncfusion.XlsIO.ExcelHAlign.HAlignRight, WholeNumberFormat)
 
-                        FillCellWithValue(oSheet, iCurrentRow, 4, oQuestionStats.Multiple.Percent, Syncfusion.XlsIO.ExcelHAlign.HAlignGeneral, ,
+                        FillCellWithValue(oSheet, iCurrentRow, 3, oQuestionStats.Missing.Percent + oQuestionStats.Multiple.Percent, Syncfusion.XlsIO.ExcelHAlign.HAlignGeneral, ,
                                                         Syncfusion.XlsIO.ExcelHAlign.HAlignRight)
 
                         iCurrentRow += 1
