@@ -63,7 +63,7 @@ Partial Public Class Excel36
                 Next
 
                 ' Leaves blank rows between versions.
-                iCurrentRow += 2
+                iCurrentRow = Math.Max(iCurrentRow, iCurrentTopRow - 2) + 2
             Next
 
             oSheet.AutofitColumn(1)
@@ -397,7 +397,7 @@ Partial Public Class Excel36
                     iNumOnRow += 1
                 Next
 
-                iCurrentRow += 2
+                iCurrentRow = Math.Max(iCurrentRow, iCurrentTopRow - 2) + 2
             Next
 
             oSheet.AutofitColumn(1)
