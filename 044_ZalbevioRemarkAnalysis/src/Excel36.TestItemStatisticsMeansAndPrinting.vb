@@ -187,8 +187,8 @@ Partial Public Class Excel36
             FillCellWithText(oSheet, iRow, 4, My.Resources.Mean, ExcelHAlign.HAlignCenter)
             ' Columns 5-7 hold the low code, the bar and the high code under one merged heading.
             oSheet.Range(iRow, 5, iRow, 7).Merge()
-            oSheet.Range(iRow, 1, iRow, 5).BorderAround(ExcelLineStyle.Medium)
-            oSheet.Range(iRow, 1, iRow, 5).CellStyle.Color = Me.HeaderBackgroundColor
+            oSheet.Range(iRow, 1, iRow, 7).BorderAround(ExcelLineStyle.Medium)
+            oSheet.Range(iRow, 1, iRow, 7).CellStyle.Color = Me.HeaderBackgroundColor
 
             ' Only the first group and its first version are reported here. Per-group means are in
             ' the analysis group report.
