@@ -423,11 +423,11 @@ Partial Public Class Excel36
         ReadPreferencesAndSettings(Preferences)
 
         ' This must run after ReadPreferencesAndSettings because it depends on iDecimalPlaces.
-        ' With 2 decimal places, two HZero characters follow HDot. With 0, nothing follows
-        ' HDot. A negative count makes New String throw, and Initialize has no Try, so that
+        ' With 2 decimal places, two HZero characters follow HDot. With 0, HDot is left
+        ' out. A negative count makes New String throw, and Initialize has no Try, so that
         ' exception reaches the caller.
-        Me.DecimalNumberFormat = WholeNumberFormat & HDot & New String(HZero, Me.iDecimalPlaces)
-        Me.PercentNumberFormat = HZero & HDot & New String(HZero, Me.iDecimalPlaces) & HPercent
+        Me.DecimalNumberFormat = WholeNumberFormat & If(Me.iDecimalPlaces = 0, String.Empty, HDot & New String(HZero, Me.iDecimalPlaces))
+        Me.PercentNumberFormat = HZero & If(Me.iDecimalPlaces = 0, String.Empty, HDot & New String(HZero, Me.iDecimalPlaces)) & HPercent
         Me.GeneralNumberFormat = Me.DecimalNumberFormat
         ' This flag is set last. If reading preferences or building the formats throws, the
         ' public methods still refuse to run, although the data fields above have already been
