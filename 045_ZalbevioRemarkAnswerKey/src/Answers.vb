@@ -107,9 +107,9 @@ Option Strict On
                 nSequence += 1
             Next
 
-            ' TrimEnd strips every trailing delimiter, so trailing empty choices are lost too:
-            ' choices "A", "", "" give "A".
-            sString = oBuilder.ToString.TrimEnd(Delimiter)
+            ' Only the final delimiter is removed, so trailing empty choices are kept:
+            ' choices "A", "", "" give "A,,".
+            sString = If(oBuilder.Length > 0, oBuilder.ToString(0, oBuilder.Length - 1), String.Empty)
 
             Return sString
         Catch
