@@ -51,7 +51,7 @@ Public Class GradeScale
         Try
             Dim _Return As New Text.StringBuilder
             For Each Score As GradeScaleItem In Me
-                _Return.Append(Score.MinScore & Delimiter)
+                _Return.Append(Score.MinScore.ToString(System.Globalization.CultureInfo.InvariantCulture) & Delimiter)
             Next
             Return _Return.ToString.TrimEnd(New Char() {Delimiter})
         Catch ex As Exception
@@ -166,7 +166,7 @@ Public Class GradeScale
                     For Each Item As GradeScaleItem In Me
                         CurrentNode = XmlDoc.CreateElement("KeyData")
                         CurrentNode.SetAttribute("Grade", Item.Grade)
-                        CurrentNode.SetAttribute("MinScore", Item.MinScore)
+                        CurrentNode.SetAttribute("MinScore", Item.MinScore.ToString(System.Globalization.CultureInfo.InvariantCulture))
                         XmlNode.AppendChild(CurrentNode)
                     Next
                     ' LastChild is the Data element, the only child appended to the document.
