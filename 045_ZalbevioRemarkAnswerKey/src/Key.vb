@@ -461,6 +461,7 @@ Public Class Key
                 If Utilities.SaveAnswerKey(FileName, Me, IsEncrypted, Exception, IsQuiet) Then
                     _FileName = FileName
                     bSuccessful = True
+                    RaiseEvent AfterSave()
                 End If
             End If
             Return bSuccessful
@@ -604,6 +605,7 @@ Public Class Key
                         End If
                     End If
 
+                    i += 1
                 Next
 
             Else
@@ -1188,7 +1190,7 @@ Public Class Key
                 If nColumn >= 0 Then
                     If nColumn > 0 Then
                         For Each Question As Question In _Questions.ToArray.Reverse
-                            If Question.IsGradedObjective OrElse Question.IsGradedSubjective Then
+                            If Question.IsGradedObjective Then
                                 Question.IsGradedObjective = False
                                 Question.IsGradedSubjective = False
                                 nColumn -= 1
