@@ -446,9 +446,8 @@ Public Function Index(ByVal oAllQuestions As Questions) As Integer
 End Function
 
 ''' <summary>
-''' Copies through Utilities.Copy, then rebuilds the copy's Objectives and Answers from this
-''' question's. Clearing first keeps the refill from stacking on top of whatever the copy
-''' already held.
+''' Copies through Utilities.Copy, then rebuilds the copy's Objectives from this question's.
+''' Clearing first keeps the refill from stacking on top of whatever the copy already held.
 ''' </summary>
 Public Function Copy() As Question
     Try
@@ -457,8 +456,6 @@ Public Function Copy() As Question
         ' The copy's objective list now holds the same Objective instances as this question,
         ' so shared objectives such as the overall one remain shared.
         qNew.Objectives.AddRange(Me.Objectives)
-        qNew.Answers.Clear()
-        qNew.Answers.AddRange(Me.Answers)
         Return qNew
 
     Catch ex As Exception
