@@ -44,6 +44,7 @@ Public Class ReportHeader
                     sw.Close()
                 End Using
                 File.Copy(fn_save, FileName, True)
+                File.Delete(fn_save)
                 Return True
             End If
         Catch ex As Exception
@@ -74,10 +75,8 @@ Public Class ReportHeader
                                 Dim sr_tokens() As String = sr_line.Split(New Char() {"="c}, 2)
                                 If sr_tokens.Length = 2 Then
                                     ' A key already present, whether from Reset or an earlier
-                                    ' line, keeps its value.
-                                    If Not Me.ContainsKey(sr_tokens(0)) Then
-                                        Me.Add(sr_tokens(0), sr_tokens(1))
-                                    End If
+                                    ' line, takes the value from this line.
+                                    Me(sr_tokens(0)) = sr_tokens(1)
                                 End If
                             Else
                                 ' If the first line is not the header, reading stops and only
