@@ -102,9 +102,12 @@ Public Function Remove(ByVal SubKey As String) As Boolean
                 Dim regkey As RegistryKey = Registry.CurrentUser.OpenSubKey(sRegistryKey, True)
 
                 If (regkey IsNot Nothing) Then
-                    regkey.DeleteValue(SubKey)
-                    oScaledScores.Remove(SubKey)
-                    regkey.Close()
+                    Try
+                        regkey.DeleteValue(SubKey)
+                        oScaledScores.Remove(SubKey)
+                    Finally
+                        regkey.Close()
+                    End Try
                     RaiseEvent Reload()
                     Return True
                 End If
@@ -131,9 +134,8 @@ Public Function UpdateKey(ByVal OldKey As String, ByVal NewKey As String) As Boo
             ' Read before Remove, which drops it from the cache. Reload fires twice, once per
             ' step.
             Dim sScaledScore As String = oScaledScores.Item(OldKey)
-            Remove(OldKey)
-            Add(NewKey, sScaledScore)
-            Return True
+            If (NewKey.Trim() <> OldKey.Trim()) AndAlso oScaledScores.ContainsKey(NewKey.Trim()) Then Return False
+            Return Remove(OldKey) AndAlso Add(NewKey, sScaledScore)
         End If
     Catch ex As Exception
         Throw
