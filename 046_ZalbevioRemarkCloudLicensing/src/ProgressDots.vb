@@ -70,7 +70,15 @@ Public Class ProgressDots
     canvas = New Bitmap(canvasWidth, canvasHeight)
     canvasGraphics = Graphics.FromImage(canvas)
     container.Image = canvas
+    AddHandler container.Disposed, AddressOf Container_Disposed
 
+  End Sub
+
+  ' release the timer and drawing resources together with the box that shows them
+  Private Sub Container_Disposed(sender As Object, e As EventArgs)
+    progressTimer.Dispose()
+    canvasGraphics.Dispose()
+    canvas.Dispose()
   End Sub
 
   ' IsRunning property
@@ -87,6 +95,7 @@ Public Class ProgressDots
   Public Sub Start()
     ' Start must run before the first tick, because AnimateProgress indexes this array.
     dotLocations = New Decimal(DotCount - 1) {} ' we will hold x-coordinates for dots
+    isStopping = False ' a pending stop is cancelled
     ResetProgressDots()
     progressTimer.Start()
   End Sub
