@@ -1239,15 +1239,19 @@ Public Class SoftwareAuthentication
                     Using oWarningToast As New WarningToast(sWarningMessage)
                         oWarningToast.IsCritical = bIsCritical
 
-                        If oActiveWarningToasts.Count > 0 Then
-                            oWarningToast.StartupLocation = New Point(oActiveWarningToasts.Last.Left, oActiveWarningToasts.Last.Top - oWarningToast.Height)
-                        End If
+                        SyncLock oActiveWarningToasts
+                            If oActiveWarningToasts.Count > 0 Then
+                                oWarningToast.StartupLocation = New Point(oActiveWarningToasts.Last.Left, oActiveWarningToasts.Last.Top - oWarningToast.Height)
+                            End If
 
-                        oActiveWarningToasts.Add(oWarningToast)
+                            oActiveWarningToasts.Add(oWarningToast)
+                        End SyncLock
 
                         Dim oResult As DialogResult = oWarningToast.ShowDialog
 
-                        oActiveWarningToasts.Remove(oWarningToast)
+                        SyncLock oActiveWarningToasts
+                            oActiveWarningToasts.Remove(oWarningToast)
+                        End SyncLock
                     End Using
                 End If
 
