@@ -91,7 +91,7 @@ Public Class SoftwareUpdates
 	Public Property DismissedBannerNotifications As String
            Get
 			' Distinct collapses duplicates that repeated AddRange calls leave in the list.
-			Return String.Join(vbLf, Cloud.dismissedBanners.Distinct.ToArray)
+			Return String.Join(ChrW(11), Cloud.dismissedBanners.Distinct.ToArray)
            End Get
            Set(value As String)
                If value Is Nothing Then value = String.Empty
@@ -287,6 +287,7 @@ Public Class SoftwareUpdates
                            ' busy stays set until the form's Disposed handler runs.
                            If _IsModal Then
                                Dim d As DialogResult = fResponse.ShowDialog(sourceRequester.hWnd)
+                               fResponse.Dispose()
                                isBusy = False
                            Else
                                fResponse.Show(sourceRequester.hWnd)
