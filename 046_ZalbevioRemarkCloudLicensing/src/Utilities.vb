@@ -132,7 +132,7 @@ Friend Module Utilities
             ' in the theme's disabled color, with Common.ClipboardData removed.
             button.Text = String.Empty
             Using sb As New SolidBrush(GetDisabledButtonTextColor(Theme))
-                e.Graphics.DrawString(Original.Replace(Common.ClipboardData, String.Empty), button.Font, sb, e.ClipRectangle, oFormat)
+                e.Graphics.DrawString(Original.Replace(Common.ClipboardData, String.Empty), button.Font, sb, button.ClientRectangle, oFormat)
             End Using
         Catch ex As Exception
             ' Restores the stored text if drawing failed after Text was cleared.
@@ -389,7 +389,9 @@ Friend Module Utilities
                             Dim x As Int32 = CInt(systemNameLabel.Right - sz.Width - 4)
                             Dim y As Int32 = systemNameLabel.Top + systemNameLabel.Height + 1
 
-                            canvas.DrawString(sourceRequester.FingerPrint.ToUpper, f, New SolidBrush(Color.DarkGray), New Point(x, y))
+                            Using brush As New SolidBrush(Color.DarkGray)
+                                canvas.DrawString(sourceRequester.FingerPrint.ToUpper, f, brush, New Point(x, y))
+                            End Using
                         End Using
                     End If
 
