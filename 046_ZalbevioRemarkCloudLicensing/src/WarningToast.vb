@@ -307,10 +307,10 @@ Public Class WarningToast
 
     Private Sub oAnimationWorker_DoWork(ByVal sender As System.Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles oAnimationWorker.DoWork
 
-        ' AnimateWindow blocks this worker thread for the whole 1000 ms hide. CancellationPending
-        ' is read only afterwards, so a pointer move during the fade still lets the window hide
-        ' fully. The window is restored in RunWorkerCompleted.
-        AnimateWindow(CType(e.Argument, IntPtr), FadeOutTime, AW_HIDE Or AnimationMethod.Blend Or AnimationMethod.Slide Or AnimationDirection.Down)
+        ' AnimateWindow runs on the UI thread that owns the window and blocks this worker for the
+        ' whole 1000 ms hide. CancellationPending is read only afterwards, so a pointer move during
+        ' the fade still lets the window hide fully. The window is restored in RunWorkerCompleted.
+        Me.Invoke(New Action(Sub() AnimateWindow(CType(e.Argument, IntPtr), FadeOutTime, AW_HIDE Or AnimationMethod.Blend Or AnimationMethod.Slide Or AnimationDirection.Down)))
 
         If oAnimationWorker.CancellationPending Then
             'if cancel set on this worker then go back to normal animation
