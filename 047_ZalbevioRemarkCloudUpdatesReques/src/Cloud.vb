@@ -230,6 +230,7 @@ Module Cloud
                         End If
                         ' The path is relative and is resolved against BaseAddress. If that
                         ' address does not end in a slash, its last segment is replaced.
+                        bIsBusy = True
                         oRequestLatestVersionWorker.RunWorkerAsync("updates/check" + sArguments)
                         Return True
                     Else
@@ -263,6 +264,7 @@ Module Cloud
                         End If
                         ' The path is relative and is resolved against BaseAddress. If that
                         ' address does not end in a slash, its last segment is replaced.
+                        bIsBusy = True
                         oRequestNotificationsWorker.RunWorkerAsync("banners/check" + sArguments)
                         Return True
                     Else
@@ -287,8 +289,8 @@ Module Cloud
         Try
             If Not e.Argument Is Nothing Then
                 Dim sRequestURI As String = CStr(e.Argument)
-                ' The busy flag is raised on the worker thread, not when the request is
-                ' queued.
+                ' The busy flag is already raised when the request is queued, and is set
+                ' again here on the worker thread.
                 bIsBusy = True
                 Using oWebClient As New HttpClient
                     ' The setting is capped at 60 seconds. A larger Timeout value has no
@@ -387,6 +389,7 @@ Module Cloud
                     fSoftwareUpdate.BannerItems = oItem.Banners
                     If oRequester.IsModal Then
                         fSoftwareUpdate.ShowDialog(oRequester.hWnd)
+                        fSoftwareUpdate.Dispose()
                         ' For a modeless window the busy flag stays set until
                         ' fSoftwareUpdate_FormClosed clears it.
                         bIsBusy = False
@@ -460,10 +463,11 @@ Module Cloud
                     If oDismissedBanners.Count > 0 Then
                         For X As Int32 = oDismissedBanners.Count - 1 To 0 Step -1
                             Dim sDismissedID As String = oDismissedBanners.Item(X)
+                            Dim oDismissedVersion As System.Version = Nothing
                             ' Drops remembered IDs the server no longer sends, so the list
                             ' does not grow without end. This match ignores case, but the
                             ' filter below does not.
-                            If oItems.Find(Function(_Banner As APIBannerItem) String.Compare(_Banner.ID, sDismissedID, True) = 0) Is Nothing Then
+                            If Not System.Version.TryParse(sDismissedID, oDismissedVersion) AndAlso oItems.Find(Function(_Banner As APIBannerItem) String.Compare(_Banner.ID, sDismissedID, True) = 0) Is Nothing Then
                                 oDismissedBanners.RemoveAt(X)
                             End If
                         Next
