@@ -338,7 +338,7 @@ Public Class frmResponse
                         Me.Text = My.Resources.LabelCommunicationError
                     End If
 
-                    Me.lblDownloadProgress.Text = String.Format(My.Resources.LabelProgressRetryDownload, CType(iErrorRetryCount + 1, String), CType(MaxDownloadErrorRetryCount, String))
+                    Me.lblDownloadProgress.Text = String.Format(My.Resources.LabelProgressRetryDownload, CType(iErrorRetryCount, String), CType(MaxDownloadErrorRetryCount, String))
                 Else
                     Me.cmdDownloadInstall.Enabled = _IsDownloadEnabled
 
@@ -373,15 +373,20 @@ Public Class frmResponse
     ''' <remarks></remarks>
     Private Sub oWebClient_DownloadProgressChanged(sender As Object, e As System.Net.DownloadProgressChangedEventArgs) Handles oWebClient.DownloadProgressChanged
         Try
+            Dim bIsTotalKnown As Boolean = e.TotalBytesToReceive > 0
             Dim dPercentCompleted As Double = Double.Parse(e.BytesReceived.ToString()) / Double.Parse(e.TotalBytesToReceive.ToString()) * 100
 
-            Me.Text = Integer.Parse(Math.Truncate(dPercentCompleted).ToString()) & "% - " & String.Format(My.Resources.Title, oRequester.ProductName)
+            If bIsTotalKnown Then
+                Me.Text = Integer.Parse(Math.Truncate(dPercentCompleted).ToString()) & "% - " & String.Format(My.Resources.Title, oRequester.ProductName)
+            End If
 
             If Not Me.lblDownloadProgress.Text.Equals(My.Resources.LabelProgressDownloading) Then
                 Me.lblDownloadProgress.Text = My.Resources.LabelProgressDownloading
             End If
 
-            Me.pgbDownload.Value = Integer.Parse(Math.Truncate(dPercentCompleted).ToString())
+            If bIsTotalKnown Then
+                Me.pgbDownload.Value = Integer.Parse(Math.Truncate(dPercentCompleted).ToString())
+            End If
 
         Catch ex As Exception
             ' Don't care for now.
