@@ -120,6 +120,7 @@ Public Class Generator
         Dim bMissingIDRecord As Boolean, bInvalidVersionRecord As Boolean, bTemplateIsInvalid As Boolean
         Dim bCancelled As Boolean
         Try
+            _AssumptionMessages.Clear()
             Using oTemplate As Template.Template = Template.Template.Get("YOUR_SIGNATURE", "YOUR_PASSWORD")
                 Dim sTemplateFileName As String = oIO.TemplateName
                 If (File.Exists(sTemplateFileName) AndAlso oTemplate.Read(sTemplateFileName, False)) Then
@@ -162,13 +163,14 @@ Public Class Generator
                     ' Rows go to a temporary file first, so the target file is only replaced
                     ' after the warnings are accepted.
                     Dim sTempFileName As String = FileIO.FileSystem.GetTempFileName()
+                    Try
                     Using swWriter As New StreamWriter(sTempFileName)
                         Dim sTemp As Object
                         For iRowIndex As Integer = oIO.FirstRow To oIO.LastRow
                             sTemp = Nothing
                             oGrid.GetText(iColStudentIDIndex, iRowIndex, sTemp)
 
-                            sCurrentRecord.Append(sTemp.ToString & ",")
+                            sCurrentRecord.Append(sTemp.ToString.Replace(",", "-") & ",")
                             ' One blank ID anywhere is enough to raise a single warning after
                             ' all rows are written.
                             bMissingIDRecord = bMissingIDRecord OrElse String.IsNullOrWhiteSpace(sTemp.ToString)
@@ -226,8 +228,10 @@ Public Class Generator
                             File.Copy(sTempFileName, oIO.FileName, True)
                             bResult = True
                         End If
-                        File.Delete(sTempFileName)
                     End If         'END IF file exists
+                    Finally
+                        File.Delete(sTempFileName)
+                    End Try
                 Else
                     ' Caught by the general handler below, so Save returns False.
                     Throw New Exception(My.Resources.TemplateLoadFailed)    'bail. if we can't find the template anyway
