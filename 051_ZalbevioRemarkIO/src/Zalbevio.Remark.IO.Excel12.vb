@@ -434,6 +434,10 @@ Public Class Excel12
                                                     ' case-sensitively. frameCount is only refreshed
                                                     ' when a new file is loaded.
                                                     If oImage Is Nothing OrElse Not String.Equals(oImage.Tag.ToString, sValue) Then
+                                                        If oImage IsNot Nothing Then
+                                                            oImage.Dispose()
+                                                            oImage = Nothing
+                                                        End If
                                                         oImage = New System.Drawing.Bitmap(sValue)
                                                         oImage.Tag = sValue
                                                         frameCount = oImage.GetFrameCount(FrameDimension.Page)
@@ -619,11 +623,11 @@ Public Class Excel12
                                     ' load the data
                                     For iOriginRowIdx As Integer = usedRange.Row + 1 To usedRange.LastRow
                                         If worksheet.Contains(iOriginRowIdx, iOriginColumnIdx) Then
-                                            ' The grid row is the sheet row minus one, so with
-                                            ' the header on sheet row 1, sheet row 2 lands in
+                                            ' The grid row counts from the header row, so the
+                                            ' first sheet row below the header lands in
                                             ' grid row 1. Absent cells are skipped, leaving
                                             ' whatever the grid cell held before.
-                                            Call oGrid.SetText(GridColumn, iOriginRowIdx - 1, worksheet.GetValueRowCol(iOriginRowIdx, iOriginColumnIdx))
+                                            Call oGrid.SetText(GridColumn, iOriginRowIdx - usedRange.Row, worksheet.GetValueRowCol(iOriginRowIdx, iOriginColumnIdx))
                                         End If
                                     Next iOriginRowIdx
 
