@@ -73,7 +73,7 @@ Friend Class DocumentFonts
 
 		' The QuickPDF library will return HTML encoded text for chars >= 255, substituting for complex strings with a subset version. Therefore we
 		' need to check to see if we need a subset font version, if the data included chars > 255
-		If IsSubsettedFontRequired(text) Then
+		If IsSubsettedFontRequired(text) AndAlso GetFontFamily(fontKey) <> FontFamily.Japanese AndAlso GetFontFamily(fontKey) <> FontFamily.Korean Then
 			Return AddFontSubset(library, text, fontKey)
 		End If
 
