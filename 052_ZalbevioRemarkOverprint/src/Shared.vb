@@ -17,7 +17,7 @@ Friend Module [Shared]
     Friend pdfLibraryLocation As String = Path.Combine(My.Application.Info.DirectoryPath, "DebenuPDFLibraryDLL1212.dll")
 
     ''' <summary>
-    ''' Maps image bytes, read as UTF-16 text, to the temp PNG written for them, so the same
+    ''' Maps image bytes, encoded as Base64 text, to the temp PNG written for them, so the same
     ''' bytes reuse one file.
     ''' </summary>
     Friend imageFiles As New Dictionary(Of String, String)
@@ -104,21 +104,22 @@ Friend Module [Shared]
                 Return String.Empty
             End If
 
-            Dim cacheKey As String = System.Text.Encoding.Unicode.GetString(bytes)
+            Dim cacheKey As String = Convert.ToBase64String(bytes)
             If (imageFiles.ContainsKey(cacheKey)) Then
                 Return imageFiles(cacheKey)
             End If
 
             Dim filename As String = String.Empty
             Using ms As New MemoryStream(bytes)
-                Dim image As Drawing.Image = Drawing.Image.FromStream(ms)
-                ' Random names are retried until one does not exist, so an earlier file is
-                ' never overwritten.
-                Do
-                    filename = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName + ".png")
-                Loop Until ((Not File.Exists(filename)))
-                ' Always written as PNG, whatever format the bytes held.
-                image.Save(filename, ImageFormat.Png)
+                Using image As Drawing.Image = Drawing.Image.FromStream(ms)
+                    ' Random names are retried until one does not exist, so an earlier file is
+                    ' never overwritten.
+                    Do
+                        filename = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName + ".png")
+                    Loop Until ((Not File.Exists(filename)))
+                    ' Always written as PNG, whatever format the bytes held.
+                    image.Save(filename, ImageFormat.Png)
+                End Using
             End Using
 
             imageFiles(cacheKey) = filename
