@@ -261,7 +261,13 @@ Public Class TextElement
 	End Function
 
 	Friend Shared Function ReverseText(text As String) As String
-		Return New String(text.Reverse().ToArray())
+		Dim elements As New List(Of String)
+		Dim enumerator = System.Globalization.StringInfo.GetTextElementEnumerator(text)
+		While enumerator.MoveNext()
+			elements.Add(enumerator.GetTextElement())
+		End While
+		elements.Reverse()
+		Return String.Concat(elements)
 	End Function
 
 	Friend Shared Function ApplyTextOrder(text As String) As String
