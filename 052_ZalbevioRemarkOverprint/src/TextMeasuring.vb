@@ -43,9 +43,9 @@ Friend Class TextMeasuring
     ''' Returns the size of a single character (font height and average width), not including character spacing.
     ''' </summary>
     Friend Function GetSingleCharacterSize(ByVal documentFonts As DocumentFonts, ByVal textSizeCache As IDictionary(Of String, Size), ByVal textElement As TextElement) As Size
-        ' This entry is keyed on the font alone, so every element using the same font shares
-        ' it.
-        Dim textKey As String = GetPropertyStateCache(textElement.Font)
+        ' This entry is keyed on the font and the element kind, so every element of the same
+        ' kind using the same font shares it.
+        Dim textKey As String = GetPropertyStateCache(textElement.Font, textElement.IsBubbleElement)
         If textSizeCache.ContainsKey(textKey) Then
             Return textSizeCache(textKey)
         Else
@@ -89,7 +89,7 @@ Friend Class TextMeasuring
     ''' Calculates the rectangle necessary to contain the text data.
     ''' </summary>
     Friend Function GetTextSize(ByVal documentFonts As DocumentFonts, ByVal textSizeCache As IDictionary(Of String, Size), ByVal textElement As TextElement, ByVal maxWidth As Integer) As Size
-        Dim textKey As String = GetPropertyStateCache(maxWidth, textElement.Font, textElement.Data, textElement.CharacterSpacing, textElement.WrapText)
+        Dim textKey As String = GetPropertyStateCache(maxWidth, textElement.Font, textElement.Data, textElement.CharacterSpacing, textElement.WrapText, textElement.IsBubbleElement)
         If textSizeCache.ContainsKey(textKey) Then
             Return textSizeCache(textKey)
         Else
