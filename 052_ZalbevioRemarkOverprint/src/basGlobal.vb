@@ -90,23 +90,24 @@ Module basGlobal
                 Return String.Empty
             End If
 
-            ' The raw bytes, read as UTF-16, form the cache key, so identical image content
+            ' The raw bytes, encoded as Base64, form the cache key, so identical image content
             ' returns the same temporary PNG.
-            Dim key = Encoding.Unicode.GetString(bytes)
+            Dim key = Convert.ToBase64String(bytes)
             If imageFiles.ContainsKey(key) Then
                 Return imageFiles(key)
             End If
 
             Dim filePath As String = String.Empty
             Using ms As MemoryStream = New MemoryStream(bytes)
-                Dim img As Image = Image.FromStream(ms)
-                ' Random names are drawn until one is not already taken in the temp folder.
-                Do
-                    filePath = System.IO.Path.Combine(Path.GetTempPath(),
-                            System.IO.Path.GetRandomFileName() & ".png")
-                Loop While File.Exists(filePath)
+                Using img As Image = Image.FromStream(ms)
+                    ' Random names are drawn until one is not already taken in the temp folder.
+                    Do
+                        filePath = System.IO.Path.Combine(Path.GetTempPath(),
+                                System.IO.Path.GetRandomFileName() & ".png")
+                    Loop While File.Exists(filePath)
 
-                img.Save(filePath, ImageFormat.Png)
+                    img.Save(filePath, ImageFormat.Png)
+                End Using
             End Using
 
             imageFiles(key) = filePath
