@@ -319,7 +319,7 @@ Public NotInheritable Class InputMask
 
             Case MaskCharacterAlphanumeric
                 ' Alpha-Numeric character validation (When casing is disabled)
-                validationEx = New System.Text.RegularExpressions.Regex("[a-zA-Z\d|\.]")
+                validationEx = New System.Text.RegularExpressions.Regex("[a-zA-Z\d\.]")
 
             Case MaskCharacterHex
                 ' Hexidecimal character validation
