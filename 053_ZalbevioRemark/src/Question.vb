@@ -497,8 +497,9 @@ Public Class Question
     Dim result As Boolean
     If Not field.IsLinked() Then
       ' assign all the answers to this instance
-      _Answers.Clear()
-      _Answers.AddRange(answers)
+      Me.Answers.Clear()
+      Me.Answers.AddRange(answers)
+      result = True
     Else
       Dim expGroup As Integer = DirectCast(field, OMRField).LinkGroup
       Dim idx As Integer = ReturnIndex()
@@ -648,9 +649,9 @@ Finish:
       result = True
     Else
       Dim field As Field = Utilities.GetField(Me, True)
-      If Not field.IsLinked() AndAlso index < Questions.Count Then
-        NAChoice = index
-        result = True
+      If Not field.IsLinked() Then
+        result = index < Answers.Count
+        If result Then NAChoice = index
       Else
 
         Dim expGroup As Integer = DirectCast(field, OMRField).LinkGroup
@@ -710,9 +711,8 @@ Finish:
               startCol = .StartCol
               endCol = .StartCol + (.NumCols - 1) * .ColGap
               startRow = .StartRow
-              ' With this loop, idx 0 and idx 1 both give StartRow, and each index above 1 adds
-              ' one RowGap.
-              For count = 2 To idx
+              ' With this loop, idx 0 gives StartRow, and each index above 0 adds one RowGap.
+              For count = 1 To idx
                 startRow += .RowGap
               Next
               endRow = startRow
@@ -720,19 +720,20 @@ Finish:
               startRow = .StartRow
               endRow = .StartRow + (.NumRows - 1) * .RowGap
               startCol = .StartCol
-              For count = 2 To idx
+              For count = 1 To idx
                 startCol += .ColGap
               Next
               endCol = startCol
           End Select
         Case Template.OMRFieldType.Boolean
+          count = -1
           If .Orientation = Template.FieldOrientation.Horizontal Then
             row = .StartRow
             For iRow = 1 To .NumRows
               col = .StartCol
               For iCol = 1 To .NumCols
                 count += 1
-                ' count starts at 0 and rises once per cell, so the first cell matches idx 1. If
+                ' count starts at -1 and rises once per cell, so the first cell matches idx 0. If
                 ' no cell matches, the ByRef outputs keep the caller's values and True is still
                 ' returned.
                 If count = idx Then
