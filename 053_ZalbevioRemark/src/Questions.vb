@@ -118,6 +118,7 @@ Public Class Questions
     If updatedQuestion < Me.Count Then
       ' remove the extra questions
       For idx As Integer = Me.Count - 1 To updatedQuestion Step -1
+        RemoveHandler Me.Item(idx).GetParent, AddressOf Item_GetParent
         MyBase.RemoveAt(idx)
       Next
     ElseIf updatedQuestion > Me.Count Then
@@ -143,7 +144,7 @@ Public Class Questions
         If updatedChoice < Me.Item(idxQuestion).Answers.Count Then
           ' remove the extra choices
           For idxChoice As Integer = Me.Item(idxQuestion).Answers.Count - 1 To updatedChoice Step -1
-            Me.Item(idxQuestion).Answers.RemoveAt(idxChoice)
+            Me.Item(idxQuestion).Answers.Remove(idxChoice)
           Next
         ElseIf updatedChoice > Me.Item(idxQuestion).Answers.Count Then
           ' add the missing choices
