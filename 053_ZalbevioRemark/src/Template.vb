@@ -660,7 +660,7 @@ fieldMatch As Func(Of Field, Boolean)
 
     Dim templateDir = IO.Path.GetDirectoryName(templateFile)
     ' A missing target folder is created before saving.
-    If Not IO.Directory.Exists(templateDir) Then
+    If Not String.IsNullOrEmpty(templateDir) AndAlso Not IO.Directory.Exists(templateDir) Then
       IO.Directory.CreateDirectory(templateDir)
     End If
 
@@ -975,8 +975,8 @@ fieldMatch As Func(Of Field, Boolean)
         itemIndex += _Page.Fields(fieldCounter).ItemCount()
       Next
       itemIndex += If(start,
-        Math.Abs(CInt(_Page.ItemCount() > 0)),
-        _Page.ItemCount())
+        Math.Abs(CInt(_Page.Fields(fieldIndex).ItemCount() > 0)),
+        _Page.Fields(fieldIndex).ItemCount())
     End If
 
     Return itemIndex
@@ -1031,8 +1031,8 @@ fieldMatch As Func(Of Field, Boolean)
 
   ' NewIndexNode - Here we begin a series of functions and helper functions for dealing with the item array
   Public Function GetItemName(ByVal itemIndex As Integer) As String
-    ' Throws when itemIndex is out of range. The name is the uniquified one, so it may carry a
-    ' numeric suffix.
+    ' Throws when itemIndex is past the last item; a negative one gives the first name. The name
+    ' is the uniquified one, so it may carry a numeric suffix.
     Dim itemNames As List(Of String) = Me.GetItemNames(itemIndex, itemIndex)
     Return itemNames(0)
   End Function
@@ -1142,6 +1142,7 @@ fieldMatch As Func(Of Field, Boolean)
   End Function
 
   Public Overloads Function GetItemNames(Optional startIndex As Integer = -1, Optional endIndex As Integer = -1, Optional asQuestionText As Boolean = False) As List(Of String)
+    If startIndex < 0 Then startIndex = 0
     Return GetItemsByName(startIndex, endIndex, asQuestionText).Keys.ToList
   End Function
 
@@ -1168,7 +1169,8 @@ fieldMatch As Func(Of Field, Boolean)
     Dim totalQuestions As Integer = QuestionCount()
     Dim questionNames As List(Of String) = New List(Of String)(totalQuestions)
 
-    If endIndex < 0 Then endIndex = ItemCount() - 1
+    If startIndex < 0 Then startIndex = 0
+    If endIndex < 0 Then endIndex = totalQuestions - 1
     If endIndex < startIndex Then endIndex = startIndex
     ' Bounds here are checked against QuestionCount, not ItemCount.
     If startIndex < 0 OrElse startIndex > totalQuestions - 1 OrElse endIndex > totalQuestions - 1 Then Throw New InvalidOperationException(My.Resources.ExceptionInvalidQuestion)
