@@ -55,6 +55,7 @@ Public Class QuestionPoints
 
                 End Try
 
+                Dim fetched As Answers = answers
                 If answers Is Nothing OrElse answers.Count = 0 Then answers = q.Answers
 
                 If answers IsNot Nothing AndAlso answers.Any Then
@@ -63,7 +64,7 @@ Public Class QuestionPoints
 
                 End If
 
-                DirectCast(answers, Open.Disposable.DisposableBase).Dispose()
+                If fetched IsNot Nothing Then DirectCast(fetched, Open.Disposable.DisposableBase).Dispose()
 
                 Return maximum
 
@@ -162,7 +163,7 @@ Public Class TimingMarks
     End Sub
 
     ''' <summary>
-    ''' Fields are read in the order Top,Left,Height,Width. A piece that does not split into exactly
+    ''' Fields are read in the order Left,Top,Width,Height. A piece that does not split into exactly
     ''' four fields is skipped. Val gives 0 for text with no leading number, and CShort throws on
     ''' values outside the Short range.
     ''' </summary>
@@ -174,9 +175,9 @@ Public Class TimingMarks
             Dim current = Split(markItem, propertyDelimiter)
             If UBound(current) = 3 Then
                 Me.Add(New TimingMark() With
-                        {.Top = CShort(Val(current(0))),
-                        .Left = CShort(Val(current(1))), .Height = CShort(Val(current(2))),
-                        .Width = CShort(Val(current(3)))})
+                        {.Left = CShort(Val(current(0))),
+                        .Top = CShort(Val(current(1))), .Width = CShort(Val(current(2))),
+                        .Height = CShort(Val(current(3)))})
             End If
         Next
     End Sub
