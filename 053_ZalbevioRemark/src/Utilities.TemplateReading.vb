@@ -113,7 +113,7 @@ Next
         ' The two-decimal paper sizes are matched as text and replaced by three-decimal ones.
         ' For example, 8.28 x 11.72 becomes 8.268 x 11.693, which is A4 in inches. This runs
         ' even when the section was empty.
-        Select Case formTemplate.PageWidth & "x" & formTemplate.PageHeight
+        Select Case formTemplate.PageWidth.ToString(System.Globalization.CultureInfo.InvariantCulture) & "x" & formTemplate.PageHeight.ToString(System.Globalization.CultureInfo.InvariantCulture)
             Case "8.28x11.72"
                 formTemplate.PageWidth = 8.268
                 formTemplate.PageHeight = 11.693
