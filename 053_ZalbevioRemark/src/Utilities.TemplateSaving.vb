@@ -129,7 +129,7 @@ Partial Friend Module Utilities
 
     ' This method has been modified to support the new UNICODE format, as well as continuing to work with template files that were created with Template Designer 6.5, which doesn't support UNICODE.
     ' As STMO does not support unicode, provide option to force save the stream in system default encoding.
-    Friend Function SaveTemplate(ByVal outputStream As Stream, ByVal template As Template, ByRef isTemplateInvalid As Boolean, ByVal warningMessage As String, ByVal registerFields As Boolean, ByVal includeImages As Boolean, ByVal forceSystemDefaultEncoding As Boolean) As Boolean
+    Friend Function SaveTemplate(ByVal outputStream As Stream, ByVal template As Template, ByRef isTemplateInvalid As Boolean, ByRef warningMessage As String, ByVal registerFields As Boolean, ByVal includeImages As Boolean, ByVal forceSystemDefaultEncoding As Boolean) As Boolean
         Dim tempFileName As String = String.Empty
 
         Try
