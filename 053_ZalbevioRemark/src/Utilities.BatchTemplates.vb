@@ -337,11 +337,12 @@ Partial Friend Module Utilities
 			' Example: {"2", "10", "7"} gives 10.
 			rooNum = Val(values.First())
 		End If
-		For valueIndex = 1 To values.Count - 1
-			rooStatus = Val(values(valueIndex))
+		valueIndex = 0
+		For rooIndex As Integer = 1 To values.Count - 1
+			rooStatus = Val(values(rooIndex))
 			If rooStatus > rooNum Then
-				rooNum = Val(values(valueIndex))
-				valueIndex = valueIndex
+				rooNum = Val(values(rooIndex))
+				valueIndex = rooIndex
 			End If
 		Next
 
@@ -356,11 +357,12 @@ Partial Friend Module Utilities
 		If values.Any Then
 			rooNum = Val(values.First())
 		End If
-		For valueIndex = 1 To values.Count - 1
-			rooStatus = Val(values(valueIndex))
+		valueIndex = 0
+		For rooIndex As Integer = 1 To values.Count - 1
+			rooStatus = Val(values(rooIndex))
 			If rooStatus < rooNum Then
-				rooNum = Val(values(valueIndex))
-				valueIndex = valueIndex
+				rooNum = Val(values(rooIndex))
+				valueIndex = rooIndex
 			End If
 		Next
 		Return rooNum
