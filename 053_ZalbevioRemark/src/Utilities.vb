@@ -153,7 +153,7 @@ Partial Friend Module Utilities
 						For questionIndex As Integer = 0 To startField.Questions.Count - 1
 							If (codeString(questionIndex).Length > 0) Then
 								Dim codeIndex As Integer = 1
-								Dim duplicate As Boolean
+								Dim duplicate As Boolean = False
 								codeString(questionIndex) = codeString(questionIndex).TrimEnd(New Char() {CChar(vbTab)})
 
 								delimStr = Split(codeString(questionIndex), vbTab)
@@ -328,7 +328,7 @@ Partial Friend Module Utilities
 		tempFolderPath = Path.GetTempPath
 		' Compares only the leading part of the folder with the temp path, case-insensitively,
 		' so temp subfolders count too.
-		fileFolderPath = Left(Path.GetDirectoryName(fileName), tempFolderPath.Length)
+		fileFolderPath = Left(Path.GetDirectoryName(fileName) & Path.DirectorySeparatorChar, tempFolderPath.Length)
 		Return String.Compare(tempFolderPath, fileFolderPath, StringComparison.InvariantCultureIgnoreCase) = 0
 	End Function
 
