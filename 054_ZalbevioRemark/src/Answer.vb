@@ -193,7 +193,7 @@ Public Class Answers
     Public Overloads Function Add(ByVal sChoices As String, ByVal sNumericValues As String, ByVal Delimiter As Char) As Boolean
         Try
             ' if we have values, then use them 
-            If IsNumeric(sNumericValues.Replace(Delimiter.ToString(), String.Empty)) Then
+            If Array.TrueForAll(sNumericValues.Split(Delimiter), Function(s As String) IsNumeric(s)) Then
                 ' If the choice and value counts differ, nothing is added and False is returned.
                 ' There is no fallback to positions.
                 Return Me.Add(sChoices.Split(Delimiter), Array.ConvertAll(sNumericValues.Split(Delimiter), Function(s As String) Val(s)))
