@@ -135,8 +135,8 @@ Module Externs
         ByRef iNumTimingMarks As Short, _
         ByVal iStartRow As Short, _
         ByVal iStartCol As Short, _
-        ByVal iEndRow As Short, _
-        ByVal iEndCol As Short) As Short
+        ByRef iEndRow As Short, _
+        ByRef iEndCol As Short) As Short
     End Function
 
     ''' <summary>
@@ -300,13 +300,13 @@ Module Externs
         ByVal NumColumns As Short, ByVal ColumnWidth As Single, _
         ByRef PageArr() As Short, ByRef PageTimingArr() As Page.rooReadArea, ByRef iNumTimingMarks As Short, _
         ByVal StartRow As Short, ByVal StartCol As Short, _
-        ByVal EndRow As Short, ByVal EndCol As Short) As Short
+        ByRef EndRow As Short, ByRef EndCol As Short) As Short
         ' ColumnWidth is sent as a 4-byte Single and applies to every column on the page.
         Try
             ' StartRow and StartCol are 1-based. A StartCol of 1 begins at the left edge of the
             ' page, and a larger value skips the first StartCol - 1 columns. PageArr,
-            ' PageTimingArr and iNumTimingMarks are the outputs, so both arrays must be allocated
-            ' beforehand.
+            ' PageTimingArr, iNumTimingMarks, EndRow and EndCol are the outputs, so both arrays
+            ' must be allocated beforehand.
             Return ROOREC_read_classic( _
                NumColumns, ColumnWidth, PageArr, PageTimingArr, iNumTimingMarks, _
                StartRow, StartCol, EndRow, EndCol)
