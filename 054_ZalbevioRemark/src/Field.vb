@@ -545,19 +545,23 @@ Public Function Register() As Integer
         Dim iFillValue As Integer
         ' The image is unloaded even when loading failed. The lock is held until then, so the
         ' next caller starts with no image loaded.
-        SyncLock Template.ImageLock
-            ' Only one call at a time may access the image
-            If Utilities.LoadImage(sColorFile, CShort(Fields.Page.XDPI), CShort(Fields.Page.YDPI), CShort(Fields.Page.ImageWidth), CShort(Fields.Page.ImageHeight)) Then
-                ' Obtain the fill value from the image
-                iFillValue = Utilities.RegisterImage(Me)
-            End If
-
-            ' Unload the image
-            Externs.CUnloadImage()
-        End SyncLock
-
-        ' Delete the file
-        If bRemoveColorFile Then If IO.File.Exists(sColorFile) Then IO.File.Delete(sColorFile)
+        Try
+            SyncLock Template.ImageLock
+                Try
+                    ' Only one call at a time may access the image
+                    If Utilities.LoadImage(sColorFile, CShort(Fields.Page.XDPI), CShort(Fields.Page.YDPI), CShort(Fields.Page.ImageWidth), CShort(Fields.Page.ImageHeight)) Then
+                        ' Obtain the fill value from the image
+                        iFillValue = Utilities.RegisterImage(Me)
+                    End If
+                Finally
+                    ' Unload the image
+                    Externs.CUnloadImage()
+                End Try
+            End SyncLock
+        Finally
+            ' Delete the file
+            If bRemoveColorFile Then If IO.File.Exists(sColorFile) Then IO.File.Delete(sColorFile)
+        End Try
 
         ' Return the answer
         Return iFillValue
