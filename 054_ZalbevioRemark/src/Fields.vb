@@ -38,7 +38,7 @@ Public Class Fields
     ''' <summary>
     ''' This returns Nothing when no field has the key.
     ''' </summary>
-    Public Overloads Property Item(sKey As String) As Field
+    Default Public Overloads Property Item(sKey As String) As Field
         Get
             Return Me.Find(Function(f As Field) f.Key = sKey)
         End Get
@@ -118,13 +118,15 @@ Public Class Fields
     End Sub
     Public Overloads Sub InsertRange(iIndex As Integer, Collection As IEnumerable(Of Field))
         Try
+            Dim oSeenKeys As New List(Of String)
             For Each oField As Field In Collection
                 ' Keys are settled and parents set before the base insert, the same as in Add.
-                If (String.IsNullOrWhiteSpace(oField.Key) = True OrElse Me.Exists(oField.Key) = True) Then
+                If (String.IsNullOrWhiteSpace(oField.Key) = True OrElse Me.Exists(oField.Key) = True OrElse oSeenKeys.Contains(oField.Key) = True) Then
                     oField.Key = Guid.NewGuid.ToString
                 End If
 
                 oField.Fields = Me
+                oSeenKeys.Add(oField.Key)
             Next
 
             MyBase.InsertRange(iIndex, Collection)
