@@ -153,10 +153,12 @@ Public Class Pages
                 End If
             End If
             'Ensure unique keys:
+            Dim oSeenKeys As New Generic.List(Of String)
             For Each oItem As Page In Collection
-                If String.IsNullOrWhiteSpace(oItem.Key) OrElse Exists(oItem.Key) Then
+                If String.IsNullOrWhiteSpace(oItem.Key) OrElse Exists(oItem.Key) OrElse oSeenKeys.Contains(oItem.Key) Then
                     oItem.Key = Guid.NewGuid.ToString
                 End If
+                oSeenKeys.Add(oItem.Key)
                 If Template IsNot Nothing Then
                     If Template.ReadType = Template.rooTemplateReadType.Classic Then
                         If oItem.ColumnWidth = 0 Then
