@@ -312,8 +312,8 @@ Public Class OMRField
             aExtra(0) = CType(Math.Round(dHeight), Short)
             aExtra(1) = CType(Math.Round(dWidth), Short)
             aExtra(2) = CType(Math.Round(dPercentFilled), Short)
-            aExtra(3) = CType(oBubbles.Item(1).Top - Me.Top, Short)
-            aExtra(4) = CType(oBubbles.Item(1).Left - Me.Left, Short)
+            aExtra(3) = CType(oBubbles.Item(0).Top - Me.Top, Short)
+            aExtra(4) = CType(oBubbles.Item(0).Left - Me.Left, Short)
 
             ' The first column has no neighbour on its left, so its gap is 0. The other column
             ' gaps are Left distances between neighbours in the first row.
