@@ -686,7 +686,7 @@ Public Class Page
                         'We've successfully loaded the image image file:
 
                         'Ensure the image file contains enough pages:
-                        If .PageCount >= iImagePageIndex Then
+                        If .PageCount > iImagePageIndex Then
 
                             'Create a temporary image filename to write the page to:
                             Dim sTargetPath As String = IO.Path.GetTempFileName
@@ -739,6 +739,7 @@ Public Class Page
                             Else
                                 ' Failures throw rather than return False. The messages report
                                 ' iImagePageIndex + 1, so users see a 1-based page number.
+                                System.IO.File.Delete(sTargetPath)
                                 Throw New System.Exception(String.Format(My.Resources.ExceptionImageImportSaveFailed, sImportFile, iImagePageIndex + 1))
                             End If
 
