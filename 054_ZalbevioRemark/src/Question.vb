@@ -457,6 +457,7 @@ Public Class Question
                     NAChoice = iIndex
                     Return True
                 End If
+                Return False
             End If
 
             'If the index is invalid then return false
@@ -527,6 +528,9 @@ IncChoices:
             iIndex = Me.ReturnIndex()
             If Not Me.Questions.Exists(iIndex) Then Throw New InvalidOperationException(My.Resources.ExceptionInvalidQuestion)
 
+            'Make the question index one-based
+            iIndex += 1
+
             Select Case oOMR.Type
                 Case rooOMRFieldType.Mult, rooOMRFieldType.Rank
 
@@ -540,9 +544,8 @@ IncChoices:
                             iEndRow = oOMR.StartRow + ((oOMR.NumRows - 1) * oOMR.RowGap)
 
                             iStartCol = oOMR.StartCol
-                            ' Adds ColGap iIndex - 1 times, so an iIndex of 0 or 1 leaves
-                            ' StartCol. With StartCol 3, ColGap 2 and iIndex 4, the column is 3 +
-                            ' 3 * 2 = 9.
+                            ' Adds ColGap iIndex - 1 times, so an iIndex of 1 leaves StartCol.
+                            ' With StartCol 3, ColGap 2 and iIndex 4, the column is 3 + 3 * 2 = 9.
                             For iCount = 2 To iIndex
                                 iStartCol += oOMR.ColGap
                             Next
