@@ -121,7 +121,7 @@
 
                 oQuestion.Questions = Me
 
-                MyBase.Add(oQuestion)
+                Me.Add(oQuestion)
 
             Next
 
@@ -157,9 +157,11 @@
 
         Try
 
+            Dim oSeenKeys As New List(Of String)
             For Each oQuestion As Question In Collection
-                ' Keys are checked against the list as it stands before the insert.
-                If Not String.IsNullOrWhiteSpace(oQuestion.Key) AndAlso Not Me.Exists(oQuestion.Key) Then
+                ' Keys are checked against the list as it stands before the insert and against the
+                ' questions before this one.
+                If Not String.IsNullOrWhiteSpace(oQuestion.Key) AndAlso Not Me.Exists(oQuestion.Key) AndAlso Not oSeenKeys.Contains(oQuestion.Key) Then
 
                 Else
                     oQuestion.Key = System.Guid.NewGuid.ToString
@@ -167,6 +169,7 @@
                 End If
 
                 oQuestion.Questions = Me
+                oSeenKeys.Add(oQuestion.Key)
 
             Next
 
@@ -232,7 +235,7 @@
                 For iQuestion = 0 To Me.Count - 1
 
                     If iFieldChoice < Me.Item(iQuestion).Answers.Count Then
-                        For iChoicei = Me.Item(iQuestion).Answers.Count To iFieldChoice + 1 Step -1
+                        For iChoicei = Me.Item(iQuestion).Answers.Count - 1 To iFieldChoice Step -1
                             Me.Item(iQuestion).Answers.RemoveAt(iChoicei)
                         Next
                     ElseIf iFieldChoice > Me.Item(iQuestion).Answers.Count Then
