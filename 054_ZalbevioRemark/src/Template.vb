@@ -756,10 +756,10 @@ Imports Zalbevio.Security
             oTemplate = Utilities.Copy(Me)
 
             'create a new key for the copy
-            If Not bKeepKeys Then
-                ' Fresh keys stop the copy's pages, fields and questions from colliding with the
-                ' source's keys.
-                For Each oPage In oTemplate.Pages
+            For Each oPage In oTemplate.Pages
+                If Not bKeepKeys Then
+                    ' Fresh keys stop the copy's pages, fields and questions from colliding with the
+                    ' source's keys.
                     oPage.Key = Guid.NewGuid.ToString()
 
                     'Now, we also need to set new keys for all the fields and questions
@@ -782,10 +782,11 @@ Imports Zalbevio.Security
                         Next
 
                     Next
+                End If
 
                     ' Clear and Dispose delete each page's ImageFile, so the copy gets its own
                     ' image file. Otherwise disposing one template would remove the other's image.
-                    ' With bKeepKeys True this step is skipped.
+                    ' This step runs whether or not keys are kept.
                     If File.Exists(oPage.ImageFile) Then
                         Dim sTempFile = Path.GetTempFileName()
 
@@ -796,9 +797,7 @@ Imports Zalbevio.Security
                         oPage.ImageFile = sTempFile
 
                     End If
-                Next
-
-            End If
+            Next
 
             Return oTemplate
 
@@ -1158,9 +1157,9 @@ Imports Zalbevio.Security
 
             Dim sDir = Path.GetDirectoryName(sTemplateFile)
 
-            ' sTemplateFile must include a directory. A bare file name gives an empty sDir, which
-            ' CreateDirectory rejects.
-            If Not Directory.Exists(sDir) Then Directory.CreateDirectory(sDir)
+            ' A bare file name gives an empty sDir, which means the current directory, so no
+            ' directory is created for it.
+            If Not String.IsNullOrEmpty(sDir) AndAlso Not Directory.Exists(sDir) Then Directory.CreateDirectory(sDir)
 
             Return SaveTemplate(sTemplateFile, Me, bTemplateIsInvalid, sWarningMessage, bRegisterFields, bIncludeImages)
 
@@ -2194,8 +2193,8 @@ Imports Zalbevio.Security
     Public Shared Function TwipsTo100DPI(ByVal iValue As Integer) As Integer
 
         ' 1440 twips make an inch, so one hundredth of an inch is 14.4 twips. 1440 gives 100, and
-        ' 720 gives 50. Format with "#" rounds to a whole number.
-        Return CType(Format(iValue / 14.4, "#"), Integer)
+        ' 720 gives 50. The result is rounded to a whole number, halves away from zero.
+        Return CInt(Math.Round(iValue / 14.4, MidpointRounding.AwayFromZero))
 
     End Function
 
