@@ -67,7 +67,7 @@ Public Class TimingMarks
             If (UBound(asData) = 3) Then
                 ' Val gives 0 for text that isn't numeric; CShort throws past Int16 range, leaving
                 ' earlier marks already added.
-                Mark = New TimingMark(CShort(Val(asData(0))), CShort(Val(asData(1))), CShort(Val(asData(2))), CShort(Val(asData(3))))
+                Mark = New TimingMark(CShort(Val(asData(1))), CShort(Val(asData(0))), CShort(Val(asData(3))), CShort(Val(asData(2))))
                 Add(Mark)
             End If
         Next
