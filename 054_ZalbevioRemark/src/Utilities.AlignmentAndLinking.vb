@@ -24,6 +24,7 @@ Partial Friend Module Utilities
             ' The image is loaded from a temporary copy, so the native loader never opens
             ' oPage.ImageFile itself.
             sTempPage = Path.GetTempFileName()
+            Try
             File.Copy(oPage.ImageFile, sTempPage, True)
             ' RegisterOMR and the extern calls take no image argument and work on whatever
             ' LoadImage loaded. Loading, every alignment step and the unload therefore all stay
@@ -108,6 +109,8 @@ Partial Friend Module Utilities
                                                 iAlignX = iFieldOffsetX / (iXResolution / 100)
                                                 iAlignY = iFieldOffsetY / (iYResolution / 100)
                                                 ApplyOffsets(oField, iAlignX, iAlignY)
+                                                iAlignX += iAlignX_Preferred
+                                                iAlignY += iAlignY_Preferred
                                             End If
                                         End If
                                         If (RegisterOMR(oField) = rooRegisterStatus.rooRegisterOK) Then
@@ -143,6 +146,9 @@ Partial Friend Module Utilities
                 End If
                 bResult = Externs.CUnloadImage()
             End SyncLock
+            Finally
+                File.Delete(sTempPage)
+            End Try
             ' This returns True whenever nothing was thrown. A field that could not be aligned is
             ' simply left where it was.
             Return True
