@@ -58,7 +58,7 @@ Partial Friend Module Utilities
                     oZip.Password = "ZIP_PASSWORD_PLACEHOLDER"
                     ' Page images are extracted only for editing; otherwise only the xml is
                     ' unpacked and the image loop below has nothing to work on.
-                    oZip.ExtractSelectedEntries(If(bForEdit, "*.xml;*.img;*.bmp;*.jpg", "*.xml"), Nothing, sFolderName, Ionic.Zip.ExtractExistingFileAction.OverwriteSilently)
+                    oZip.ExtractSelectedEntries(If(bForEdit, "*.*", "*.xml"), Nothing, sFolderName, Ionic.Zip.ExtractExistingFileAction.OverwriteSilently)
                     For Each sFile As String In Directory.EnumerateFiles(sFolderName)
                         ' Upper-cased so the extension match ignores case.
                         Dim sExt As String = Path.GetExtension(sFile).ToUpper
