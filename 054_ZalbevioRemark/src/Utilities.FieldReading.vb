@@ -68,7 +68,7 @@ Partial Friend Module Utilities
                         oField.ClipType = CType(Val(oKeypair.Value), Template.rooImageClipType)
                     Case "CLIPADDCOLUMN"
                         oField.ClipAddColumn = (Val(oKeypair.Value) <> 0)
-                    Case "LINKVALUE", "LINKFILL… See Question "
+                    Case "LINKVALUE", "LINKFILL"
                         oField.LinkValue = oKeypair.Value.TrimStart()
                     Case "LINKQUESTIONKEY"
                         oField.LinkQuestionKey = oKeypair.Value.Trim()
