@@ -107,7 +107,7 @@ Partial Friend Module Utilities
         'Ensure question properties (answers) are correctly defined to agree with the underlying field type 
         If Not CheckQuestionRequired(oQuestion, oField) Then
           ' The question is not yet added, so Questions.Count + 1 is its one-based number.
-          Throw New InvalidOperationException(String.Format(My.Resources.ExceptionQuestionInvalid, oField.FieldName, oTemplate.Pages.Count, oTemplate.Pages(oTemplate.Pages.Count - 1).Fields.Count + 1, oField.Questions.Count + 1))
+          Throw New InvalidOperationException(String.Format(My.Resources.ExceptionQuestionInvalid, oField.FieldName, oTemplate.Pages.Count, oTemplate.Pages(oTemplate.Pages.Count - 1).Fields.Count, oField.Questions.Count + 1))
         End If
 
         'If this is the first question for the field; portions of the configuration were saved as field attributes 
@@ -151,6 +151,8 @@ Partial Friend Module Utilities
       Dim sLine As String
       Dim sArray As String()
       While Not (oStream.EndOfStream)
+        ' A following section header is left unread so the caller still sees it.
+        If (oStream.Peek = AscW(SectionStartPrefix.Chars(0))) Then Exit While
         'Read line
         sLine = oStream.ReadLine
 
@@ -248,7 +250,7 @@ Partial Friend Module Utilities
             aIntArray = Array.ConvertAll(Of String, Integer)(aStringArray, AddressOf ParseRoundedInt)
             ' The array goes under the key with the token removed, and the prefixed key stays in
             ' the dictionary as well.
-            oArrayDictionary.Item(Replace(sKey, Utilities.SchemaFillKeyIsArrayToken, String.Empty)) = aIntArray
+            oArrayDictionary.Item(Replace(sKey, Utilities.SchemaFillKeyIsArrayToken, String.Empty, 1, -1, CompareMethod.Text)) = aIntArray
           End If
         End If
       Next sKey
