@@ -131,7 +131,7 @@ Partial Friend Module Utilities
     ''' 
     ''' <returns>Boolean flag to indicate the success or failure of this function</returns>
     ''' 
-    Friend Function SaveTemplate(oStream As System.IO.Stream, oTemplate As Template, ByRef bTemplateIsInvalid As Boolean, sWarningMessage As String, bRegisterFields As Boolean, bIncludeImages As Boolean) As Boolean
+    Friend Function SaveTemplate(oStream As System.IO.Stream, oTemplate As Template, ByRef bTemplateIsInvalid As Boolean, ByRef sWarningMessage As String, bRegisterFields As Boolean, bIncludeImages As Boolean) As Boolean
 
         Dim bReturnStatus As Boolean
         Dim sTempFullFileName As String = String.Empty
