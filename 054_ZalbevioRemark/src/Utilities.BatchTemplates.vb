@@ -203,6 +203,8 @@ Partial Friend Module Utilities
             ' as the main template and takes its settings and respondent ID from it.
             If ReadTemplate(sMainTemplate, oTemplate, False) = True Then
                 vTemplates.Add(oTemplate)
+            Else
+                Return False
             End If
 
             'Merge into the Batch Template
