@@ -177,9 +177,9 @@ Partial Friend Module Utilities
                     bValues(iIndex) = CByte(CInt(DebugDetection.EmbeddedStringTable.ReadString(5020) & sValue.Substring(iPosition, 2)))
                     iIndex += 1
                 Next
-                ' Bytes are decoded as ASCII, not UTF-16, so any byte above 0x7F becomes '?'.
+                ' Bytes are decoded as UTF-16 little-endian, matching UnicodeToHex.
                 ' Every occurrence of the table string is then removed.
-                sResult = Encoding.ASCII.GetString(bValues).Replace(DebugDetection.EmbeddedStringTable.ReadString(5025), String.Empty)
+                sResult = Encoding.Unicode.GetString(bValues).Replace(DebugDetection.EmbeddedStringTable.ReadString(5025), String.Empty)
             End If
             Return sResult
         Catch ex As Exception
@@ -283,20 +283,26 @@ Partial Friend Module Utilities
                     End If
                     If oImages.Load(oPage.ImageFile) AndAlso oImages.PageCount > 0 Then
                         Dim sTempFile As String = Path.GetTempFileName()
-                        ' Drop-out must run before the depth is reduced, because it needs the
-                        ' colour data that BitDepth = 1 discards. Drop-out only runs when
-                        ' DropOutColor > 0. A 1-bit image is saved as it is.
-                        If oImages.BitDepth > 1 Then
-                            If oPage.DropOutColor > 0 Then
-                                oImages.DropOut(oPage.DropOutColor, oPage.DropOutThreshold)
+                        Try
+                            ' Drop-out must run before the depth is reduced, because it needs the
+                            ' colour data that BitDepth = 1 discards. Drop-out only runs when
+                            ' DropOutColor > 0. A 1-bit image is saved as it is.
+                            If oImages.BitDepth > 1 Then
+                                If oPage.DropOutColor > 0 Then
+                                    oImages.DropOut(oPage.DropOutColor, oPage.DropOutThreshold)
+                                End If
+                                oImages.BitDepth = 1
                             End If
-                            oImages.BitDepth = 1
-                        End If
-                        If oImages.SavePage(sTempFile) Then
-                            If File.Exists(sTempFile) Then
-                                Return sTempFile
+                            If oImages.SavePage(sTempFile) Then
+                                If File.Exists(sTempFile) Then
+                                    Return sTempFile
+                                End If
                             End If
-                        End If
+                            File.Delete(sTempFile)
+                        Catch
+                            File.Delete(sTempFile)
+                            Throw
+                        End Try
                     End If
                 End If
             End Using
