@@ -348,10 +348,12 @@ Public Class frmExceptionDialog
             Dim bmpCapture As New Bitmap(oFormSize.Width, oFormSize.Height)
 
             ' Create a graphics object from the bitmap.
-            Dim oGraphicsCapture As Graphics = Graphics.FromImage(bmpCapture)
+            Using oGraphicsCapture As Graphics = Graphics.FromImage(bmpCapture)
 
-            ' Copy the current screen into the bitmap object.
-            oGraphicsCapture.CopyFromScreen(Me.Location, New Point(0, 0), oFormSize)
+                ' Copy the current screen into the bitmap object.
+                oGraphicsCapture.CopyFromScreen(Me.Location, New Point(0, 0), oFormSize)
+
+            End Using
 
             ' Clear the clipboard.
             Clipboard.Clear()
@@ -417,6 +419,8 @@ Public Class frmExceptionDialog
 
             ' Copy the text to the clipboard.
             rtbSupport.Copy()
+
+            bmpCapture.Dispose()
 
             ' Ask the administrator if they wish to send support an email.
             If MessageBox.Show("All necessary support details for this error message have been copied to your Windows clipboard. Please paste (CTRL+V) this information into a document or directly into an email message and then email it to support." & vbNewLine & vbNewLine & _
