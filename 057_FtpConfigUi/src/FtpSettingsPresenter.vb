@@ -307,6 +307,7 @@ Friend NotInheritable Class FtpSettingsPresenter
         Try
 
             'create the form
+            If Not m_frmFTPOptions Is Nothing Then m_frmFTPOptions.Dispose()
             m_frmFTPOptions = New FtpSettingsForm
             'check for nothing
             If Not m_frmFTPOptions Is Nothing Then
@@ -453,7 +454,7 @@ Friend NotInheritable Class FtpSettingsPresenter
                 If m_SizeLimit >= m_frmFTPOptions.SizeLimitMaximum Then
                     m_frmFTPOptions.numSizeLimit.Value = CDbl(m_frmFTPOptions.SizeLimitMaximum)
                 ElseIf m_SizeLimit < m_frmFTPOptions.SizeLimitMinimum Then
-                    m_frmFTPOptions.numSizeLimit.Value = CDbl(m_frmFTPOptions.SizeLimitMaximum)
+                    m_frmFTPOptions.numSizeLimit.Value = CDbl(m_frmFTPOptions.SizeLimitMinimum)
                 Else
                     m_frmFTPOptions.numSizeLimit.Value = CDbl(m_SizeLimit)
                 End If
