@@ -294,7 +294,9 @@ Partial Friend NotInheritable Class FtpSiteConfigForm
 
                 'Paint Background
                 If (e.Index = Me.SiteListBox.SelectedIndex) Then
-                    e.Graphics.FillRegion(New SolidBrush(itemColor), New Region(e.Bounds))
+                    Using fillBrush As New SolidBrush(itemColor), fillRegion As New Region(e.Bounds)
+                        e.Graphics.FillRegion(fillBrush, fillRegion)
+                    End Using
                 Else
                     e.DrawBackground()
                 End If
@@ -302,7 +304,9 @@ Partial Friend NotInheritable Class FtpSiteConfigForm
                 'Paint Text
                 Dim rf As RectangleF = e.Bounds
                 ' NoClip lets a long description draw past the bounds of its row.
-                e.Graphics.DrawString(itemStr, e.Font, New SolidBrush(txtColor), rf, New StringFormat(StringFormatFlags.NoClip))
+                Using textBrush As New SolidBrush(txtColor), textFormat As New StringFormat(StringFormatFlags.NoClip)
+                    e.Graphics.DrawString(itemStr, e.Font, textBrush, rf, textFormat)
+                End Using
 
             End If
         Catch ex As Exception
