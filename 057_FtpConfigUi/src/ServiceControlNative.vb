@@ -62,7 +62,7 @@ Friend Module ServiceControlNative
 
     Friend Enum ServiceSidType As Integer
         Unrestricted = 1
-        Restricted = 2
+        Restricted = 3
     End Enum
 
     ''' <summary>
