@@ -63,7 +63,7 @@ Module LSAFunctions
     Friend Declare Auto Function LsaAddAccountRights Lib "advapi32.dll" (ByVal PolicyHandle As IntPtr, _
     ByVal AccountSid As IntPtr, _
     ByVal UserRights() As LSA_UNICODE_STRING, _
-    ByVal CountOfRights As Long) _
+    ByVal CountOfRights As Integer) _
     As UInt32
 
     Friend Declare Auto Sub FreeSid Lib "advapi32.dll" (ByVal pSid As IntPtr)

@@ -131,7 +131,7 @@ uint32_t LsaOpenPolicy(void *system, void *attributes, int access, intptr_t *pol
 }
 
 /* Each right is recorded as "user:right" in the Rights line. */
-uint32_t LsaAddAccountRights(intptr_t policy, void *sid, lsa_string_t *rights, int64_t count) {
+uint32_t LsaAddAccountRights(intptr_t policy, void *sid, lsa_string_t *rights, uint32_t count) {
     state_t s;
     if (policy != POLICY_HANDLE) return 0xC0000008; /* STATUS_INVALID_HANDLE */
     if (!IsValidSid(sid)) return 0xC0000078;        /* STATUS_INVALID_SID */
