@@ -79,6 +79,7 @@ Module modTheme
                 End Select
 
                 ' Set backcolor
+                Dim oPreviousBackcolor As Color = oControl.BackColor
                 If Not oThemeBackcolor = Color.Transparent AndAlso oControl.BackColor = oOriginalBackcolor Then oControl.BackColor = oThemeBackcolor
 
                 ' Set the theme for the particular control.
@@ -100,7 +101,7 @@ Module modTheme
                             ' colour, and only when a header colour is given.
                             If Not oThemeHeaderBackColor = Color.Transparent AndAlso String.Compare(oControl.Name, "pnlHeader", True) = 0 Then
                                 If iBackColor = Color.Transparent Then
-                                    iBackColor = oControl.BackColor
+                                    iBackColor = oPreviousBackcolor
                                 End If
                                 oControl.BackColor = oThemeHeaderBackColor
                             End If
