@@ -77,15 +77,17 @@ Friend Class ConnectionTestForm
     ''' replaces the dialog.
     ''' </summary>
     Public Sub ShowDialog()
+		Dim oHdrLblFontFamily As FontFamily = Nothing
+		Dim oHdrLblFont As Font = Nothing
 		Try
 			oConnTestForm = New frmConnectionTest
 
 			Call InheritTheme(oConnTestForm, oThemeBackcolor, oThemeHeaderBackcolor, oButtonTheme)
 			oConnTestForm.Font = oFont
 
-			Dim oHdrLblFontFamily As New FontFamily(oFont.Name)
+			oHdrLblFontFamily = New FontFamily(oFont.Name)
 			' Header text is one point larger and bold, e.g. a 9pt font gives 10pt bold.
-			Dim oHdrLblFont As New Font(oHdrLblFontFamily, oFont.Size + 1.0!, FontStyle.Bold)
+			oHdrLblFont = New Font(oHdrLblFontFamily, oFont.Size + 1.0!, FontStyle.Bold)
 			oConnTestForm.HeaderLabelFont = oHdrLblFont
 
 			oConnTestForm.SiteID = SiteID
@@ -110,11 +112,22 @@ Friend Class ConnectionTestForm
             End If
         Catch ex As Exception
             ExceptionHandler.HandleException(ex)
+        Finally
+            If Not oConnTestForm Is Nothing Then
+                oConnTestForm.Dispose()
+                oConnTestForm = Nothing
+            End If
+            If Not oHdrLblFont Is Nothing Then
+                oHdrLblFont.Dispose()
+            End If
+            If Not oHdrLblFontFamily Is Nothing Then
+                oHdrLblFontFamily.Dispose()
+            End If
         End Try
     End Sub
 
     ''' <summary>
-    ''' Only the form from the latest ShowDialog is hidden. Before the first call this does nothing.
+    ''' Only the form of a ShowDialog call that is still open is hidden. Otherwise this does nothing.
     ''' </summary>
     Public Sub Hide()
         If Not oConnTestForm Is Nothing Then
