@@ -22,6 +22,7 @@ Public NotInheritable Class Sender
     Private m_blnAuthenticated As Boolean
     Private m_strAuthenticationStatus As String
     Private WithEvents fSendWizard As frmSendWizard
+    Private m_ButtonsSwapped As Boolean
 
     Private m_EnableFileList As Boolean = True
     Private m_ShowFileList As Boolean = True
@@ -507,7 +508,7 @@ Public NotInheritable Class Sender
             If oEmail.ToList.Count Then
 
                 ' Val reads the leading number of the port text, e.g. "587" gives 587.
-                Dim SMTP As New SmtpClient(oEmail.SMTPServer, Val(oEmail.Port))
+                Using SMTP As New SmtpClient(oEmail.SMTPServer, Val(oEmail.Port))
 
                 If oEmail.UseDefaultCredentials Then
                     SMTP.UseDefaultCredentials = True
@@ -547,6 +548,7 @@ Public NotInheritable Class Sender
                 ' iSendCount only reaches the list count when no Send threw, so True means every
                 ' recipient was sent to without an exception.
                 SendEmail = (iSendCount = oEmail.ToList.Count)
+                End Using
             End If
 
 
@@ -840,10 +842,13 @@ Public NotInheritable Class Sender
             fSendWizard.NextButton.Text = My.Resources.resUIMessages.OK_BUTTON
 
             'Swap buttons
-            fSendWizard.CancelButton.Left = fSendWizard.NextButton.Left
-            ' CancelButton takes NextButton's old position and NextButton moves left of it with a
-            ' 6-pixel gap; Next at 300 and 75 wide gives Cancel 300 and Next 219.
-            fSendWizard.NextButton.Left = fSendWizard.CancelButton.Left - (fSendWizard.NextButton.Width + 6)
+            If Not m_ButtonsSwapped Then
+                fSendWizard.CancelButton.Left = fSendWizard.NextButton.Left
+                ' CancelButton takes NextButton's old position and NextButton moves left of it with a
+                ' 6-pixel gap; Next at 300 and 75 wide gives Cancel 300 and Next 219.
+                fSendWizard.NextButton.Left = fSendWizard.CancelButton.Left - (fSendWizard.NextButton.Width + 6)
+                m_ButtonsSwapped = True
+            End If
 
             If fSendWizard.ShowDialog = DialogResult.OK Then
                 DefaultSMTPSMTPServer = fSendWizard.txtSMTPServer.Text
@@ -951,6 +956,7 @@ Public NotInheritable Class Sender
 
                     ' Display opens the message for the user to send; nothing is sent from here.
                     oMessage.Display()
+                    ShowEmailClient = True
             End Select
 
         Catch oEX As Exception
@@ -1021,8 +1027,11 @@ Public NotInheritable Class Sender
             fSendWizard.NextButton.Text = My.Resources.resUIMessages.SEND_BUTTON
 
             'Swap buttons
-            fSendWizard.CancelButton.Left = fSendWizard.NextButton.Left
-            fSendWizard.NextButton.Left = fSendWizard.CancelButton.Left - (fSendWizard.NextButton.Width + 6)
+            If Not m_ButtonsSwapped Then
+                fSendWizard.CancelButton.Left = fSendWizard.NextButton.Left
+                fSendWizard.NextButton.Left = fSendWizard.CancelButton.Left - (fSendWizard.NextButton.Width + 6)
+                m_ButtonsSwapped = True
+            End If
 
             'Load input
             fSendWizard.txtFrom.Text = sFromEmail
