@@ -174,7 +174,7 @@ Partial Friend Class frmSendWizard
 
             ' When checked, each name gets ".zip" appended, so "report.txt" is listed as
             ' "report.txt.zip".
-            If chkDeleteAttachments.Checked Then
+            If chkZipAttachments.Checked Then
                 ' Per-file names are listed only when this option is checked. Otherwise the single
                 ' name from txtFileNameBIT is used, whatever the file list holds.
                 If rbnMessageFriendly.Checked Then
