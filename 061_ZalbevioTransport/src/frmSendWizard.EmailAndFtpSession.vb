@@ -40,12 +40,13 @@ Partial Friend NotInheritable Class frmSendWizard
     ''' exception it reports the error and returns Nothing, so callers must check for Nothing.
     ''' </summary>
     Public Function GetEmailMessage() As EmailMessage
+        Dim Msg As EmailMessage = Nothing
         Try
             '''''''''''''''''''''''''''''''''''''''''''''''''''''
             ' fetches the email message.  controls zipping
             ' and getting things in the right place.
             '''''''''''''''''''''''''''''''''''''''''''''''''''''
-            Dim Msg As New EmailMessage
+            Msg = New EmailMessage
 
             With Msg
                 .EnableSSL = chkUseSSL.Checked ' omg, a ssl check box isn't needed.  It is now :( 
@@ -80,6 +81,7 @@ Partial Friend NotInheritable Class frmSendWizard
 
 
                     Dim Z As New clsZip
+                    Dim zipPaths As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
 
                     If Me.rdoZipIndividualFiles.Checked Then
 
@@ -91,9 +93,9 @@ Partial Friend NotInheritable Class frmSendWizard
                             ' without a message.
                             If System.IO.File.Exists(it.Text) Then
                                 ' Each zip is named after its source file, so "report.pdf" becomes
-                                ' "report.pdf.zip" in myTempDir. Two files with the same name from
-                                ' different folders map to the same zip path.
-                                Dim zipFileName As String = IO.Path.Combine(myTempDir, IO.Path.GetFileName(it.Text) & ".zip")
+                                ' "report.pdf.zip" in myTempDir, or "report.pdf (2).zip" when another
+                                ' file of this message already took that name.
+                                Dim zipFileName As String = GetFreeZipPath(IO.Path.GetFileName(it.Text), zipPaths)
                                 Dim files As New List(Of String)
                                 files.Add(it.Text)
                                 ' The third argument is empty when splitting is off, and otherwise
@@ -108,7 +110,7 @@ Partial Friend NotInheritable Class frmSendWizard
                                 Dim files As System.Collections.ObjectModel.ReadOnlyCollection(Of String)
                                 files = FileIO.FileSystem.GetFiles(IO.Path.GetDirectoryName(it.Text), FileIO.SearchOption.SearchTopLevelOnly, FileIO.FileSystem.GetName(it.Text))
                                 For Each it2 As String In files
-                                    Dim zipFileName As String = IO.Path.Combine(myTempDir, IO.Path.GetFileName(it2) & ".zip")
+                                    Dim zipFileName As String = GetFreeZipPath(IO.Path.GetFileName(it2), zipPaths)
                                     Dim zipFiles As New List(Of String)
                                     zipFiles.Add(it2)
                                     If Z.Zip(zipFileName, zipFiles, IIf(Me.chkBreakAttachments.Checked = False, String.Empty, Me.txtBreakAttachmentDirectory.Text)) = True Then
@@ -180,6 +182,7 @@ Partial Friend NotInheritable Class frmSendWizard
 
             Return Msg
         Catch ex As Exception
+            If Msg IsNot Nothing Then Msg.Message.Dispose()
             Dim ce As New clsException
             If Not String.IsNullOrEmpty(My.Settings.ApplicationName) Then
                 ce.ApplicationName = My.Settings.ApplicationName
@@ -235,12 +238,13 @@ Partial Friend NotInheritable Class frmSendWizard
 
 
                 Dim Z As New clsZip
+                Dim zipPaths As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
 
                 If Me.rdoZipIndividualFiles.Checked Then
                     For Each it As ListViewItem In Me.lvFiles.Items
 
                         If System.IO.File.Exists(it.Text) Then
-                            Dim zipFileName As String = IO.Path.Combine(myTempDir, IO.Path.GetFileName(it.Text) & ".zip")
+                            Dim zipFileName As String = GetFreeZipPath(IO.Path.GetFileName(it.Text), zipPaths)
                             Dim files As New List(Of String)
                             files.Add(it.Text)
                             If Z.Zip(zipFileName, files, IIf(Me.chkBreakAttachments.Checked = False, String.Empty, Me.txtBreakAttachmentDirectory.Text)) = True Then
@@ -251,7 +255,7 @@ Partial Friend NotInheritable Class frmSendWizard
                             Dim files As System.Collections.ObjectModel.ReadOnlyCollection(Of String)
                             files = FileIO.FileSystem.GetFiles(IO.Path.GetDirectoryName(it.Text), FileIO.SearchOption.SearchTopLevelOnly, FileIO.FileSystem.GetName(it.Text))
                             For Each it2 As String In files
-                                Dim zipFileName As String = IO.Path.Combine(myTempDir, IO.Path.GetFileName(it2) & ".zip")
+                                Dim zipFileName As String = GetFreeZipPath(IO.Path.GetFileName(it2), zipPaths)
                                 Dim zipFiles As New List(Of String)
                                 zipFiles.Add(it2)
                                 If Z.Zip(zipFileName, zipFiles, IIf(Me.chkBreakAttachments.Checked = False, String.Empty, Me.txtBreakAttachmentDirectory.Text)) = True Then
@@ -308,6 +312,20 @@ Partial Friend NotInheritable Class frmSendWizard
             Return Nothing
         End Try
 
+    End Function
+
+    ''' <summary>
+    ''' Returns a zip path in myTempDir for the given name that no earlier zip of the same call
+    ''' took, and records it in takenPaths.
+    ''' </summary>
+    Private Function GetFreeZipPath(ByVal baseName As String, ByVal takenPaths As HashSet(Of String)) As String
+        Dim zipPath As String = IO.Path.Combine(myTempDir, baseName & ".zip")
+        Dim n As Integer = 1
+        While Not takenPaths.Add(zipPath)
+            n += 1
+            zipPath = IO.Path.Combine(myTempDir, baseName & " (" & n & ").zip")
+        End While
+        Return zipPath
     End Function
 
 #End Region
