@@ -197,9 +197,9 @@ Partial Friend NotInheritable Class frmSendWizard
             ex.ApplicationName = My.Settings.ApplicationName
          End If
 
-         ' When this flag is True the exception is displayed; when False it is only written to the
+         ' When this flag is False the exception is displayed; when True it is only written to the
          ' event log.
-         If (m_bSupressErrorMessages) Then
+         If (m_bSupressErrorMessages = False) Then
             ex.DisplayException(fail, True)
          Else
             ex.WriteToEventLog(fail, EventLogEntryType.Error)
@@ -482,7 +482,7 @@ Partial Friend NotInheritable Class frmSendWizard
             zalbevioException.ApplicationName = My.Settings.ApplicationName
          End If
 
-         If (m_bSupressErrorMessages) Then
+         If (m_bSupressErrorMessages = False) Then
             zalbevioException.DisplayException(ex, True)
          Else
             zalbevioException.WriteToEventLog(ex, EventLogEntryType.Error)
