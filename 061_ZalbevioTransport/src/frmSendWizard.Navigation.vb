@@ -19,7 +19,7 @@ Partial Friend NotInheritable Class frmSendWizard
                 ' Select Case on a True value runs the first Case whose expression is True, and
                 ' the comma-separated expressions act as an OR. Any page index not listed here
                 ' leaves Finish disabled.
-                Case (tabProperties.SelectedIndex = 0 AndAlso lvwFiles.Items.Count > 0), (tabProperties.SelectedIndex = 1 AndAlso (chkFTP.Checked OrElse chkEmail.Checked)), (tabProperties.SelectedIndex = 2 AndAlso chkFTP.Checked AndAlso chkEmail.Checked)
+                Case (tabProperties.SelectedIndex = 0 AndAlso lvwFiles.Items.Count > 0), (tabProperties.SelectedIndex = 1 AndAlso (chkFTP.Checked OrElse chkEmail.Checked)), (tabProperties.SelectedIndex = 2 AndAlso chkFTP.Checked), (tabProperties.SelectedIndex = 3 AndAlso chkEmail.Checked)
                     cmdFinish.Enabled = True
                 Case Else
                     cmdFinish.Enabled = False
