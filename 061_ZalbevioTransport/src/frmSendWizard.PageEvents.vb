@@ -236,7 +236,7 @@ Partial Friend NotInheritable Class frmSendWizard
                 REPOS.ControlAutoSize(e, New Control() {Me.lblSubtitle, Me.lblSourceFiles, Me.lblAdditionalFiles, Me.lblDeliveryTypes, Me.lblConfigFile, Me.lblPatternFolder, _
                                                         Me.lblFTPServer, Me.lblFTPServerHint, Me.lblFTPRemoteFolder, Me.lblFTPRemoteFolderHint, _
                                                         Me.lblFTPUsername, Me.lblFTPPassword, Me.lblFTPProtocol, Me.lblFTPTransferMode, Me.lblFTPConnectionMode, Me.lblFTPPort, _
-                                                        Me.chkFTPTimeout, Me.lblFTPRetryDelay, Me.lblProxyServer, Me.lblProxyUsername, Me.lblProxyPassword, _
+                                                        Me.chkFTPTimeout, Me.lblFTPRetryDelay, Me.lblProxyServer, Me.lblProxyUsername, Me.lblProxyPassword, Me.lblProxyType, _
                                                         Me.lblSMTPServer, Me.lblSMTPPort, Me.chkSMTPUseSSL, Me.lblSMTPUsername, Me.lblSMTPPassword, Me.lblSMTPTimeout}, 100)
 
                 'Place each input to the right of its label
