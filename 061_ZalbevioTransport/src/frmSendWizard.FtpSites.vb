@@ -231,7 +231,7 @@ Partial Friend NotInheritable Class frmSendWizard
                     'Binds enum.to_string value as Property
                     Dim vCombo As New ComboItem
                     vCombo.Text = SpaceCamelCase(enItem.ToString)
-                    If Not dItemDictionary.ContainsKey(enItem.ToString) Then dItemDictionary.Add(SpaceCamelCase(enItem.ToString), enItem)
+                    If Not dItemDictionary.ContainsKey(SpaceCamelCase(enItem.ToString)) Then dItemDictionary.Add(SpaceCamelCase(enItem.ToString), enItem)
                 Next
 
                 'Set the BindingSource.DataSource to be TEnum
