@@ -171,8 +171,8 @@ Partial Friend NotInheritable Class frmSendWizard
 
             EnableButtons()
 
-            lblSubtitle.Text = My.Resources.resUIMessages.FILES_TITLE
-            lblTitle.Text = My.Resources.resUIMessages.FILES_SUBTITLE_ENABLED
+            lblTitle.Text = My.Resources.resUIMessages.FILES_TITLE
+            lblSubtitle.Text = My.Resources.resUIMessages.FILES_SUBTITLE_ENABLED
 
             'Used for the browse dialog box
             fbdWizard.SelectedPath = MyDocuments
