@@ -48,6 +48,7 @@ Friend Module modTheme
                 Dim eStyle As eDotNetBarStyle = eDotNetBarStyle.Office2007
 
                 Dim oHeaderBackcolor As Color = Color.Transparent
+                Dim oPreThemeBackcolor As Color = oControl.BackColor
                 Select Case eButtonTheme
                     Case Sender.ButtonTheme.Blue
                         eButtonColor = eButtonColor.BlueWithBackground
@@ -85,11 +86,10 @@ Friend Module modTheme
                                 ' Only a plain panel named pnlHeader, in any letter case, takes
                                 ' the header colour.
                                 If String.Compare(oControl.Name, "pnlHeader", True) = 0 Then
-                                    ' This is read after the general recolouring above. A header
-                                    ' that still showed the form's original colour therefore
-                                    ' records the theme colour here.
+                                    ' This uses the colour read before the general recolouring
+                                    ' above, so a header records its own pre-theme colour here.
                                     If oHeaderBackcolor = Color.Transparent Then
-                                        oHeaderBackcolor = oControl.BackColor
+                                        oHeaderBackcolor = oPreThemeBackcolor
                                     End If
 
                                     oControl.BackColor = oThemeHeaderBackColor
