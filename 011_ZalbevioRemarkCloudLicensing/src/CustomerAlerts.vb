@@ -253,10 +253,12 @@ Public Class CustomerAlerts
                         If dismissedBanners.Any Then
                             ' Walks backwards so that RemoveAt does not shift items that have
                             ' not been visited yet. The ID match ignores case. Pruning IDs the
-                            ' service no longer returns keeps the list from growing.
+                            ' service no longer returns keeps the list from growing. Version
+                            ' strings, kept by the update check, stay.
                             For index As Int32 = dismissedBanners.Count - 1 To 0 Step -1
                                 Dim strBanner As String = dismissedBanners(index)
-                                If oBannerItems.Find(Function(_Banner) String.Compare(_Banner.ID, strBanner, True) = 0) Is Nothing Then
+                                Dim dismissedVersion As System.Version = Nothing
+                                If Not System.Version.TryParse(strBanner, dismissedVersion) AndAlso oBannerItems.Find(Function(_Banner) String.Compare(_Banner.ID, strBanner, True) = 0) Is Nothing Then
                                     'No longer shows in the banner list. There's been an update. Remove it.
                                     dismissedBanners.RemoveAt(index)
                                 End If

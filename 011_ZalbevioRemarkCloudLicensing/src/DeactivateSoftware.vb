@@ -178,8 +178,7 @@ Public Class DeactivateSoftware
                 ' marker literally.
                 cmdDeactivate.Text = String.Empty
                 Using oBrush As SolidBrush = New SolidBrush(Color.Gray)
-                    e.Graphics.DrawString(strDeactivationText.Replace("&",
-String.Empty), cmdDeactivate.Font, oBrush, e.ClipRectangle, oCentreAlign)
+                    e.Graphics.DrawString(strDeactivationText.Replace("&", String.Empty), cmdDeactivate.Font, oBrush, cmdDeactivate.ClientRectangle, oCentreAlign)
                 End Using
             End If
         Catch ex As Exception

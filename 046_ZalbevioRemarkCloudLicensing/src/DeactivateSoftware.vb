@@ -199,7 +199,7 @@ Public Class DeactivateSoftware
                 Me.cmdDeactivate.Text = String.Empty
                 Using oPen As New SolidBrush(Color.Gray)
                     ' "&" is removed because DrawString would show the mnemonic marker literally.
-                    e.Graphics.DrawString(oActivateText.Replace("&", String.Empty), Me.cmdDeactivate.Font, oPen, e.ClipRectangle, oFormat)
+                    e.Graphics.DrawString(oActivateText.Replace("&", String.Empty), Me.cmdDeactivate.Font, oPen, Me.cmdDeactivate.ClientRectangle, oFormat)
                 End Using
             End If
         Catch ex As Exception

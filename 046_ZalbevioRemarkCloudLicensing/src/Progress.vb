@@ -129,9 +129,7 @@ Public Class Progress
 
     Private Sub ShowProgress()
         If dotsIndicator IsNot Nothing Then
-            If Not dotsIndicator.IsRunning Then
-                dotsIndicator.Start()
-            End If
+            dotsIndicator.Start()
         End If
     End Sub
 
