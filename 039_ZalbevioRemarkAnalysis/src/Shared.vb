@@ -64,10 +64,11 @@ Public Module [Shared]
         Dim maximum As Double = Key.RQSValue.Undefined
 
         If values.Any Then : maximum = InvariantStringToDouble(values.First) : End If
-        For valueIndex = 1 To values.Count - 1
-            If InvariantStringToDouble(values(valueIndex)) > maximum Then
-                maximum = InvariantStringToDouble(values(valueIndex))
-                valueIndex = valueIndex
+        valueIndex = 0
+        For index As Integer = 1 To values.Count - 1
+            If InvariantStringToDouble(values(index)) > maximum Then
+                maximum = InvariantStringToDouble(values(index))
+                valueIndex = index
             End If
         Next
 
@@ -79,10 +80,11 @@ Public Module [Shared]
         Dim minimum As Double = Key.RQSValue.Undefined
 
         If values.Any Then : minimum = InvariantStringToDouble(values.First) : End If
-        For valueIndex = 1 To values.Count - 1
-            If InvariantStringToDouble(values(valueIndex)) < minimum Then
-                minimum = InvariantStringToDouble(values(valueIndex))
-                valueIndex = valueIndex
+        valueIndex = 0
+        For index As Integer = 1 To values.Count - 1
+            If InvariantStringToDouble(values(index)) < minimum Then
+                minimum = InvariantStringToDouble(values(index))
+                valueIndex = index
             End If
         Next
 
