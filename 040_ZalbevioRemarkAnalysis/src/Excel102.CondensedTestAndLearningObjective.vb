@@ -132,6 +132,7 @@ Partial Public Class Excel102
             '*********** Print the Questions and the study results
             Dim nHeaderColIndex As Integer = nColIndex
             Dim nDataStartRowIndex As Integer = nRowIndex + 2
+            Dim nQuestionNumber As Integer
             For Each oItem In oQuestions
                 If Not oItem.IsSubjective Then
 
@@ -152,9 +153,8 @@ Partial Public Class Excel102
                         nRowIndex += 1
                     End If
                     nColIndex = 1
-                    ' The number is the row offset from the first data row. Any choice-letter row
-                    ' inserted mid-table also advances it.
-                    oSheet(nRowIndex, nColIndex).Number = nRowIndex - nDataStartRowIndex + 1
+                    nQuestionNumber += 1
+                    oSheet(nRowIndex, nColIndex).Number = nQuestionNumber
                     nColIndex += 1
                     oSheet(nRowIndex, nColIndex).Text = oItem.QuestionName()
 

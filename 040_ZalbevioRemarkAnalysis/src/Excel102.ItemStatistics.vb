@@ -458,8 +458,8 @@ Partial Public Class Excel102
             oSheet(nRow, 5, nRow, 7).Merge()
 
             'Enclose Header
-            oSheet(nRow, 1, nRow, 5).BorderAround(ExcelLineStyle.Medium)
-            oSheet(nRow, 1, nRow, 5).CellStyle.Color = HeaderBackgroundColor
+            oSheet(nRow, 1, nRow, 7).BorderAround(ExcelLineStyle.Medium)
+            oSheet(nRow, 1, nRow, 7).CellStyle.Color = HeaderBackgroundColor
 
             'Loop Questions
             Dim oQuestion As QuestionData

@@ -201,8 +201,8 @@ Partial Public Class Excel30
             ' This merged header cell spans the low code, bar and high code columns.
             oSheet(iCurrentRow, 5, iCurrentRow, 7).Merge()
 
-            oSheet(iCurrentRow, 1, iCurrentRow, 5).BorderAround(ExcelLineStyle.Medium)
-            oSheet(iCurrentRow, 1, iCurrentRow, 5).CellStyle.Color = HeaderBackgroundColor
+            oSheet(iCurrentRow, 1, iCurrentRow, 7).BorderAround(ExcelLineStyle.Medium)
+            oSheet(iCurrentRow, 1, iCurrentRow, 7).CellStyle.Color = HeaderBackgroundColor
 
             'PUT IN QUESTIONS
             'loop over questions (in order) for the current group lookup results from the group object

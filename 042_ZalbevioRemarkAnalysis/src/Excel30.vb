@@ -352,8 +352,8 @@ Partial Public Class Excel30
         If RQS.Preferences.Exists(PreferenceUserPartiallyCorrectCategory) Then bTreatPartialCreditAsIncorrect = (RQS.Preferences(PreferenceUserPartiallyCorrectCategory) <> 1)
         ' With 2 places this gives "#,##0.00", and the next line gives "0.00%". The places come
         ' from the preference, or the default of 2.
-        DecimalNumberFormat = "#,##0." & New String("0", iDecimalPlaces)
-        PercentNumberFormat = "0." & New String("0", iDecimalPlaces) + "%"
+        DecimalNumberFormat = "#,##0" & If(iDecimalPlaces = 0, "", "." & New String("0", iDecimalPlaces))
+        PercentNumberFormat = "0" & If(iDecimalPlaces = 0, "", "." & New String("0", iDecimalPlaces)) + "%"
         ' General numbers use exactly the decimal format, so both follow the same decimal-places
         ' preference.
         GeneralNumberFormat = DecimalNumberFormat
