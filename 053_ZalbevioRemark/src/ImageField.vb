@@ -97,15 +97,17 @@ Public Class ImageField
         ' Loading, registration and unloading share one loaded image, so they run under
         ' Template.ImageLock.
         SyncLock (Template.ImageLock)
-            If Utilities.LoadImage(imageFile2, CShort(p.XDPI), CShort(p.YDPI), CShort(p.ImageWidth), CShort(p.ImageHeight)) Then
-                result = Utilities.RegisterImage(Me)
-            End If
-            Externs.CUnloadImage()
+            Try
+                If Utilities.LoadImage(imageFile2, CShort(p.XDPI), CShort(p.YDPI), CShort(p.ImageWidth), CShort(p.ImageHeight)) Then
+                    result = Utilities.RegisterImage(Me)
+                End If
+            Finally
+                Externs.CUnloadImage()
+                If (bwDelete AndAlso System.IO.File.Exists(imageFile2)) Then
+                    System.IO.File.Delete(imageFile2)
+                End If
+            End Try
         End SyncLock
-
-        If (bwDelete AndAlso System.IO.File.Exists(imageFile2)) Then
-            System.IO.File.Delete(imageFile2)
-        End If
 
         Return result
     End Function

@@ -731,7 +731,7 @@ Public Class Page
                 With _ImageCollection
                     If .Load(imageFile, pageIndex) Then
                         ' The message reports pageIndex + 1, a 1-based page number.
-                        If .PageCount >= pageIndex Then
+                        If .PageCount > pageIndex Then
                             Return ImageImport(_ImageCollection)
                         Else
                             Throw New Exception(String.Format(System.Globalization.CultureInfo.InvariantCulture, My.Resources.ExceptionImageImportPageNotFound, imageFile, .PageCount, pageIndex + 1))
