@@ -42,6 +42,7 @@ Friend Module ThemeApplier
 				Dim ButtonColor As eButtonColor = eButtonColor.Orange
 				Dim ControlTheme As eDotNetBarStyle = eDotNetBarStyle.Office2007
 				Dim PanelColor As Color = Color.Transparent
+				Dim StartColor As Color = F.BackColor
 
 				Select Case Theme
 					Case AltaLia.clsPublic.ButtonTheme.Blue
@@ -76,7 +77,7 @@ Friend Module ThemeApplier
 							' its previous colour is kept in PanelColor for its children.
 							If String.Compare(F.Name, "pnlHeader", True) = 0 Then
 								If PanelColor = Color.Transparent Then
-									PanelColor = F.BackColor
+									PanelColor = StartColor
 								End If
 								F.BackColor = HeaderColor
 							End If
