@@ -110,6 +110,13 @@ Public Class DataValidationTests
     End Sub
 
     <Fact>
+    Public Sub ABlankProfileFileLoadsNoRules()
+        Dim file As String = Path.Combine(_Folder, "blank.json")
+        IO.File.WriteAllText(file, "")
+        Assert.False(Initialized(MakeTemplate("Q1"), file, Nothing).IsInitialized)
+    End Sub
+
+    <Fact>
     Public Sub AnUnauthenticatedTemplateIsRefused()
         Dim t As Template = MakeTemplate("Q1", "Q2")
         Dim file As String = SaveProfile(t, FlagRule(t))

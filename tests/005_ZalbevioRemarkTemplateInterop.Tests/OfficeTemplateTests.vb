@@ -67,6 +67,16 @@ Public Class OfficeTemplateTests
     End Sub
 
     <Fact>
+    Public Sub PagesGoToTheOneBasedPositionGiven()
+        Dim pages As OfficePages = Opened(SavedTemplate()).Pages
+        Dim first As String = pages(1).Key
+        Dim inserted As New OfficePage(), added As New OfficePage()
+        pages.Insert(1, inserted)
+        pages.Add(added, beforeKey:=2)
+        Assert.Equal({inserted.Key, added.Key, first}, pages.Keys.Cast(Of String)())
+    End Sub
+
+    <Fact>
     Public Sub ReadingIsRefusedWithoutAuthentication()
         Dim file As String = SavedTemplate()
         Dim ot As New OfficeTemplate()

@@ -65,4 +65,36 @@ Public Class GeneratorTests
         Assert.Equal("", Cell(loaded, 1, 1))
     End Sub
 
+    <Fact>
+    Public Sub CommasAndBracketsInATextColumnSurviveSaveAndOpen()
+        Dim oIO As Object = New HostIO With {.FileName = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".dat"), .LastRow = 2}
+        oIO.Columns(1).FieldName = "Pupil"
+        oIO.Columns(1).DataType = 1
+        Dim oGrid As Object = New HostGrid()
+        oGrid.Col = 1
+        oGrid.Row = 1 : oGrid.Text = "Smith, Ann"
+        oGrid.Row = 2 : oGrid.Text = "(555) 0100"
+        Assert.True(New Generator().Save(oIO, oGrid))
+        Dim loaded As Object = New HostGrid()
+        Assert.True(New Generator().Open(New HostIO With {.FileName = oIO.FileName}, loaded))
+        Assert.Equal("Smith, Ann", Cell(loaded, 1, 1))
+        Assert.Equal("(555) 0100", Cell(loaded, 2, 1))
+    End Sub
+
+    <Fact>
+    Public Sub OpenFillsTheColumnsAfterAnImageColumn()
+        Dim oIO As Object = Nothing
+        Dim oGrid = SavedGrid(oIO)
+        oIO.Columns(4).FieldName = "Photo"
+        oIO.Columns(4).IsImage = True
+        oIO.Columns(5).FieldName = "Class"
+        oIO.Columns(5).QuestionText = "Class"
+        oIO.Columns(5).DataType = 1
+        oGrid.Row = 1 : oGrid.Col = 5 : oGrid.Text = "4B"
+        Assert.True(New Generator().Save(oIO, oGrid))
+        Dim loaded As Object = New HostGrid()
+        Assert.True(New Generator().Open(oIO, loaded))
+        Assert.Equal("4B", Cell(loaded, 1, 5))
+    End Sub
+
 End Class

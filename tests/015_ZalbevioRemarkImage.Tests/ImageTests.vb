@@ -201,4 +201,14 @@ Public Class ImageTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub CountingAFilesPagesKeepsTheLoadedPages()
+        Using images = Engine()
+            Assert.True(images.Load(Draw("open.png", 60, 40)))
+            Assert.Equal(1, images.GetPageCount(Draw("other.png", 30, 20)))
+            Assert.Equal(1, images.PageCount)
+            Assert.Equal(60, images.Width)
+        End Using
+    End Sub
+
 End Class

@@ -46,4 +46,23 @@ Public Class GeneratorTests
         Assert.Equal({"1001,A,,B,A C", "1002,,,D, "}, File.ReadAllLines(oIO.FileName))
     End Sub
 
+    <Fact>
+    Public Sub ACommaInTheIDStaysInTheIDField()
+        Dim oIO As Object = New HostIO With {.TemplateName = SavedTemplate(), .FileName = Path.GetTempFileName(), .LastRow = 1}
+        Dim oGrid As New HostGrid()
+        For c = 1 To 3
+            oIO.Columns(c).FieldName = {"ID", "Version", "Q1"}(c - 1)
+            oIO.Columns(c).FieldInclude = True
+            For Each answer In {"1", "2", "3", "4"}
+                oIO.Columns(c).AnswerList.Add(answer)
+            Next
+            oGrid.SetText(c, 1, {"10,01", "A", "2"}(c - 1))
+        Next
+        Dim generator As New Generator()
+        generator.SetError(New HostError With {.Silent = True})
+
+        Assert.True(generator.Save(oIO, oGrid, AuthenticatedTemplate()))
+        Assert.Equal({"10-01,A,,B"}, File.ReadAllLines(oIO.FileName))
+    End Sub
+
 End Class

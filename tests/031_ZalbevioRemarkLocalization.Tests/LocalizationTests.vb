@@ -42,6 +42,23 @@ Public Class LocalizationTests
     End Sub
 
     <Fact>
+    Public Sub TranslatedStringsOfANewlyLoadedLocaleAreOnlyTheTranslatedOnes()
+        Database()
+        Assert.Equal({"Open file"}, New Engine(Path.Combine(Folder, "strings.db")).GetTranslatedStrings(French.LCID))
+    End Sub
+
+    <Fact>
+    Public Sub JsonTranslationsFindAnEnglishFileOfAnotherName()
+        File.WriteAllText(Path.Combine(Folder, "en-base.json"), "{""open"":""Open file""}")
+        File.WriteAllText(Path.Combine(Folder, "fr-FR-app.json"), "{""open"":""Ouvrir le fichier""}")
+        Dim engine As New Engine(Path.Combine(Folder, "strings.db"))
+        engine.Import(New FileInfo(Path.Combine(Folder, "en-base.json")), 0, 0, {0}, True, False)
+        engine.Import(New FileInfo(Path.Combine(Folder, "fr-FR-app.json")), 0, 0, {0}, True, False)
+        engine.Initialize(French)
+        Assert.Equal("Ouvrir le fichier", engine.GetLocalizedString("Open file", French))
+    End Sub
+
+    <Fact>
     Public Sub ExcelExportTranslatedByHandImportsBackAndDatabaseExportCopiesIt()
         Dim engine = Database()
         Dim workbookFile = Path.Combine(Folder, "todo.xlsx")
@@ -98,6 +115,14 @@ Public Class LocalizationTests
             "y = oError.LoadString(""Name"") ' ""not code""",
             "z = oError.LoadString(""One"") & oError.LoadString(""Two"") & oError.LoadString(""Three"") 'VBLM GET=1,3",
             "s = oError.LoadString(""Say """"hi"""""")"}, File.ReadAllLines(code))
+    End Sub
+
+    <Fact>
+    Public Sub Vb6TransformWrapsLiteralsWithNoSpaceBetween()
+        Dim code = Path.Combine(Folder, "modB.bas")
+        File.WriteAllLines(code, {"Attribute VB_Name = ""modB""", "a = Array(""One"",""Two"")"})
+        Assert.Equal(2, Engine.Transform(code))
+        Assert.Equal("a = Array(oError.LoadString(""One""),oError.LoadString(""Two""))", File.ReadAllLines(code)(1))
     End Sub
 
 End Class

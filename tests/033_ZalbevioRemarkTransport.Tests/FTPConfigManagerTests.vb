@@ -81,4 +81,21 @@ Public Class FTPConfigManagerTests
         Assert.False(controller.ConnectivityOK)
     End Sub
 
+    <Fact>
+    Public Sub AFailedUploadIsCountedForARetry()
+        Dim file As String = Path.Combine(_dir, "FTPUtilityConfig.xml")
+        Dim manager As New FTPConfigManager With {.ServerAddress = "127.0.0.1:1", .Username = "tester", .Password = "secret", .FileLockTimeOut = 5, .UseRetries = True}
+        Assert.True(manager.CreateBlankXMLFile(file, "Config", True))
+        Assert.True(manager.CreateNewSite(file), manager.ErrorMessage)
+        Dim local As String = Path.Combine(_dir, "report.txt")
+        IO.File.WriteAllText(local, "first")
+
+        Dim controller As New FTPController()
+        controller.ReadConfigFile(file, manager.SiteID)
+        controller.UploadFile(local, True)
+        Assert.False(controller.TransferOK)
+        Assert.Equal(1, controller.TotalTries)
+        Assert.Equal(5 * 60 * 1000, controller.RetryPause)
+    End Sub
+
 End Class

@@ -102,6 +102,25 @@ Public Class SenderTests
     End Sub
 
     <Fact>
+    Public Sub SeparateZipsOfSameNamedFilesAreAllUploaded()
+        ' Two files named scores.csv in different folders, each sent in a zip of its own.
+        Dim sConfig As String = WriteConfig(LocalFtpServer.FreePort(), StartFtp(), False)
+        Dim sOther As String = Path.Combine(_dir, "files", "other", "scores.csv")
+        Directory.CreateDirectory(Path.GetDirectoryName(sOther))
+        File.WriteAllText(sOther, "id,score" & vbLf & "2,9" & vbLf)
+        Dim config As XElement = XElement.Load(sConfig)
+        config.Element("SendFiles").SetAttributeValue("SingleZipFile", False)
+        config.Element("SendFiles").Elements("SendFile").Last().Value = sOther
+        config.Element("EmailSettings").SetAttributeValue("Active", False)
+        config.Save(sConfig)
+
+        Dim oSender As Sender = AuthenticatedSender()
+        Assert.True(oSender.LoadConfig(sConfig))
+        Assert.True(oSender.Execute(False))
+        Assert.Equal(2, Directory.GetFiles(Path.Combine(_dir, "ftproot"), "scores.csv*.zip").Length)
+    End Sub
+
+    <Fact>
     Public Sub FailedSendKeepsLocalFiles()
         ' Nothing listens on these ports: the email and the upload fail, and the files stay.
         Dim oSender As Sender = AuthenticatedSender()
@@ -139,7 +158,7 @@ Public Class SenderTests
         Environment.SetEnvironmentVariable("REMARK_MAIL_FOLDER", Path.Combine(_dir, "outbox"))
         Dim sFile As String = Path.Combine(_dir, "files", "scores.csv")
         File.WriteAllText(sFile, "id,score" & vbLf & "1,17" & vbLf)
-        AuthenticatedSender().ShowEmailClient({sFile}, Sender.EmailClients.Outlook, "teacher@example.org;head@example.org", "Scores", "<p>Attached.</p>", True)
+        Assert.True(AuthenticatedSender().ShowEmailClient({sFile}, Sender.EmailClients.Outlook, "teacher@example.org;head@example.org", "Scores", "<p>Attached.</p>", True))
         Environment.SetEnvironmentVariable("REMARK_MAIL_FOLDER", Nothing)
 
         Dim mail As String = File.ReadAllText(Directory.GetFiles(Path.Combine(_dir, "outbox"), "*.eml").Single())

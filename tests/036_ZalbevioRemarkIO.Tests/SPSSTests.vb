@@ -92,4 +92,24 @@ Public Class SPSSTests
         Assert.Equal(before, File.ReadAllBytes(fileName))
     End Sub
 
+    <Fact>
+    Public Sub OpenBuildsSeveralAnswersInTheQuestionsOwnGridColumn()
+        Dim fileName = TempSav()
+        ' Pets held in grid column 6 rather than 4.
+        Dim oIO = Settings(fileName)
+        oIO.Columns(4).GridColumn = 6
+        Dim oGrid As New HostGrid()
+        oGrid.SetText(1, 1, "101")
+        oGrid.SetText(6, 1, "(Cat,Fish)")
+        Dim spss As New clsGVCIOSPSS()
+        spss.SetError(New HostError())
+        Assert.True(spss.Save(oIO, oGrid))
+
+        Dim opened As New HostGrid()
+        Assert.True(spss.Open(oIO, opened))
+        Dim pets As Object = Nothing
+        opened.GetText(6, 1, pets)
+        Assert.Equal("(Cat,Fish)", pets)
+    End Sub
+
 End Class

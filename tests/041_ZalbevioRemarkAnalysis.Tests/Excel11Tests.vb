@@ -61,6 +61,36 @@ Public Class Excel11Tests
         End Using
     End Sub
 
+    Private Sub Change(sql As String)
+        Using connection As New System.Data.SQLite.SQLiteConnection(_Connection), command As New System.Data.SQLite.SQLiteCommand(sql, connection)
+            connection.Open()
+            command.ExecuteNonQuery()
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub AnUnansweredQuestionLeavesItsDataCellEmpty()
+        Change("UPDATE TextData1 SET Q2 = NULL WHERE RecordID = 4")
+        Using book = Export(ReportType.CondensedItemAnalysis, RQSReportType.Grade)
+            Dim data = book.Workbook.Worksheets("Data")
+            ' The sheet goes on past R4's empty answer to the last respondent and the totals.
+            Dim r4 = data.Names("Respondent").Last().Start.Row
+            Assert.Equal({"R4", "C", "", "B"}, Enumerable.Range(1, 4).Select(Function(c) data.Cells(r4, c).Text))
+            Assert.Equal("AVERAGE(Overall)/(Possible_Points_Overall)*100", data.Names("Benchmark_Overall").Formula)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub SurveyValueFormulasAreWellFormed()
+        Using book = Export(ReportType.QuestionMean, RQSReportType.SextantNotGraded)
+            Dim values = book.Workbook.Worksheets("Data").Names("SurveyValues_QUESTION2")
+            Dim formula = values.Worksheet.Cells(values.Start.Row, values.Start.Column).Formula
+            ' A response equal to the question's multiple marker gets no value, like missing and blank.
+            Assert.Contains("=Multiple_QUESTION2,", formula)
+            Assert.Equal(formula.Count(Function(c) c = "("c), formula.Count(Function(c) c = ")"c))
+        End Using
+    End Sub
+
     <Fact>
     Public Sub MissingDataSetWritesNoFile()
         Dim target = Path.Combine(_Folder, "none.xlsx")

@@ -55,6 +55,19 @@ Public Class Excel36Tests
     End Sub
 
     <Fact>
+    Public Sub TestItemAnalysisCountsMissingAnswersUnderFrequency()
+        ' One respondent left Q2 unmarked and another marked two answers.
+        File.AppendAllText(_Rows, "UPDATE QuestionStats SET [Missing Total] = 1, [Multiple Total] = 1 WHERE [Question ID] = 2;")
+        Using book = Export(Excel36.ReportType.DetailedItemAnalysisGrade)
+            Dim sheet = book.Workbook.Worksheets("Detailed Item Analysis")
+            Dim missing = sheet.Cells.First(Function(c) Equals(c.Value, "Number Missing")).Start.Row
+            ' Both are counted under Frequency and Percent, as in the Total row below.
+            Assert.Equal({"2", "50.00"}, {2, 3}.Select(Function(c) sheet.Cells(missing, c).Text))
+            Assert.Equal({"Total", "4", "100.00"}, {1, 2, 3}.Select(Function(c) sheet.Cells(missing + 1, c).Text))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub StudentResponseMarksEachResponseRightOrWrong()
         Using book = Export(Excel36.ReportType.StudentResponse)
             Dim sheet = book.Workbook.Worksheets("Student Response")

@@ -151,6 +151,22 @@ Public Class AnswerKeyTests
     End Sub
 
     <Fact>
+    Public Sub GenericKeyLeavesSubjectiveQuestionsGraded()
+        Dim generic = NewKey("AB")
+        generic.Type = ReportType.GenericGrade
+        For Each question In generic.Questions
+            question.CorrectAnswers.Clear()
+        Next
+        Dim key = NewKey("AAA")
+        key.Questions.Add(New Question With {.Name = "Essay", .IsGradedSubjective = True})
+        Dim ex As Exception = Nothing
+        Assert.True(key.ImportGenericKey(generic, ex))
+        ' The surplus objective question is ungraded, not the essay after it.
+        Assert.Equal(2, key.Questions.Count(Questions.QuestionType.GradedObjective))
+        Assert.True(key.Questions(3).IsGradedSubjective)
+    End Sub
+
+    <Fact>
     Public Sub GradeScaleTakesTheFirstMinimumReachedAndChecksItsOrder()
         Dim scale As New GradeScale
         scale.Add("A,B,F", "90,80,0", ","c)
@@ -164,6 +180,23 @@ Public Class AnswerKeyTests
         Assert.False(scale.Validate(message, index))
         Assert.Equal(3, index)
         Assert.Equal(Res("ExceptionScaleValues"), message)
+    End Sub
+
+    <Fact>
+    Public Sub GradeScaleFileKeepsDecimalMinimumsUnderACommaCulture()
+        Dim culture = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        Try
+            Dim file = Path.Combine(_Folder, "scale.xml")
+            Dim scale As New GradeScale
+            scale.Add("A,F", "87.5,0", ","c)
+            Assert.True(scale.ExportXML(file))
+            Dim loaded As New GradeScale
+            Assert.True(loaded.ImportXML(file))
+            Assert.Equal("F", loaded.CalculateGrade(87))
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+        End Try
     End Sub
 
     <Fact>

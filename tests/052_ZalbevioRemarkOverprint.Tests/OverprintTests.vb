@@ -139,4 +139,11 @@ Public Class OverprintTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub JapaneseTextGetsTheLibrarysJapaneseFont()
+        Dim library = UnlockedDocument().UtilityPdfLibrary
+        Dim text = "こんにちは"
+        Assert.NotEqual(0, New DocumentFonts().AddFont(library, DocumentFonts.GetFontKey(text, New Font("Arial", 10)), text, True))
+    End Sub
+
 End Class

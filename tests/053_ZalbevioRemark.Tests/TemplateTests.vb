@@ -190,6 +190,34 @@ Public Class TemplateTests
     End Sub
 
     <Fact>
+    Public Sub SavedTimingMarksReadBackUnchanged()
+        Dim t As Template = MakeTemplate(DrawPage("blank", {}))
+        t.Pages(0).TimingMarks.Add(New TimingMark() With {.Left = 10, .Top = 20, .Width = 5, .Height = 8})
+        Dim templateFile As String = Path.Combine(_Folder, "marks.omr")
+        Assert.True(t.Save(templateFile))
+
+        Dim back As Template = AuthenticatedTemplate()
+        Assert.True(back.Read(templateFile, True))
+        Dim mark As TimingMark = back.Pages(0).TimingMarks.Single()
+        Assert.Equal(New Short() {10, 20, 5, 8}, New Short() {mark.Left, mark.Top, mark.Width, mark.Height})
+    End Sub
+
+    <Fact>
+    Public Sub QuestionNamesWithNoRangeListEveryQuestion()
+        Assert.Equal({"Q1", "Q2", "Q3"}, MakeTemplate(DrawPage("blank", {})).GetQuestionNames())
+    End Sub
+
+    <Fact>
+    Public Sub ANotApplicableChoicePastTheAnswersLeavesOtherFieldsAlone()
+        Dim t As Template = MakeTemplate(DrawPage("blank", {}))
+        Dim first = DirectCast(t.Pages(0).Fields(0), OMRField)
+        t.Pages(0).Fields.Add(first.Copy())
+        first.Questions(0).NAChoice = 2
+        Assert.False(t.Pages(0).Fields(1).Questions(0).SetNAChoiceAll(5))
+        Assert.Equal(2, first.Questions(0).NAChoice)
+    End Sub
+
+    <Fact>
     Public Sub TheLicenceGatesRefuse()
         Dim t As New Template()
         Assert.False(t.Authenticate("12345678", New String("A"c, 32)))
