@@ -784,19 +784,19 @@ Imports Zalbevio.Security
                     Next
                 End If
 
-                    ' Clear and Dispose delete each page's ImageFile, so the copy gets its own
-                    ' image file. Otherwise disposing one template would remove the other's image.
-                    ' This step runs whether or not keys are kept.
-                    If File.Exists(oPage.ImageFile) Then
-                        Dim sTempFile = Path.GetTempFileName()
+                ' Clear and Dispose delete each page's ImageFile, so the copy gets its own
+                ' image file. Otherwise disposing one template would remove the other's image.
+                ' This step runs whether or not keys are kept.
+                If File.Exists(oPage.ImageFile) Then
+                    Dim sTempFile = Path.GetTempFileName()
 
-                        ' GetTempFileName has already created an empty file at sTempFile, so
-                        ' overwrite must be True.
-                        File.Copy(oPage.ImageFile, sTempFile, True)
+                    ' GetTempFileName has already created an empty file at sTempFile, so
+                    ' overwrite must be True.
+                    File.Copy(oPage.ImageFile, sTempFile, True)
 
-                        oPage.ImageFile = sTempFile
+                    oPage.ImageFile = sTempFile
 
-                    End If
+                End If
             Next
 
             Return oTemplate
