@@ -11,8 +11,7 @@
  * camera whose OMR processing is enabled and the JPEG of each camera whose image download is
  * enabled; when the hopper is empty the transporter reports end of batch. ds_set_destination_bin
  * moves the sheet file into the folder's "accept" (pocket 1) or "reject" (pocket 3) subfolder.
- * ds_get_log returns the lines this stand-in logged. Calls keep working after ds_close_device,
- * as the caller configures the device between closes. */
+ * ds_get_log returns the lines this stand-in logged. Calls keep working after ds_close_device. */
 #include <stdio.h>
 #include <stdlib.h>
 #include <string.h>

@@ -236,6 +236,17 @@ Public Class ReaderTests
         Assert.Equal({"002.sheet"}, Pocket("reject"))
     End Sub
 
+    <Fact>
+    Public Sub DatawinInitializeLeavesTheDeviceOpen()
+        _Reader = New Reader() With {.Config = New Config() With {.ReaderType = Config.Model.DatawinHermeraC, .Image = True, .ImagingEnabled = True}}
+
+        _Reader.InitializeTemplate(MakeTemplate(duplex:=True))
+
+        ' Each set-up step succeeds, so none of them closes the device or reports the reader closed.
+        Assert.True(_Reader.IsInitialized())
+        Assert.False(_Closed.IsSet, "The reader was closed during a successful set-up.")
+    End Sub
+
     <Theory>
     <InlineData(Config.Model.SekonicSR3500Hybrid, False)>
     <InlineData(Config.Model.SekonicSR8000Hybrid, True)>

@@ -62,8 +62,9 @@ Friend Class Hemera
                 Catch ex As MidaTia.DeviceException
                     Throw New Exception(String.Format(My.Application.UICulture, My.Resources.ExceptionDatawinDeviceOMRError, MidaTia.ZalbevioWrapper.Camera.Front.ToString), ex)
                 End Try
-            Finally
+            Catch
                 CloseReader()
+                Throw
             End Try
             If _Reader.Config.ImagingEnabled AndAlso _Reader.Config.Image Then
                 Try
@@ -72,8 +73,9 @@ Friend Class Hemera
                     Catch ex As MidaTia.DeviceException
                         Throw New Exception(String.Format(My.Application.UICulture, My.Resources.ExceptionDatawinDeviceImageError, MidaTia.ZalbevioWrapper.Camera.Front.ToString), ex)
                     End Try
-                Finally
+                Catch
                     _Hemera.DisconnectDevice()
+                    Throw
                 End Try
             End If
             If Me._Template.Duplex Then
@@ -83,8 +85,9 @@ Friend Class Hemera
                     Catch ex As MidaTia.DeviceException
                         Throw New Exception(String.Format(My.Application.UICulture, My.Resources.ExceptionDatawinDeviceOMRError, MidaTia.ZalbevioWrapper.Camera.Back.ToString), ex)
                     End Try
-                Finally
+                Catch
                     CloseReader()
+                    Throw
                 End Try
                 If _Reader.Config.ImagingEnabled AndAlso _Reader.Config.Image Then
                     Try
@@ -93,8 +96,9 @@ Friend Class Hemera
                         Catch ex As MidaTia.DeviceException
                             Throw New Exception(String.Format(My.Application.UICulture, My.Resources.ExceptionDatawinDeviceImageError, MidaTia.ZalbevioWrapper.Camera.Back.ToString), ex)
                         End Try
-                    Finally
+                    Catch
                         CloseReader()
+                        Throw
                     End Try
                 End If
             End If
@@ -111,8 +115,9 @@ Friend Class Hemera
                 Catch ex As MidaTia.DeviceException
                     Throw New Exception(My.Resources.ExceptionDatawinTemplateError, ex)
                 End Try
-            Finally
+            Catch
                 CloseReader()
+                Throw
             End Try
             ' This line is reached only if every step above succeeded. Any failure leaves
             ' Initialized False.

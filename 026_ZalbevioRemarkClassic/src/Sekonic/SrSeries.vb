@@ -559,7 +559,7 @@ Friend Class SrSeries
             End If
 
             'Remove add'l start/stop characters from Codabar and Code39 barcodes (don't want *SCANNER123* to be captured as the actual barcode, just SCANNER123)
-            If (barcodeType = 97 OrElse barcodeType = 98) Then
+            If (barcodeType = 97 OrElse barcodeType = 98) AndAlso result(barcodeIndex) IsNot Nothing Then
                 If result(barcodeIndex).StartsWith("*", StringComparison.InvariantCultureIgnoreCase) AndAlso result(barcodeIndex).EndsWith("*", StringComparison.InvariantCultureIgnoreCase) Then
                     ' Trim removes every leading and trailing asterisk, so "**A*" becomes "A".
                     result(barcodeIndex) = result(barcodeIndex).Trim("*"c)
