@@ -341,9 +341,9 @@ Partial Public Class Excel102
 
                 ' Get all subtests with their corresponding benchmark value
                 Dim _dtBenchmark As New DataTable
-                ' There is no ORDER BY, so the database decides the order of the subtests.
+                ' Ordered by subtest, so subtest X is entry X - 1 as the callers read it.
                 Dim _doaBenchmark As New OleDbDataAdapter("Select s.[Subtest Benchmark], t.[Mean], t.[Total Possible Points] from Subtests as s inner join TestStats as t on s.[subtest] = " _
-                                                        & "t.[subtest] where t.[Data Set] = ? ", oConnection)
+                                                        & "t.[subtest] where t.[Data Set] = ? order by s.[subtest]", oConnection)
                 _doaBenchmark.SelectCommand.Parameters.AddWithValue("@DataSet", If(DataSet, String.Empty))
                 _doaBenchmark.Fill(_dtBenchmark)
 

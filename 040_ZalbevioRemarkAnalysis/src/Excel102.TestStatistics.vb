@@ -87,27 +87,27 @@ Partial Public Class Excel102
             oSheet.Range(RowIndex, ScoreDataColIndex).Text = My.Resources.Resources.NumGradedItems
             ' The query returns one row whose fields fill the extra credit, objective and
             ' subjective columns in that order.
-            FillRowWithRow(RowIndex, ExtraCreditColIndex, oSheet, getRowFromQuery(oConnection, BuildThreePartOptionalQuery("Number Graded Items", "")))
+            FillRowWithRow(RowIndex, ExtraCreditColIndex, oSheet, getRowFromQuery(oConnection, BuildThreePartOptionalQuery("Number Graded Items", "") & " and subtest = 1"))
 
 
             '------------------------------------------------------------------------------
             RowIndex += 1
 
             oSheet.Range(RowIndex, ScoreDataColIndex).Text = My.Resources.Resources.TotalPossiblePoints
-            FillRowWithRow(RowIndex, ExtraCreditColIndex, oSheet, getRowFromQuery(oConnection, BuildThreePartOptionalQuery("Possible", "Points")))
+            FillRowWithRow(RowIndex, ExtraCreditColIndex, oSheet, getRowFromQuery(oConnection, BuildThreePartOptionalQuery("Possible", "Points") & " and subtest = 1"))
 
 
             '------------------------------------------------------------------------------
             RowIndex += 1
 
             oSheet.Range(RowIndex, ScoreDataColIndex).Text = My.Resources.Resources.MaxScore
-            FillRowWithRow(RowIndex, ExtraCreditColIndex, oSheet, getRowFromQuery(oConnection, BuildThreePartOptionalQuery("HighScore", "")))
+            FillRowWithRow(RowIndex, ExtraCreditColIndex, oSheet, getRowFromQuery(oConnection, BuildThreePartOptionalQuery("HighScore", "") & " and subtest = 1"))
 
             '------------------------------------------------------------------------------
             RowIndex += 1
 
             oSheet.Range(RowIndex, ScoreDataColIndex).Text = My.Resources.Resources.MinScore
-            FillRowWithRow(RowIndex, ExtraCreditColIndex, oSheet, getRowFromQuery(oConnection, BuildThreePartOptionalQuery("LowScore", "")))
+            FillRowWithRow(RowIndex, ExtraCreditColIndex, oSheet, getRowFromQuery(oConnection, BuildThreePartOptionalQuery("LowScore", "") & " and subtest = 1"))
 
             '------------------------------------------------------------------------------
             '------------------------------------------------------------------------------
@@ -123,7 +123,7 @@ Partial Public Class Excel102
             RowIndex += 1
 
             oSheet.Range(RowIndex, ScoreDataColIndex).Text = My.Resources.Resources.MeanScore
-            FillRowWithRow(RowIndex, ExtraCreditColIndex, oSheet, getRowFromQuery(oConnection, BuildThreePartOptionalQuery("Mean", "")))
+            FillRowWithRow(RowIndex, ExtraCreditColIndex, oSheet, getRowFromQuery(oConnection, BuildThreePartOptionalQuery("Mean", "") & " and subtest = 1"))
 
             RowIndex += 1
 
@@ -163,7 +163,7 @@ Partial Public Class Excel102
             '------------------------------------------------------------------------------
             RowIndex += 1
             oSheet.Range(RowIndex, ScoreDataColIndex).Text = My.Resources.Resources.RangeOfScores
-            FillRowWithRow(RowIndex, ExtraCreditColIndex, oSheet, getRowFromQuery(oConnection, BuildThreePartOptionalQuery("Range", "")))
+            FillRowWithRow(RowIndex, ExtraCreditColIndex, oSheet, getRowFromQuery(oConnection, BuildThreePartOptionalQuery("Range", "") & " and subtest = 1"))
 
 
             '------------------------------------------------------------------------------
@@ -176,7 +176,7 @@ Partial Public Class Excel102
             ' they fill consecutive columns starting at the extra credit column. A part the test
             ' lacks selects 0 rather than being dropped, so objective still lands in column 4.
             sStandardDevQuery &= If(Me._ContainsSubjective = True, ",[Standard DeviationSubjective]", ",0")
-            sStandardDevQuery &= " FROM TestStats where [data set] = """ & Replace(DataSet, """", """""") & """ "
+            sStandardDevQuery &= " FROM TestStats where [data set] = """ & Replace(DataSet, """", """""") & """ and subtest = 1"
 
             FillRowWithRow(RowIndex, ExtraCreditColIndex, oSheet, getRowFromQuery(oConnection, sStandardDevQuery))
 
@@ -184,7 +184,7 @@ Partial Public Class Excel102
             '------------------------------------------------------------------------------
             RowIndex += 1
             oSheet.Range(RowIndex, ScoreDataColIndex).Text = My.Resources.Resources.Variance
-            FillRowWithRow(RowIndex, ExtraCreditColIndex, oSheet, getRowFromQuery(oConnection, BuildThreePartOptionalQuery("variance", "")))
+            FillRowWithRow(RowIndex, ExtraCreditColIndex, oSheet, getRowFromQuery(oConnection, BuildThreePartOptionalQuery("variance", "") & " and subtest = 1"))
 
             oSheet.Range(RowIndex, ExtraCreditColIndex, RowIndex, SubjectiveColIndex).HorizontalAlignment = ExcelHAlign.HAlignRight
 
@@ -211,7 +211,7 @@ Partial Public Class Excel102
             '------------------------------------------------------------------------------
             RowIndex += 1
             oSheet.Range(RowIndex, ScoreDataColIndex).Text = My.Resources.Resources.Median
-            FillRowWithRow(RowIndex, ExtraCreditColIndex, oSheet, getRowFromQuery(oConnection, BuildThreePartOptionalQuery("median", "")))
+            FillRowWithRow(RowIndex, ExtraCreditColIndex, oSheet, getRowFromQuery(oConnection, BuildThreePartOptionalQuery("median", "") & " and subtest = 1"))
 
             '------------------------------------------------------------------------------
             RowIndex += 1

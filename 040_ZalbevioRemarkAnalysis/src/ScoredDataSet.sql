@@ -13,7 +13,9 @@ CREATE TABLE TestStats ([Data Set] TEXT, [Subtest] INTEGER, [Grade] TEXT, [Numbe
   [Standard Deviation] REAL, [Standard Deviation Extra Credit] REAL, [Standard DeviationObjective] REAL, [Standard DeviationSubjective] REAL,
   [Median] REAL, [Range] REAL, [Variance] REAL, [Test 25 Percentile] REAL, [Test 75 Percentile] REAL, [Test Inter-Quartile Range] REAL,
   [Test 1 Confidence Interval] REAL, [Test 5 Confidence Interval] REAL, [Test 95 Confidence Interval] REAL, [Test 99 Confidence Interval] REAL,
-  [KR20] REAL, [KR21] REAL, [Cronbach Alpha] REAL, [Standard Error of Measurement] REAL);
+  [KR20] REAL, [KR21] REAL, [Cronbach Alpha] REAL, [Standard Error of Measurement] REAL,
+  [Range Extra Credit] REAL, [Range Objective] REAL, [Range Subjective] REAL, [Variance Extra Credit] REAL, [Variance Objective] REAL,
+  [Variance Subjective] REAL, [Median Extra Credit] REAL, [Median Objective] REAL, [Median Subjective] REAL);
 
 CREATE TABLE RespondentStats ([Data Set] TEXT, [Subtest] INTEGER, [RecordID] INTEGER, [Respondent ID] TEXT, [Grade] TEXT,
   [Total Score] REAL, [Total Possible Points] REAL, [Percent Score] REAL, [Extra Credit Score] REAL, [Possible Extra Credit Points] REAL,

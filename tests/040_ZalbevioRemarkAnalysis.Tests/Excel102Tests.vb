@@ -1,5 +1,7 @@
 Imports OfficeOpenXml
 Imports OfficeOpenXml.ConditionalFormatting
+Imports System.Reflection
+Imports Syncfusion.XlsIO
 
 ' The Excel102 generator over the host's sample data set (4 respondents, questions Q1-Q3 with
 ' choices A-D). A survey needs no answer key, so these exports run through Export itself; a
@@ -62,6 +64,50 @@ Public Class Excel102Tests
         ' A test-only report asked for on a survey gives no sheet; the rest are written.
         Using book = Export(ReportType.StudentStats Or ReportType.QuestionMean)
             Assert.Equal({"Question Mean"}, book.Workbook.Worksheets.Select(Function(s) s.Name).ToArray())
+        End Using
+    End Sub
+
+    Private Sub Change(sql As String)
+        Using connection As New System.Data.SQLite.SQLiteConnection(_Connection), command As New System.Data.SQLite.SQLiteCommand(sql, connection)
+            connection.Open()
+            command.ExecuteNonQuery()
+        End Using
+    End Sub
+
+    Private Shared Function Run(report As Excel102, name As String, ParamArray arguments() As Object) As Object
+        Return GetType(Excel102).GetMethod(name, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(report, arguments)
+    End Function
+
+    <Fact>
+    Public Sub TestReportsReadEachSubtestsOwnStatistics()
+        ' A second subtest whose statistics were stored before the whole test's (subtest 1).
+        Change("INSERT INTO Subtests VALUES (2, 'Part Two', 60); " &
+               "CREATE TEMP TABLE Whole AS SELECT * FROM TestStats; DELETE FROM TestStats; " &
+               "INSERT INTO TestStats ([Data Set], [Subtest], [Number Graded Items], [Number Graded Items Objective], [Total Possible Points], " &
+               "[Possible Objective Points], [Mean], [Mean Objective], [Standard Deviation], [Standard DeviationObjective]) VALUES ('Primary', 2, 1, 1, 1, 1, 0.5, 0.5, 0.4, 0.4); " &
+               "INSERT INTO TestStats SELECT * FROM Whole;")
+        ' A graded test's reports, run as Export runs them once the key file is loaded.
+        Dim report As New Excel102() With {.IsTest = True}
+        GetType(Excel102).GetField("_NumSubtests", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(report, 2)
+        Dim connection = Activator.CreateInstance(GetType(Excel102).Assembly.GetType("System.Data.OleDb.OleDbConnection"), _Connection)
+        Dim target = Path.Combine(_Folder, "test.xlsx")
+        connection.Open()
+        Using engine As New ExcelEngine
+            Dim book = engine.Excel.Workbooks.Create(2)
+            Assert.True(Run(report, "ExportTestStatistics", book.Worksheets(0), connection))
+            Assert.True(Run(report, "ExportStudentAchievement", book.Worksheets(1), connection, Run(report, "BuildBenchmark", connection)))
+            book.SaveAs(target)
+        End Using
+        connection.Close()
+        Using book = New ExcelPackage(New FileInfo(target))
+            ' The objective column holds the whole test's 3 items, mean 2 and deviation 0.8165.
+            Dim stats = book.Workbook.Worksheets("Test Statistics")
+            Dim row = Function(label As String) stats.Cells.First(Function(c) Equals(c.Value, label)).Start.Row
+            Assert.Equal({3.0, 2.0, 0.8165}, {"Number of Graded Items", "Mean Score", "Standard Deviation"}.Select(Function(l) CDbl(stats.Cells(row(l), 4).Value)))
+            ' Subtest 1, Overall, is measured against its own benchmark of 70.
+            Dim achievement = book.Workbook.Worksheets("Student Achievement")
+            Dim overall = achievement.Cells.First(Function(c) Equals(c.Value, "Overall"))
+            Assert.Equal(70.0, CDbl(achievement.Cells(overall.Start.Row, overall.Start.Column + 2).Value))
         End Using
     End Sub
 
