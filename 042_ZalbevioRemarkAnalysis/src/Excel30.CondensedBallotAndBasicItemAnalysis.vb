@@ -66,7 +66,7 @@ Partial Public Class Excel30
                 ' Print statistics
                 If bIncludeStatistics Then
                     FillCellWithText(oSheet, iCurrentRow, iMedianLabelCol, My.Resources.Resources.Median & ":", ExcelHAlign.HAlignRight, ExcelVAlign.VAlignTop)
-                    FillCellWithValue(oSheet, iCurrentRow, iMedianValueCol, oQuestionStats.QuestionMean, ExcelHAlign.HAlignLeft, ExcelVAlign.VAlignTop, ExcelHAlign.HAlignRight, Nothing)
+                    FillCellWithValue(oSheet, iCurrentRow, iMedianValueCol, oQuestionStats.QuestionMedian, ExcelHAlign.HAlignLeft, ExcelVAlign.VAlignTop, ExcelHAlign.HAlignRight, Nothing)
                     FillCellWithText(oSheet, iCurrentRow, iStandardDeviationLabelCol, My.Resources.Resources.StandardDev & ":", ExcelHAlign.HAlignRight, ExcelVAlign.VAlignTop)
                     FillCellWithValue(oSheet, iCurrentRow, iStandardDeviationValueCol, oQuestionStats.QuestionStandardDeviation, ExcelHAlign.HAlignLeft, ExcelVAlign.VAlignTop, ExcelHAlign.HAlignRight, Nothing)
                 End If

@@ -203,7 +203,7 @@ Partial Public Class Excel36
                 End If
                 If bIncludeStatistics Then
                     FillCellWithText(oSheet, iCurrentRow, iMedianLabelColumn, My.Resources.Median & ":", Syncfusion.XlsIO.ExcelHAlign.HAlignRight, ExcelVAlign.VAlignTop)
-                    FillCellWithValue(oSheet, iCurrentRow, iMedianValueColumn, oQuestionStats.QuestionMean, ExcelHAlign.HAlignLeft, ExcelVAlign.VAlignTop, ExcelHAlign.HAlignRight, Nothing)
+                    FillCellWithValue(oSheet, iCurrentRow, iMedianValueColumn, oQuestionStats.QuestionMedian, ExcelHAlign.HAlignLeft, ExcelVAlign.VAlignTop, ExcelHAlign.HAlignRight, Nothing)
                     FillCellWithText(oSheet, iCurrentRow, iStdDevLabelColumn, My.Resources.StandardDev & ":", Syncfusion.XlsIO.ExcelHAlign.HAlignRight, ExcelVAlign.VAlignTop)
                     FillCellWithValue(oSheet, iCurrentRow, iStdDevValueColumn, oQuestionStats.QuestionStandardDeviation, ExcelHAlign.HAlignLeft, ExcelVAlign.VAlignTop, ExcelHAlign.HAlignRight, Nothing)
                 End If

@@ -97,7 +97,7 @@ Public Class Excel36Tests
 
     <Fact>
     Public Sub SurveyStatisticsReportsReadTheQuestionStatistics()
-        Dim kinds = Excel36.ReportType.ItemStatistics Or Excel36.ReportType.QuestionMean Or Excel36.ReportType.AnalysisGroup Or Excel36.ReportType.BasicItemAnalysisStatistics
+        Dim kinds = Excel36.ReportType.ItemStatistics Or Excel36.ReportType.QuestionMean Or Excel36.ReportType.AnalysisGroup Or Excel36.ReportType.BasicItemAnalysisStatistics Or Excel36.ReportType.CondensedItemAnalysisStatistics
         Using book = Export(kinds, Nothing)
             Dim items = book.Workbook.Worksheets("Item Statistics")
             Assert.Equal({"Q2", "4", "0", "3.25", "0.50", "13.00"}, {"A9", "B9", "C9", "D9", "F9", "J9"}.Select(Function(a) items.Cells(a).Text))
@@ -105,6 +105,10 @@ Public Class Excel36Tests
             Assert.Equal({"Q2", "3.25", "75.00"}, {"A8", "D8", "F8"}.Select(Function(a) book.Workbook.Worksheets("Question Mean").Cells(a).Text))
             Assert.Equal({"Overall", "Q3", "1.25"}, {"A6", "A10", "B10"}.Select(Function(a) book.Workbook.Worksheets("Analysis Group").Cells(a).Text))
             Assert.Equal({"4", "3.00", "0.50"}, {"F9", "H9", "I9"}.Select(Function(a) book.Workbook.Worksheets("Basic Item Analysis Statistics").Cells(a).Text))
+            ' Q2's header row gives its mean 3.25, median 3 and standard deviation 0.5.
+            Dim condensed = book.Workbook.Worksheets("Condensed Item Analysis Stats")
+            Dim header = condensed.Cells.First(Function(c) Equals(c.Value, "Q2")).Start.Row + 1
+            Assert.Equal({"Mean:", "3.25", "Median:", "3.00", "0.50"}, {4, 5, 6, 7, 9}.Select(Function(c) condensed.Cells(header, c).Text))
         End Using
     End Sub
 
