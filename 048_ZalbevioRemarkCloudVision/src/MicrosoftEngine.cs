@@ -157,9 +157,11 @@ namespace Zalbevio.Remark.Cloud.Vision
 		/// </summary>
 		public Result ReadICR(string imageFile, MicrosoftOptions options, int pollMilliseconds = DefaultPollMilliseconds)
 		{
-			// The stream opened here is never disposed in this method, so the file stays open
-			// after the call.
-			return ReadICR(new FileInfo(imageFile).OpenRead(), options, pollMilliseconds);
+			// The stream is disposed once the read has returned, so the file is not left open.
+			using (Stream imageStream = new FileInfo(imageFile).OpenRead())
+			{
+				return ReadICR(imageStream, options, pollMilliseconds);
+			}
 		}
 
 		/// <summary>
@@ -289,7 +291,10 @@ namespace Zalbevio.Remark.Cloud.Vision
 			}
 			// The outer TimeoutAfter limits the whole poll loop, on top of the per-call timeouts
 			// inside it.
-			await ReadICRAsyncEventBased(imageStream, taskId, options, pollMilliseconds).TimeoutAfter(Timeout).ConfigureAwait(false);
+			using (imageStream)
+			{
+				await ReadICRAsyncEventBased(imageStream, taskId, options, pollMilliseconds).TimeoutAfter(Timeout).ConfigureAwait(false);
+			}
 		}
 
 		/// <summary>
@@ -330,7 +335,10 @@ namespace Zalbevio.Remark.Cloud.Vision
 		/// </summary>
 		public Result ReadOCR(string imageFile, MicrosoftOptions options, int pollMilliseconds = DefaultPollMilliseconds)
 		{
-			return ReadOCR(new FileInfo(imageFile).OpenRead(), options, pollMilliseconds);
+			using (Stream imageStream = new FileInfo(imageFile).OpenRead())
+			{
+				return ReadOCR(imageStream, options, pollMilliseconds);
+			}
 		}
 
 		/// <summary>
@@ -384,7 +392,10 @@ namespace Zalbevio.Remark.Cloud.Vision
 		/// </summary>
 		public async Task ReadOCRAsyncEventBased(string imageFile, Guid taskId, MicrosoftOptions options, int pollMilliseconds = DefaultPollMilliseconds)
 		{
-			await ReadOCRAsyncEventBased(new FileInfo(imageFile).OpenRead(), taskId, options, pollMilliseconds).TimeoutAfter(Timeout).ConfigureAwait(false);
+			using (Stream imageStream = new FileInfo(imageFile).OpenRead())
+			{
+				await ReadOCRAsyncEventBased(imageStream, taskId, options, pollMilliseconds).TimeoutAfter(Timeout).ConfigureAwait(false);
+			}
 		}
 
 		/// <summary>
