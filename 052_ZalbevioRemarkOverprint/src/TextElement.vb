@@ -172,7 +172,7 @@ Public Class TextElement
 
 	Public Overrides Property Data As String
 		Get
-			'right-to-left text needs these lines to be reversed to display the language correctly.
+			'right-to-left text is held as typed in RightToLeftText.
 			If Not String.IsNullOrWhiteSpace(Me.RightToLeftText) Then
 				Return Me.RightToLeftText
 			End If
@@ -186,8 +186,8 @@ Public Class TextElement
 			End If
 			Value = FormatNewLineCharacters(Value)
 			If StringContainsRightToLeftCharacter(Value) Then
-				'right-to-left text needs these lines to be reversed to display the language correctly.
-				Me._rightToLeftText = ReverseText(Value)
+				'right-to-left text is kept in the order it was typed: DrawString orders its runs itself.
+				Me._rightToLeftText = Value
 			Else
 				Me._rightToLeftText = String.Empty
 			End If

@@ -105,6 +105,18 @@ Public Class OverprintTests
     End Sub
 
     <Fact>
+    Public Sub HebrewTextKeepsItsNumbersWordsAndLinesWhenMeasuredAndDrawn()
+        Dim document = UnlockedDocument()
+        Dim text = "שלום 123 Page" & vbCrLf & "עולם"
+        Dim hebrew As New TextElement(document, text, New Font("Arial", 10))
+        Dim latin As New TextElement(document, "Hello 123 Page" & vbCrLf & "World", New Font("Arial", 10))
+
+        ' DrawString orders the right-to-left runs itself, so it is handed the text as typed.
+        Assert.Equal(text, hebrew.Data)
+        Assert.Equal(latin.Size.Height, hebrew.Size.Height)
+    End Sub
+
+    <Fact>
     Public Sub DeepCloneSharesNoNestedObjects()
         Dim original As New TextElement(UnlockedDocument(), "שלום abc", New Font("Arial", 10))
         original.Fill.Style = FillableElement.FillStyles.SingleSelection
