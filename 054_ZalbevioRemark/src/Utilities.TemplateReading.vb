@@ -263,8 +263,8 @@ Partial Friend Module Utilities
                         Case "COLW" : oPage.ColumnWidth = CSng(Val(kvpair.Value))
                         Case "COLR" : oPage.DropOutColor = CType(Val(kvpair.Value), Template.rooTemplateDropOutColor)
                         Case "DPLX" : oPage.DropOutThreshold = CInt(Val(kvpair.Value))
-                        Case "HGHT" : oPage.ImageWidth = CInt(Val(kvpair.Value))
-                        Case "WDTH" : oPage.ImageHeight = CInt(Val(kvpair.Value))
+                        Case "HGHT" : oPage.ImageHeight = CInt(Val(kvpair.Value))
+                        Case "WDTH" : oPage.ImageWidth = CInt(Val(kvpair.Value))
                         Case "SKEY" : oPage.Key = kvpair.Value.Trim
                         Case "SQUM" : oPage.FilledPixels = CInt(Val(kvpair.Value))
                         Case "TAG" : oPage.Tag = kvpair.Value.TrimStart
