@@ -47,7 +47,7 @@ namespace TalreRel
             else if (field.Type == Zalbevio.Remark.Template.BarcodeFieldType.UPCE)
                 type = 6;
             else if (field.Type == Zalbevio.Remark.Template.BarcodeFieldType.Interleaved2of5)
-                type = 2;
+                type = 4;
             else if (field.Type == Zalbevio.Remark.Template.BarcodeFieldType.EAN13)
                 type = 1;
             else
