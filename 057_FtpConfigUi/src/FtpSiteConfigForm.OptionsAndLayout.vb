@@ -47,12 +47,11 @@ Partial Friend NotInheritable Class FtpSiteConfigForm
 
     '' ====================================================================================================
     '' NAME: ToggleApplyButton
-    '' PURPOSE: Toggles the Apply button
+    '' PURPOSE: Enables the Apply button
     ''
     Private Sub ToggleApplyButton(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs)
-        ' Flips the current state rather than setting it, so two events in a row leave the button
-        ' as it was.
-        ApplyButton.Enabled = Not ApplyButton.Enabled
+        ' Any option change offers Apply, however many changes come in a row.
+        ApplyButton.Enabled = True
     End Sub
 
 

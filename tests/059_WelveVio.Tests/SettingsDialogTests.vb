@@ -162,6 +162,10 @@ Public Class SettingsDialogTests
             Assert.Equal("1", State("Status"))
             Run(oForm, "ChangeStartupType", 2)
             Assert.Equal("2", State("StartType"))
+            ' Two option changes in a row still leave Apply offered.
+            Run(oForm, "ToggleApplyButton", Nothing, EventArgs.Empty)
+            Run(oForm, "ToggleApplyButton", Nothing, EventArgs.Empty)
+            Assert.True(oForm.ApplyButton.Enabled)
             File.WriteAllText(_state, File.ReadAllText(_state).Replace("StartType=2", "StartType=4"))
             oForm.LocalSystemRadio.Checked = True
             Run(oForm, "StartService", False)
