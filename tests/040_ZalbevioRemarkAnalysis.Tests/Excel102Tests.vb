@@ -67,13 +67,6 @@ Public Class Excel102Tests
         End Using
     End Sub
 
-    Private Sub Change(sql As String)
-        Using connection As New System.Data.SQLite.SQLiteConnection(_Connection), command As New System.Data.SQLite.SQLiteCommand(sql, connection)
-            connection.Open()
-            command.ExecuteNonQuery()
-        End Using
-    End Sub
-
     Private Shared Function Run(report As Excel102, name As String, ParamArray arguments() As Object) As Object
         Return GetType(Excel102).GetMethod(name, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(report, arguments)
     End Function

@@ -61,13 +61,6 @@ Public Class Excel11Tests
         End Using
     End Sub
 
-    Private Sub Change(sql As String)
-        Using connection As New System.Data.SQLite.SQLiteConnection(_Connection), command As New System.Data.SQLite.SQLiteCommand(sql, connection)
-            connection.Open()
-            command.ExecuteNonQuery()
-        End Using
-    End Sub
-
     <Fact>
     Public Sub AnUnansweredQuestionLeavesItsDataCellEmpty()
         Change("UPDATE TextData1 SET Q2 = NULL WHERE RecordID = 4")

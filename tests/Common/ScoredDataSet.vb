@@ -25,6 +25,14 @@ Public MustInherit Class ScoredDataSet
         _Connection = "Data Source=" & target & ";FailIfMissing=True"
     End Sub
 
+    ''' <summary>Runs SQL against the data set, such as rows a test adds or changes.</summary>
+    Protected Sub Change(sql As String)
+        Using connection As New SQLiteConnection(_Connection), command As New SQLiteCommand(sql, connection)
+            connection.Open()
+            command.ExecuteNonQuery()
+        End Using
+    End Sub
+
     Public Sub Dispose() Implements IDisposable.Dispose
         SQLiteConnection.ClearAllPools()
         Directory.Delete(_Folder, True)
