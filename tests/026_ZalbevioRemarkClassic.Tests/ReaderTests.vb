@@ -215,12 +215,29 @@ Public Class ReaderTests
     End Sub
 
     <Fact>
+    Public Sub SekonicStopsAtARejectedSheetThatAsksToStop()
+        For i As Integer = 1 To 3
+            PrepareSheet("00" & i, i)
+        Next
+        _RejectSheet = 2
+        _StopSheet = 2
+
+        Dim count = Scan(Config.Model.SekonicSR3500Hybrid, 1)
+
+        Assert.Equal(2, count)
+        Assert.Equal({1}, _Sheets.Select(Function(s) s.Number))
+        Assert.Equal({"002.sheet"}, Pocket("reject"))
+        Assert.True(File.Exists(Path.Combine(_Hopper, "003.sheet")))
+    End Sub
+
+    <Fact>
     Public Sub DatawinScansBatchWithPageImagesAndRejectsASheet()
         Dim images As New List(Of String)
         For i As Integer = 1 To 3
             images.Add(PrepareSheet("00" & i, i, barcodes:={"D" & i}, imageFormat:=Imaging.ImageFormat.Jpeg))
         Next
         _RejectSheet = 2
+        Dim started = Date.Now.AddSeconds(-1)
 
         Scan(Config.Model.DatawinHermeraC, 2, Sub(c)
                                                   c.Image = True
@@ -234,6 +251,8 @@ Public Class ReaderTests
             Assert.Equal(File.ReadAllBytes(images(sheet.Number - 1)), File.ReadAllBytes(sheet.FrontImage))
         Next
         Assert.Equal({"002.sheet"}, Pocket("reject"))
+        ' The rejected sheet's page image, arriving after its marks, is not written to a temporary file.
+        Assert.DoesNotContain(Directory.GetFiles(Path.GetTempPath(), "*.jpg").Where(Function(f) File.GetLastWriteTime(f) >= started), Function(f) File.ReadAllBytes(f).SequenceEqual(File.ReadAllBytes(images(1))))
     End Sub
 
     <Fact>

@@ -18,7 +18,7 @@ Friend Class Hemera
     Private ReadOnly _Template As Template = Nothing
     Private ReadOnly _Hemera As MidaTia.ZalbevioWrapper = Nothing
     Private ReadOnly _NumberOfConfiguredBarcodes As Integer
-    Private dataCache As New Dictionary(Of Integer, SheetData)
+    Private dataCache As New Concurrent.ConcurrentDictionary(Of Integer, SheetData)
 
     Public Sub New(ByVal baseReader As Reader, ByVal classicTemplate As Template)
         If baseReader.Tracing = True Then
@@ -159,7 +159,7 @@ Friend Class Hemera
                 ' entry is still removed.
                 Reader.HandleException(ex, False)
             End Try
-            dataCache.Remove(documentId)
+            dataCache.TryRemove(documentId, Nothing)
         End If
     End Sub
 
@@ -283,10 +283,9 @@ Friend Class Hemera
                         End If
 
                         If shouldReject Then
+                            ' RejectSheet removes the cache entry. The caching step below keeps
+                            ' the rejected state while the sheet's images are still to arrive.
                             RejectSheet(_sd.SheetNumber)
-                            ' RejectSheet has already removed the cache entry, so the function
-                            ' returns early to skip the caching step below.
-                            Return True
                         Else
                             EjectSheet(_sd.SheetNumber)
                         End If
@@ -333,14 +332,14 @@ Friend Class Hemera
                                      _Reader.CancelScan = True
                                  End If
                                  If dataCache.ContainsKey(sheetNumber) Then
-                                     dataCache.Remove(sheetNumber)
+                                     dataCache.TryRemove(sheetNumber, Nothing)
                                  End If
                              End Sub)
 
                 Else
                     ' A rejected sheet raises no ReadSheet. Its entry is dropped once all its data
                     ' has arrived.
-                    If dataCache.ContainsKey(sheetNumber) Then dataCache.Remove(sheetNumber)
+                    If dataCache.ContainsKey(sheetNumber) Then dataCache.TryRemove(sheetNumber, Nothing)
                 End If
             Else
                 ' The sheet is still missing data from the other camera or an image, so it is kept

@@ -34,7 +34,7 @@ Friend Class SrSeries
     ''' Keyed by sheet number. The continuous-feed callback fills it, ProcessContinuousFeedData
     ''' removes entries as it handles them, and Initialize clears it.
     ''' </summary>
-    Private preprocessCache As Dictionary(Of Integer, SrPreprocessStatus) = New Dictionary(Of Integer, SrPreprocessStatus)
+    Private preprocessCache As Concurrent.ConcurrentDictionary(Of Integer, SrPreprocessStatus) = New Concurrent.ConcurrentDictionary(Of Integer, SrPreprocessStatus)
 
     Public Event PreprocessSheet(sheetNumber As Integer, frontTimingMarks As Integer, backTimingMarks As Integer, ByRef frontMarkArray As Short(,), ByRef backMarkArray As Short(,), ByRef barcodeArray As String(), ByRef reject As Boolean, ByRef stopScan As Boolean)
     Public Event BeforeSheet()
@@ -209,10 +209,13 @@ Friend Class SrSeries
             'Fire preprocess event
             RaiseEvent PreprocessSheet(sheetNumber, If(hasFrontMarks, markInfo(0).iRows, 0), If(hasBackMarks <> 0, markInfo(1).iRows, 0), frontMarks, backMarks, barcodes, reject, stopScan)
 
-            ' Returning here skips EjectSheet, AfterSheet and the CancelScan update below. A
-            ' stopScan set in the same PreprocessSheet call is not applied for this sheet.
+            ' Returning here skips EjectSheet and AfterSheet below. A stopScan set in the same
+            ' PreprocessSheet call still ends the Read loop.
             If reject Then
                 RejectSheet()
+                If stopScan Then
+                    _Reader.CancelScan = True
+                End If
                 Return
             End If
 
@@ -472,7 +475,7 @@ Friend Class SrSeries
                             End If
                         End If
                     End If
-                    preprocessCache.Remove(currentSheetNumber)
+                    preprocessCache.TryRemove(currentSheetNumber, Nothing)
                 End If
 
                 'Check if more data left
