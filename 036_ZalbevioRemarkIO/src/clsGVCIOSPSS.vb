@@ -111,13 +111,15 @@ Public Class clsGVCIOSPSS
             ' A successful ValidateOpen leaves iAnswer at 0, so this positional mapping runs only
             ' after the user accepts the unmatched-templates warning. It then overwrites the
             ' handles, column numbers and answer lists that ValidateOpen built, and maps variables
-            ' to columns in file order. With no error object DisplayError returns 0, which skips
-            ' both branches and keeps ValidateOpen's mapping.
+            ' in file order to the columns Save writes (included, not images). E.g. with column 2
+            ' left out, v1, v3 map to columns 1 and 3. With no error object DisplayError returns 0,
+            ' which skips both branches and keeps ValidateOpen's mapping.
             If iAnswer = WARNING_OK Then
 
                 Dim iColInfo As Integer = 0
-                ' Marks which v-numbers already took a column; sized by the file's variable count.
-                Dim iMajor(iNumQuestions - 1) As Integer
+                ' Marks which v-numbers already took a column. Save names a variable v<column>, so
+                ' this is sized by the template's columns.
+                Dim iMajor(oIO.Columns.Count) As Integer
                 Dim sVarName As String
                 Dim sSubparts As String() = New String(2) {}
 
@@ -165,9 +167,11 @@ Public Class clsGVCIOSPSS
                         ' iMajor marks the v-numbers that already took a column, so only the first
                         ' v3_x advances iColInfo and later v3_x variables share that column. E.g.
                         ' v1, v2_1, v2_2, v3 map to columns 1, 2, 2 and 3. The v-number indexes
-                        ' iMajor, so it must be below the file's variable count.
+                        ' iMajor, so it must not exceed the template's column count.
                         If iMajor(CInt(sSubparts(0))) <> 1 Then
-                            iColInfo = iColInfo + 1
+                            Do
+                                iColInfo = iColInfo + 1
+                            Loop While iColInfo < oIO.Columns.Count AndAlso Not (oIO.Columns(iColInfo).FieldInclude AndAlso Not oIO.Columns(iColInfo).IsImage)
                             iMajor(CInt(sSubparts(0))) = 1
                         End If
                         iQuestionColumnArr(iQuestion) = iColInfo
@@ -177,7 +181,9 @@ Public Class clsGVCIOSPSS
                         End If
 
                     Else
-                        iColInfo = iColInfo + 1
+                        Do
+                            iColInfo = iColInfo + 1
+                        Loop While iColInfo < oIO.Columns.Count AndAlso Not (oIO.Columns(iColInfo).FieldInclude AndAlso Not oIO.Columns(iColInfo).IsImage)
                         iQuestionColumnArr(iQuestion) = iColInfo
                         oQuestion = oIO.Columns(iColInfo)
                         ' Built as in ValidateOpen: code (a Double via Val) to answer text,

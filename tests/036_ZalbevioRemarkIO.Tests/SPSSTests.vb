@@ -112,4 +112,28 @@ Public Class SPSSTests
         Assert.Equal("(Cat,Fish)", pets)
     End Sub
 
+    <Fact>
+    Public Sub OpenReadsAFileSavedWithoutHeadersAndSomeColumnsLeftOutIntoTheirColumns()
+        Dim fileName = TempSav()
+        Dim oIO = Settings(fileName)
+        oIO.SaveHeaders = False
+        For c = 1 To 3
+            oIO.Columns(c).FieldInclude = False
+        Next
+        Dim oGrid As New HostGrid()
+        oGrid.SetText(4, 1, "(Cat,Fish)")
+        oGrid.SetText(5, 1, "hello there")
+        Dim spss As New clsGVCIOSPSS()
+        spss.SetError(New HostError())
+        ' The file holds v4_1, v4_2, v4_3 and v5; the names match no column, so Open maps them in order.
+        Assert.True(spss.Save(oIO, oGrid))
+
+        Dim opened As New HostGrid()
+        Assert.True(spss.Open(oIO, opened))
+        Dim pets As Object = Nothing, comment As Object = Nothing
+        opened.GetText(4, 1, pets)
+        opened.GetText(5, 1, comment)
+        Assert.Equal({"(Cat,Fish)", "hello there"}, {CStr(pets), CStr(comment)})
+    End Sub
+
 End Class
