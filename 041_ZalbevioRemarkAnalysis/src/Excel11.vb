@@ -271,9 +271,9 @@ Partial Public Class Excel11
                     _QuestionColumns.Add(oQuestion.Reference, numCol)
                 Next
 
-                ' Only RespondentStats rows of subtest 1 are joined. The ORDER BY fixes the row
-                ' order that all per-respondent formulas rely on.
-                sSQL = sSQL & " FROM [TextData1] INNER JOIN [RespondentStats] ON [TextData1].[RecordID] = [RespondentStats].[RecordID] WHERE [RespondentStats].[Subtest] = 1 ORDER BY [RespondentStats].[RecordID]"
+                ' Only the data set's RespondentStats rows of subtest 1 are joined. The ORDER BY
+                ' fixes the row order that all per-respondent formulas rely on.
+                sSQL = sSQL & " FROM [TextData1] INNER JOIN [RespondentStats] ON [TextData1].[RecordID] = [RespondentStats].[RecordID] AND [TextData1].[Data Set] = [RespondentStats].[Data Set] WHERE [RespondentStats].[Data Set] = """ & Replace(DataSet, """", """""") & """ AND [RespondentStats].[Subtest] = 1 ORDER BY [RespondentStats].[RecordID]"
 
             Else
 
@@ -296,7 +296,7 @@ Partial Public Class Excel11
                     oSheet.Range(nXR, numCol).Text = oQuestion.Name
                     _QuestionColumns.Add(oQuestion.Reference, numCol)
                 Next
-                sSQL = sSQL & " FROM TextData1 ORDER BY RecordID"
+                sSQL = sSQL & " FROM TextData1 WHERE [Data Set] = """ & Replace(DataSet, """", """""") & """ ORDER BY RecordID"
             End If
 
             Dim numColMax As Integer = numCol + 1
@@ -621,16 +621,16 @@ Partial Public Class Excel11
                     numCol = numCol + 1
                     ' nSubtest is 1-based and matches Objectives(nSubtest - 1). CInt rounds half
                     ' to even, for example 2.5 points becomes 2.
-                    oSheet.Range(nYR, numCol).Number = CInt(GetObjectFromQuery(oConnection, "SELECT [Total Possible Points] From TestStats WHERE [Subtest]=" & CStr(nSubtest)))
+                    oSheet.Range(nYR, numCol).Number = CInt(GetObjectFromQuery(oConnection, "SELECT [Total Possible Points] From TestStats WHERE [data set] = """ & Replace(DataSet, """", """""") & """ and [Subtest]=" & CStr(nSubtest)))
                     oSheet.Names.Add(My.Resources.TotalPossiblePointsExcelName & descr, oSheet.Range(nYR, numCol))
                     numCol = numCol + 1
-                    oSheet.Range(nYR, numCol).Number = CInt(GetObjectFromQuery(oConnection, "SELECT [Possible Objective Points] From TestStats WHERE [Subtest]=" & CStr(nSubtest)))
+                    oSheet.Range(nYR, numCol).Number = CInt(GetObjectFromQuery(oConnection, "SELECT [Possible Objective Points] From TestStats WHERE [data set] = """ & Replace(DataSet, """", """""") & """ and [Subtest]=" & CStr(nSubtest)))
                     oSheet.Names.Add(My.Resources.TotalPossiblePointsObjectiveExcelName & descr, oSheet.Range(nYR, numCol))
                     numCol = numCol + 1
-                    oSheet.Range(nYR, numCol).Number = CInt(GetObjectFromQuery(oConnection, "SELECT [Possible Subjective Points] From TestStats WHERE [Subtest]=" & CStr(nSubtest)))
+                    oSheet.Range(nYR, numCol).Number = CInt(GetObjectFromQuery(oConnection, "SELECT [Possible Subjective Points] From TestStats WHERE [data set] = """ & Replace(DataSet, """", """""") & """ and [Subtest]=" & CStr(nSubtest)))
                     oSheet.Names.Add(My.Resources.TotalPossiblePointsSubjectiveExcelName & descr, oSheet.Range(nYR, numCol))
                     numCol = numCol + 1
-                    oSheet.Range(nYR, numCol).Number = CInt(GetObjectFromQuery(oConnection, "SELECT [Possible Extra Credit Points] From TestStats WHERE [Subtest]=" & CStr(nSubtest)))
+                    oSheet.Range(nYR, numCol).Number = CInt(GetObjectFromQuery(oConnection, "SELECT [Possible Extra Credit Points] From TestStats WHERE [data set] = """ & Replace(DataSet, """", """""") & """ and [Subtest]=" & CStr(nSubtest)))
                     oSheet.Names.Add(My.Resources.TotalPossiblePointsExtraCreditExcelName & descr, oSheet.Range(nYR, numCol))
                     numCol = numCol + 1
 

@@ -74,6 +74,23 @@ Public Class Excel11Tests
     End Sub
 
     <Fact>
+    Public Sub ASecondDataSetIsLeftOut()
+        ' The file also holds a data set "Second", ahead of Primary, worth 5 points.
+        For Each name In {"TestStats", "RespondentStats", "TextData1"}
+            Change("CREATE TEMP TABLE c AS SELECT * FROM " & name & "; UPDATE " & name & " SET [Data Set] = 'Second'; INSERT INTO " & name & " SELECT * FROM c")
+        Next
+        Change("UPDATE TestStats SET [Total Possible Points] = 5 WHERE [Data Set] = 'Second'")
+        Using book = Export(ReportType.CondensedItemAnalysis, RQSReportType.Grade)
+            Dim data = book.Workbook.Worksheets("Data")
+            Assert.Equal(3.0, data.Names("Possible_Points_Overall").Value)
+            Assert.Equal(4, data.Names("Respondent").Count())
+        End Using
+        Using book = Export(ReportType.QuestionMean, RQSReportType.SextantNotGraded)
+            Assert.Equal(4, book.Workbook.Worksheets("Data").Names("Respondent").Count())
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub SurveyValueFormulasAreWellFormed()
         Using book = Export(ReportType.QuestionMean, RQSReportType.SextantNotGraded)
             Dim values = book.Workbook.Worksheets("Data").Names("SurveyValues_QUESTION2")
