@@ -263,7 +263,7 @@ Partial Friend NotInheritable Class FtpSiteConfigForm
 
                             'Create a combo list of items
                             SiteListBox.DataSource = dsXML.Tables("FTPSite")
-                            SiteListBox.DisplayMember = "Description - ServerAddress"
+                            SiteListBox.DisplayMember = "Description"
                             SiteListBox.ValueMember = "SiteID"
 
                             'Set the check boxes according to the configuration file settings

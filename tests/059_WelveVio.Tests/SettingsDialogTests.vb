@@ -100,6 +100,7 @@ Public Class SettingsDialogTests
 
         Using oForm As FtpSiteConfigForm = OpenDialog()
             Assert.Equal(2, oForm.SiteListBox.Items.Count)
+            Assert.Equal({"Renamed", "Second"}, oForm.SiteListBox.Items.Cast(Of Object).Select(Function(i) oForm.SiteListBox.GetItemText(i)))
             oForm.SiteListBox.SelectedValue = first
             Run(oForm, "DeleteSite", first)
             Assert.Equal({second}, SiteIds())
