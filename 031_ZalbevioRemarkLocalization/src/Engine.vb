@@ -10,6 +10,7 @@ Public Class Engine
   ''' Locale id to (base id to translation, or filler when nothing is stored).
   ''' </summary>
   Private localizedStrings As New Dictionary(Of Integer, Dictionary(Of Integer, String))
+  Private filledLocaleIds As New HashSet(Of Integer)
   Private ReadOnly databaseFile As String
   Private _Sources As Sources = Nothing
   Private _Products As Products = Nothing
@@ -127,9 +128,8 @@ Public Class Engine
           Dim matchTranslated As Boolean = (countType = StringType.Translated)
           If (refresh = True OrElse IsInitialized(localeId) = False OrElse baseStrings Is Nothing) Then
             ' Passing False leaves untranslated entries empty, so isLocalized reports real
-            ' translations. With base-string filler every entry is non-empty and counts as
-            ' translated. A locale already loaded with filler is reused as is unless refresh is
-            ' set.
+            ' translations. A locale already loaded with filler is reused as is unless refresh is
+            ' set; there an entry still holding its base string counts as untranslated.
             Initialize(localeId, productIds, refresh, False)
           End If
           Dim matchCount As Integer = 0
@@ -262,8 +262,8 @@ Public Class Engine
     Try
       Dim untranslatedStrings As New List(Of String)
       If (refresh = True OrElse IsInitialized(localeId) = False OrElse baseStrings Is Nothing) Then
-        ' False keeps untranslated entries empty so they are found. A locale already loaded with
-        ' base-string filler reports nothing untranslated unless refresh is set.
+        ' False keeps untranslated entries empty so they are found. In a locale already loaded
+        ' with base-string filler, the entries still holding their base string are found.
         Initialize(localeId, productIds, refresh, False)
       End If
       For Each kvp As KeyValuePair(Of String, Integer) In Me.baseStrings
@@ -379,9 +379,9 @@ Public Class Engine
           End If
         End If
       End If
-      ' If the locale was loaded with base-string filler, every known string reads as localized
-      ' here.
-      isLocalized = (localizedString <> String.Empty)
+      ' If the locale was loaded with base-string filler, an entry still holding its base string
+      ' reads as not localized.
+      isLocalized = (localizedString <> String.Empty AndAlso Not (filledLocaleIds.Contains(localeId) AndAlso localizedString = baseString))
       ' baseString may already be the ampersand-stripped text, so when both lookups miss,
       ' "&Open" comes back as "Open".
       Return (If(String.IsNullOrWhiteSpace(localizedString) = True, baseString, localizedString))
@@ -899,6 +899,7 @@ Public Class Engine
       ' The locale is stored only after the whole read succeeds, so a failure leaves it unloaded
       ' rather than half filled.
       Me.localizedStrings.Add(localeId, localizedStrings)
+      If (initializeToBaseString = True) Then filledLocaleIds.Add(localeId) Else filledLocaleIds.Remove(localeId)
     Catch ex As Exception
       Throw
     End Try

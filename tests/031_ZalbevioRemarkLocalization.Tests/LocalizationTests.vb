@@ -48,6 +48,15 @@ Public Class LocalizationTests
     End Sub
 
     <Fact>
+    Public Sub UntranslatedStringsOfALocaleLoadedWithBaseStringFillerAreFound()
+        Dim engine = Database()
+        Assert.Equal({"Save file"}, engine.GetUntranslatedStrings(French.LCID))
+        Dim isLocalized As Boolean
+        Assert.Equal("Save file", engine.GetLocalizedString("Save file", French.LCID, isLocalized))
+        Assert.False(isLocalized)
+    End Sub
+
+    <Fact>
     Public Sub JsonTranslationsFindAnEnglishFileOfAnotherName()
         File.WriteAllText(Path.Combine(Folder, "en-base.json"), "{""open"":""Open file""}")
         File.WriteAllText(Path.Combine(Folder, "fr-FR-app.json"), "{""open"":""Ouvrir le fichier""}")
