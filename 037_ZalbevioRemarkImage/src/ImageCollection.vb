@@ -52,6 +52,11 @@ Public Class ImageCollection
     ''' with its result. It is a clone, so disposing it never disposes the collection's page.
     ''' </summary>
     Private oIMPage As DRARITEC.ImageMan.ImImage = Nothing
+    ''' <summary>
+    ''' The last area clipped by ClipPageDIB, kept so that the DIB it handed out stays valid until
+    ''' the next clip.
+    ''' </summary>
+    Private oIMClip As DRARITEC.ImageMan.ImImage = Nothing
 
     'These command objects are used to manipulate the current page
     Private oBitDepthCommand As ModifyBitDepthCommand = Nothing
@@ -142,6 +147,7 @@ Public Class ImageCollection
 
                 If oIMImages IsNot Nothing Then oIMImages.Dispose()
                 If oIMPage IsNot Nothing Then oIMPage.Dispose()
+                If oIMClip IsNot Nothing Then oIMClip.Dispose()
 
             End If
 
@@ -3235,11 +3241,9 @@ Public Class ImageCollection
 
         Try
 
-            Using oClip As ImImage = Crop(oIMPage, iTop, iLeft, iHeight, iWidth)
+            oIMClip = Crop(oIMPage, iTop, iLeft, iHeight, iWidth)
 
-                Return oClip.DibSection
-
-            End Using
+            Return oIMClip.DibSection
 
         Catch ex As Exception
 
