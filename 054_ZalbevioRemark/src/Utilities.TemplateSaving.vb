@@ -146,9 +146,9 @@ Partial Friend Module Utilities
 
             If SaveTemplate(sTempFullFileName, oTemplate, bTemplateIsInvalid, sWarningMessage, bRegisterFields, bIncludeImages) Then
 
-                ' Disposing the BinaryWriter also closes the caller's stream.
+                ' The BinaryWriter leaves the caller's stream open when it is disposed.
                 Using Reader As New FileStream(sTempFullFileName, FileMode.Open, FileAccess.Read),
-                Writer As New BinaryWriter(oStream)
+                Writer As New BinaryWriter(oStream, Encoding.UTF8, True)
 
                     ' Copying starts at the stream's current position and does not rewind it.
                     Reader.CopyTo(Writer.BaseStream)
